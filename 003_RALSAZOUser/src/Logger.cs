@@ -98,6 +98,22 @@ namespace RALSAZO_User
         }
 
         /// <summary>
+        /// The levels map onto the line types: Maint is information (1), Invalid a warning (2),
+        /// Error an error (3).
+        /// </summary>
+        public enum Levels { Maint = 1, Invalid = 2, Error = 3 }
+
+        public static void AddLine(string Line)
+        {
+            AddLine(Line, 1);
+        }
+
+        public static void AddLine(string Line, Levels Level)
+        {
+            AddLine(Line, (int)Level);
+        }
+
+        /// <summary>
         /// Type 1 is information, 2 a warning and 3 an error, and the number is also written to the
         /// type field. The file is reopened and closed for every line.
         /// </summary>
@@ -156,6 +172,16 @@ namespace RALSAZO_User
             }
         }
 
+        public static void AddVLine(string Line)
+        {
+            AddVLine(Line, 1);
+        }
+
+        public static void AddVLine(string Line, Levels Level)
+        {
+            AddVLine(Line, (int)Level);
+        }
+
         /// <summary>
         /// Keeps one backup. When the log passes logsize bytes, the previous backup is deleted and
         /// the log is renamed with its last character replaced by "_", so "X.log" becomes "X.lo_".
@@ -206,7 +232,8 @@ namespace RALSAZO_User
             AddLine("::::::::::::::::::::::::::::::::::", 1);
             currentUser = Logger.CurrentUser;
             AddLine("::::::::::::::::::::::::::::::::::", 1);
-            AddLine("Enhanced Web Reporting v5-User", 1);
+            // The same file logs for ER-Computer and ER-User; only the user collector says "-User".
+            AddLine("Enhanced Web Reporting v5" + (Assembly.GetExecutingAssembly().GetName().Name == "ER-Computer" ? "" : "-User"), 1);
             AddLine("Version: " + Logger.Version, 1);
             AddLine("Ralrato Inc.", 1);
 
