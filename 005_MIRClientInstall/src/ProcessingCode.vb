@@ -509,6 +509,7 @@ Module ProcessingCode
 
             AddLine("Finding Registry Entries LocalMachine\Software\Classes\Installer\Products", 1)
             Key = Registry.LocalMachine
+            aListGUIDS.Clear()
 
             For Each sEntry In Key.OpenSubKey("Software\Classes\Installer\Products", True).GetSubKeyNames
                 sValue = Key.OpenSubKey("Software\Classes\Installer\Products\" & sEntry).GetValue("ProductName")

@@ -2,34 +2,55 @@ Imports System.IO
 Imports Microsoft.Win32
 Imports Xunit
 
+<Collection("Installer runs")>
 Public Class CommandLineTests
 
-    ''' <summary>Runs a copy of MIRClientInstall.exe in its own folder with the given config values and command line; returns its log.
-    ''' The log goes to the SMS client's log folder, seeded here in the registry of the run (MONO_REGISTRY_PATH).</summary>
-    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String) As String
+    Friend Const ConfigValues As String = "<add key=""MSI Name"" value=""Client.msi""/><add key=""LicenseKey"" value=""ConfigKey""/><add key=""CompanyName"" value=""ConfigCo""/>"
+
+    ''' <summary>Runs a copy of MIRClientInstall.exe in its own folder with the given config values and command line,
+    ''' msiexec.exe answered by the stand-in in stubs/msiexec unless bMsiexec is False. The log goes to the SMS client's
+    ''' log folder, seeded here in the registry of the run (MONO_REGISTRY_PATH).</summary>
+    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String, Optional bMsiexec As Boolean = True) As Integer
         Directory.CreateDirectory(Path.Combine(sDir, "logs"))
         Using oKey = Registry.LocalMachine.CreateSubKey("Software\Microsoft\SMS\Client\Configuration\Client Properties")
             oKey.SetValue("Local SMS Path", sDir & "/")
             oKey.Flush()
         End Using
         Dim sExe = Path.Combine(sDir, "MIRClientInstall.exe")
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MIRClientInstall.exe"), sExe, True)
+        For Each sFile In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "System.Management*.dll").Concat({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MIRClientInstall.exe")})
+            File.Copy(sFile, Path.Combine(sDir, Path.GetFileName(sFile)), True)
+        Next
         File.WriteAllText(sExe & ".config", "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings>" & sConfig & "</appSettings></configuration>")
         Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ " & sArgs) With {.UseShellExecute = False}
+        If bMsiexec Then oStart.EnvironmentVariables("PATH") = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/msiexec")) & ":" & oStart.EnvironmentVariables("PATH")
+        oStart.EnvironmentVariables("MSIEXEC_CALLS") = Path.Combine(sDir, "msiexec-calls.log")
         Using p = Process.Start(oStart)
             p.WaitForExit()
+            Return p.ExitCode
         End Using
-        Return File.ReadAllText(Path.Combine(sDir, "logs", "MIRClientInstall.log "))
+    End Function
+
+    Friend Shared Function NewFolder() As String
+        Return Path.Combine(Path.GetTempPath(), "mirci-" & Guid.NewGuid().ToString("N"))
     End Function
 
     <Fact>
-    Public Sub CommandLineValuesOverrideConfigAndQNSetsSilent()
-        Dim sDir = Path.Combine(Path.GetTempPath(), "mirci-" & Guid.NewGuid().ToString("N"))
-        Dim sLog = RunInstaller(sDir, "<add key=""MSI Name"" value=""Client.msi""/><add key=""LicenseKey"" value=""ConfigKey""/><add key=""CompanyName"" value=""ConfigCo""/>", "/CO\""Acme\"" /QN")
+    Public Sub CommandLineValuesOverrideConfigAndReachTheInstall()
+        Dim sDir = NewFolder()
+        Assert.Equal(0, RunInstaller(sDir, ConfigValues, "/CO\""Acme\"" /QN"))
+        Dim sLog = File.ReadAllText(Path.Combine(sDir, "logs", "MIRClientInstall.log "))
         Assert.Contains("...From config CO: ConfigCo", sLog)
         Assert.Contains("....Company: Acme]LOG]", sLog)
         Assert.Contains("....LK: ConfigKey]LOG]", sLog)
         Assert.Contains("....Silent: True]LOG]", sLog)
+        Assert.Equal({"/i Client.msi CO=Acme LK=ConfigKey /L*V " & sDir & "/logs\MIRClientMSI.log /qn"}, File.ReadAllLines(Path.Combine(sDir, "msiexec-calls.log")))
+    End Sub
+
+    <Fact>
+    Public Sub MsiexecThatCannotStartSetsExitCodeOne()
+        Dim sDir = NewFolder()
+        Assert.Equal(1, RunInstaller(sDir, ConfigValues, "/LK\""K1\"" /QN", bMsiexec:=False))
+        Assert.Contains("Error in MIR install", File.ReadAllText(Path.Combine(sDir, "logs", "MIRClientInstall.log ")))
     End Sub
 
 End Class
