@@ -85,7 +85,7 @@ Module General
         Dim sMonth As String
         Dim sYear As String
 
-        sDay = Day(sDate)
+        sDay = DateAndTime.Day(sDate)
         sMonth = Month(sDate)
         sYear = Year(sDate)
 

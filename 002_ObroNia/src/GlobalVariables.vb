@@ -1,4 +1,8 @@
 Module GlobalVariables
+    ' log entry types
+    Public Const L_INFO As Integer = 1
+    Public Const L_WARN As Integer = 2
+    Public Const L_ERR As Integer = 3
     Public gbConnectedToRP As Boolean = False
     ''' <summary>
     ''' SQL Server's default port, held as text.

@@ -175,11 +175,11 @@ Module Uninstall
                             AddLine("Error deleting " & sClass & " :" & ex.Message, L_ERR)
                         End Try
                     Next
-                    Dim oDirInfo As New System.IO.DirectoryInfo(gsDIR)
+                    Dim oDirInfo As New System.IO.DirectoryInfo(gsDIR & "\MOF")
                     Dim acolFiles() As System.IO.FileInfo
                     Dim oFileInfo As System.IO.FileInfo
 
-                    ' After the classes are gone, every .mof file directly in gsDIR is deleted.
+                    ' After the classes are gone, every .mof file in gsDIR\MOF is deleted.
                     acolFiles = oDirInfo.GetFiles
 
                     Try
@@ -202,14 +202,14 @@ Module Uninstall
         Dim oColl
 
         Try
-            sQuery = "Select * from sms_package where Name = 'Ralrato Reporting -MIR'"
+            sQuery = "Select * from sms_package where Name = 'MidaTia -MIR'"
             oColl = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
             ' Every package with this exact name is deleted. If the first query or a delete fails,
             ' the second package name is not attempted.
             For Each item In oColl
                 item.delete_()
             Next
-            sQuery = "Select * from sms_package where Name = 'Ralrato Reporting -EWR'"
+            sQuery = "Select * from sms_package where Name = 'MidaTia -ER'"
             oColl = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
             For Each item In oColl
                 item.delete_()
@@ -262,15 +262,45 @@ Module Uninstall
 
         Try
             hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
-            hklm = hklm.OpenSubKey("SOFTWARE\Ralrato\Ralrato Reporting")
+            hklm = hklm.OpenSubKey("SOFTWARE\Ralrato\MidaTia")
             If hklm Is Nothing Then
                 hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
-                hklm = hklm.OpenSubKey("SOFTWARE\Ralrato\Ralrato Reporting")
+                hklm = hklm.OpenSubKey("SOFTWARE\Ralrato\MidaTia")
             End If
             gsDIR = hklm.GetValue("Path")
             AddLine("gsDir: " & gsDIR, L_INFO)
         Catch ex As Exception
             AddLine("Error in GetDirectoryPath: " & ex.Message, L_ERR)
+        End Try
+    End Sub
+    Private Sub ReadXMLFiles()
+        ' Each report's procedures take consecutive goSQL slots from iSQLEntryPoint; slot 0 of
+        ' both arrays stays unused.
+        Dim oXML As New Xml.XmlDocument
+        Dim oNode As Xml.XmlNode
+        Dim nNumSQL As Integer
+
+        Try
+            For Each sFile As String In System.IO.Directory.GetFiles(gsDIR & "\Reports\XML", "*.xml")
+                oXML.Load(sFile)
+                For Each oNode In oXML.SelectNodes("/EWR/Reports/Report")
+                    giReportCount += 1
+                    ReDim Preserve gsListofReports(giReportCount)
+                    gsListofReports(giReportCount).sName = oNode.Item("Name").InnerText
+                    nNumSQL = oNode.Item("NumSQL").InnerText
+                    gsListofReports(giReportCount).iNumSQL = nNumSQL
+                    gsListofReports(giReportCount).iSQLEntryPoint = gnTotalSQL + 1
+                    For i = 1 To nNumSQL
+                        gnTotalSQL += 1
+                        ReDim Preserve goSQL(gnTotalSQL)
+                        goSQL(gnTotalSQL).sName = oNode.Item("SQLName" & i).InnerText
+                        goSQL(gnTotalSQL).sType = oNode.Item("SQLType" & i).InnerText
+                    Next
+                Next
+            Next
+            AddLine("Reports read: " & giReportCount, L_INFO)
+        Catch ex As Exception
+            AddLine("Error in ReadXMLFiles: " & ex.Message, L_ERR)
         End Try
     End Sub
     Private Sub DeleteReports()
@@ -480,7 +510,6 @@ Module Uninstall
     Private Sub ExecuteSQLStmt(ByVal sql As String, ByVal sName As String)
         ' A fresh connection is opened for every statement. Only SqlException is caught here, so a
         ' failure to open the connection reaches DeleteSPs and ends the remaining drops.
-        gsConnectionString = "Server=" & gsServer & ";Database=" & gsDB & "; Trusted_Connection=True;"
         mSQLconn = New SqlClient.SqlConnection(gsConnectionString)
         If mSQLconn.State = ConnectionState.Open Then
             mSQLconn.Close()

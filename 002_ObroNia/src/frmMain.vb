@@ -3,12 +3,12 @@ Public Class frmMain
         Application.Exit()
     End Sub
     Private Sub btnUninstall_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUninstall.Click
-        ' Store the choices in the globals before calling b.
+        ' Store the choices in the globals before calling Run.
         gbUninstallInventory = chkInventory.Checked
         gbUninstallReports = chkReports.Checked
         gbUninstallPkg = chkPackages.Checked
         Me.Cursor = Cursors.WaitCursor
-        Call b()
+        Call Run()
         Me.Cursor = Cursors.Default
     End Sub
 
