@@ -14,7 +14,6 @@ using System.Management;
 using System.Reflection;
 using System.Security.Principal;
 using System.Windows.Forms;
-using RalratoV2;
 using Microsoft.Win32;
 
 namespace QuaviVel
@@ -532,11 +531,11 @@ namespace QuaviVel
 
         #region Account Maintenance Fields
         /// <summary>
-        /// This is read once, when the class is first touched, from the identity running the
-        /// process. WindowsIdentity returns null here for an account whose SID has no domain part,
-        /// such as a built-in service account. Any later use must allow for that.
+        /// This is read on each use from the identity running the process. WindowsIdentity
+        /// returns null here for an account whose SID has no domain part, such as a built-in
+        /// service account. Any use must allow for that.
         /// </summary>
-        public static readonly SecurityIdentifier AccountDomainSid = WindowsIdentity.GetCurrent().User.AccountDomainSid;
+        public static SecurityIdentifier AccountDomainSid => WindowsIdentity.GetCurrent().User.AccountDomainSid;
 
         public static readonly SecurityIdentifier LocalSystemSID = new SecurityIdentifier(WellKnownSidType.LocalSystemSid, null);
 

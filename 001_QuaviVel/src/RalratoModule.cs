@@ -2303,7 +2303,7 @@ namespace QuaviVel {
                 foreach (string sqlProvider in hvSQLProviders) {
                     // The older provider returns database rows directly. The ComputerManagement
                     // providers only list services, which are then connected to with SQL.
-                    if (sqlProvider == "root\\MicrosoftSQLServer") {
+                    if (sqlProvider == RalratoUtils.rootScope + "\\MicrosoftSQLServer") {
                         string[] splitProv = sqlProvider.Split('\\');
                         Logger.AddLine("....Getting database information from '" + splitProv[splitProv.Length - 1] + "' provider", 1);
                         try {
@@ -2312,10 +2312,7 @@ namespace QuaviVel {
                                 Database_T database = new Database_T();                                
                                 Logger.AddLine("........Get SQLServer", 1);
                                 try {
-                                    // The query selects SQLServerName, but this reads "SQLServer".
-                                    // When that name is not returned, the server name stays unset
-                                    // and the error is recorded.
-                                    database.SQLServerName = db["SQLServer"].ToString();
+                                    database.SQLServerName = db["SQLServerName"].ToString();
                                 } catch (NullReferenceException e) {
                                     Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": " + e.Message, 2);
                                     err.Add(MethodBase.GetCurrentMethod().Name + ": " + e.Message);

@@ -56,7 +56,8 @@ namespace RALSAZO_User
 
         /// <summary>
         /// Derives the temp folder from a temp file name. The loop walks back to the last
-        /// backslash, counting the file name plus the backslash in j, and Remove strips both. For
+        /// backslash (or slash, as in Mono's "/tmp/tmp12.tmp"), counting the file name plus the
+        /// separator in j, and Remove strips both. For
         /// "C:\Temp\tmp12.tmp" (length 17) the loop stops at i = 7 with j = 10, giving
         /// "C:\Temp\&lt;ProductName&gt;.log".
         /// </summary>
@@ -74,7 +75,7 @@ namespace RALSAZO_User
             //Charecter count of path
             i = path.Length;
 
-            while (!(character == "\\" | i == 1))
+            while (!(character == "\\" | character == "/" | i == 1))
             {
                 i = i - 1;
                 character = path.Substring(i, 1);
