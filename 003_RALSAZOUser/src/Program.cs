@@ -96,6 +96,8 @@ namespace RALSAZO_User
             // thread starts the main form's loop.
             if (!autoValue)
             {
+                // The loading thread may not have created its window yet.
+                while (loadingForm == null || !loadingForm.IsHandleCreated) Thread.Sleep(50);
                 //Close loading form
                 loadingForm.DoneLoading();
                 //wait for it to return

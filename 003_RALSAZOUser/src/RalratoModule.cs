@@ -1370,7 +1370,7 @@ namespace RALSAZO_User
                             Logger.AddLine("............Get VolumeName", 1);
                             try
                             {
-                                ud.VolumeName = mo["ConnectionType"].ToString();
+                                ud.VolumeName = mo["VolumeName"].ToString();
                             }
                             catch (NullReferenceException)
                             {
@@ -1464,7 +1464,7 @@ namespace RALSAZO_User
             Logger.AddLine("....Finding drives in HKey_CurrentUser", 1);
             try
             {
-                string[] netshares = Registry.CurrentUser.OpenSubKey("Network").GetSubKeyNames();
+                string[] netshares = Registry.CurrentUser.OpenSubKey("Network")?.GetSubKeyNames() ?? new string[0];
                 foreach (string drive in netshares)
                 {
                     DeviceID = drive + ":";
