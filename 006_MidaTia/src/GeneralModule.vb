@@ -95,7 +95,7 @@ Module GeneralModule
     ''' The file is opened and closed on every call, so no handle is held between entries. Type goes
     ''' into the entry's type attribute.
     ''' </summary>
-    Public Sub AddLine(ByVal Line As String, ByVal Type As Integer)
+    Public Sub AddLine(ByVal Line As String, Optional ByVal Type As Integer = 1)
         Dim oFS As System.IO.FileStream = New System.IO.FileStream(gsLogFileName, IO.FileMode.OpenOrCreate, IO.FileAccess.Write)
         Dim oStreamW As System.IO.StreamWriter = New System.IO.StreamWriter(oFS)
         ' Seeking to the end makes each entry an append, even though the file is opened with
@@ -141,7 +141,7 @@ Module GeneralModule
     ''' </summary>
     Private Function LogDate(ByVal sDate As String) As String
 
-        Dim sDay As String = Day(CDate(sDate))
+        Dim sDay As String = DateAndTime.Day(CDate(sDate))
         Dim sMonth As String = Month(CDate(sDate))
         Dim sYear As String = Year(CDate(sDate))
 

@@ -386,6 +386,8 @@ Module XMLReaderModule
         Dim sPath As String
 
         Try
+            ' The MOF folder is made here, before the first file is written into it.
+            IO.Directory.CreateDirectory(gsDIR & "\MOF")
             m_nodelist = m_xmld.SelectNodes("/EWR/ConfigurationMof")
             For Each m_node In m_nodelist
                 sTemp = m_node.Item("NumEdits").InnerText
@@ -409,8 +411,7 @@ Module XMLReaderModule
                     m_nodelist = m_xmld.SelectNodes("/EWR/ConfigurationMof/Mof" & iCtr.ToString)
                     For Each m_node In m_nodelist
                         sTemp = m_node.InnerText
-                        ' StreamWriter replaces an existing file. It needs the MOF folder to
-                        ' exist; otherwise the error ends this section.
+                        ' StreamWriter replaces an existing file.
                         Dim objwriter As New System.IO.StreamWriter(sPath)
                         objwriter.WriteLine(sTemp)
                         objwriter.Close()

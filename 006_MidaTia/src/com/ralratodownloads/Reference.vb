@@ -450,4 +450,13 @@ Namespace com.ralratodownloads
             End Get
         End Property
     End Class
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1055.0")>  _
+    Public Delegate Sub AddSetupDataCompletedEventHandler(ByVal sender As Object, ByVal e As AddSetupDataCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1055.0")>  _
+    Public Delegate Sub TestCompletedEventHandler(ByVal sender As Object, ByVal e As TestCompletedEventArgs)
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1055.0")>  _
+    Public Delegate Sub TestAgainCompletedEventHandler(ByVal sender As Object, ByVal e As TestAgainCompletedEventArgs)
 End Namespace

@@ -1,0 +1,68 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>The wizard's steps touch its form, so the tests of this part run one after another on a display of their
+''' own (Xvfb). Every message box the code shows is answered (as closed, not Yes) and its caption noted.</summary>
+Public Class DisplayFixture
+    Implements IDisposable
+    Private ReadOnly moXvfb As Process
+    Private ReadOnly msOldDisplay As String = Environment.GetEnvironmentVariable("DISPLAY")
+    Public Shared ReadOnly Boxes As New List(Of String)
+
+    Public Sub New()
+        moXvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Environment.SetEnvironmentVariable("DISPLAY", ":" & moXvfb.StandardOutput.ReadLine())
+        Dim t As New Thread(AddressOf AnswerBoxes) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Private Sub AnswerBoxes()
+        Do
+            Thread.Sleep(300)
+            Try
+                For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                    If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                        SyncLock Boxes
+                            Boxes.Add(f.Text)
+                        End SyncLock
+                        f.BeginInvoke(New Action(AddressOf f.Close))
+                    End If
+                Next
+            Catch
+            End Try
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.SetEnvironmentVariable("DISPLAY", msOldDisplay)
+        moXvfb.Kill()
+    End Sub
+End Class
+
+<CollectionDefinition("MidaTia")>
+Public Class MidaTiaCollection
+    Implements ICollectionFixture(Of DisplayFixture)
+End Class
+
+''' <summary>A fresh install folder (gsDIR) with the log in it; the run's globals set back to their start.</summary>
+Friend Module Site
+    Public Function NewSite() As String
+        Dim sDir = Path.Combine(Path.GetTempPath(), "midatia-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(sDir, "Reports"))
+        gsLogFileName = Path.Combine(sDir, "MidaTia.log")
+        gsDIR = sDir
+        giReportCount = 0 : gnTotalSQL = 0 : giMOFEdits = 0 : giValue = 0
+        gsListofReports = Nothing : goSQL = Nothing
+        gdViewNames.Clear() : gsReports.Clear()
+        SyncLock DisplayFixture.Boxes
+            DisplayFixture.Boxes.Clear()
+        End SyncLock
+        Return sDir
+    End Function
+
+    Public Function Log() As String
+        Return File.ReadAllText(gsLogFileName)
+    End Function
+End Module
