@@ -62,7 +62,46 @@ Friend Module Site
         Return sDir
     End Function
 
+    ''' <summary>Writes the package (.eis, a zip) of the given entries into Reports of the site.</summary>
+    Public Sub MakePackage(sDir As String, ParamArray entries() As String)
+        Using oZip = IO.Compression.ZipFile.Open(Path.Combine(sDir, "Reports", "ER.eis"), IO.Compression.ZipArchiveMode.Create)
+            For i = 0 To entries.Length - 1 Step 2
+                Using w As New StreamWriter(oZip.CreateEntry(entries(i)).Open())
+                    w.Write(entries(i + 1))
+                End Using
+            Next
+        End Using
+    End Sub
+
     Public Function Log() As String
         Return File.ReadAllText(gsLogFileName)
     End Function
 End Module
+
+''' <summary>Starts a stand-in server of stubs/ on a free port of 127.0.0.1 with its own data folder.</summary>
+Friend Class StandIn
+    Implements IDisposable
+    Public ReadOnly Port As Integer
+    Public ReadOnly Data As String = Path.Combine(Path.GetTempPath(), "standin-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly moProcess As Process
+
+    Public Sub New(sExe As String)
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+        Directory.CreateDirectory(Data)
+        Dim sPath = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs", sExe))
+        moProcess = Process.Start(New ProcessStartInfo("mono", """" & sPath & """ " & Port & " """ & Data & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        moProcess.StandardOutput.ReadLine()
+        Call New Threading.Thread(Sub() moProcess.StandardOutput.ReadToEnd()) With {.IsBackground = True}.Start()
+    End Sub
+
+    Public Function DataFile(sName As String) As String
+        Return File.ReadAllText(Path.Combine(Data, sName))
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moProcess.Kill()
+    End Sub
+End Class

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.IO.Compression
 Imports Microsoft.Win32
 Imports Xunit
 
@@ -37,11 +36,7 @@ Public Class WizardTests
             "</Report></Reports>" &
             "<ConfigurationMof><NumEdits>1</NumEdits><Mof1>class ESP_Test_Config {};</Mof1></ConfigurationMof>" &
             "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Test0</ViewName><MOF_Edit>class ESP_Test {};</MOF_Edit></Mof1></smsdefMof></EWR>"
-        Using oZip = ZipFile.Open(Path.Combine(sDir, "Reports", "ER.eis"), ZipArchiveMode.Create)
-            Using w As New StreamWriter(oZip.CreateEntry("Reports/XML/" & sCat & ".xml").Open())
-                w.Write(sXml)
-            End Using
-        End Using
+        MakePackage(sDir, "Reports/XML/" & sCat & ".xml", sXml)
         gsSCCMVer = "CM12"
 
         ReadNewXMLFileFormat()

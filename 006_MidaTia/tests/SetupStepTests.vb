@@ -1,0 +1,99 @@
+Imports System.IO
+Imports System.Xml.Linq
+Imports System.Reflection
+Imports Xunit
+
+''' <summary>RunSetup's steps, called directly as the licence check had passed.</summary>
+<Collection("MidaTia")>
+Public Class SetupStepTests
+
+    Private Shared Sub RunStep(sName As String, ParamArray args() As Object)
+        GetType(SetupModule).GetMethod(sName, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Nothing, args)
+    End Sub
+
+    <Fact>
+    Public Sub LicenceKeyAndCompanyAreWrittenIntoBothERConfigFiles()
+        Dim sDir = NewSite()
+        Directory.CreateDirectory(Path.Combine(sDir, "bin", "ER"))
+        For Each sExe In {"ER-Computer", "ER-User"}
+            File.WriteAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"), "<configuration>" & vbCrLf & "  <appSettings>" & vbCrLf &
+                "    <add key=""LicenseKey"" value=""OLD"" />" & vbCrLf & "    <add key=""CompanyName"" value=""Old Co"" />" & vbCrLf & "  </appSettings>" & vbCrLf & "</configuration>")
+        Next
+        gsLicenseKey = "K-123"
+        gsCompanyName = "Acme Ltd"
+
+        RunStep("WriteLKToConfigFiles")
+
+        For Each sExe In {"ER-Computer", "ER-User"}
+            Dim sConfig = File.ReadAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"))
+            Assert.Contains("<add key=""LicenseKey"" value=""K-123""/>", sConfig)
+            Assert.Contains("<add key=""CompanyName"" value=""Acme Ltd""/>", sConfig)
+        Next
+        Assert.False(File.Exists(Path.Combine(sDir, "bin", "EWR-Plus.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub TrackingDataIsStoredByTheTracker()
+        NewSite()
+        Using oTracker As New StandIn("reportserver/bin/Debug/ReportServer.exe")
+            Global.MidaTia.My.MySettings.Default("MidaTia_com_ralratodownloads_Tracker_Service") = "http://127.0.0.1:" & oTracker.Port & "/Tracker_Service.svc"
+            gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gsSCCMVer = "CM16" : gbError = False
+            gsSQLVer = "Microsoft SQL Server 2019 - 15.0.2000.5" : gsServer = "sql01" : gsSRSServer = {"rs01", Nothing}
+
+            SendTrackerData()
+
+            Dim sTracker = oTracker.DataFile("tracker.xml")
+            For Each sField In {"<sCompany>Acme</sCompany>", "<sLK>K-123</sLK>", "<sProduct>ER</sProduct>", "<sSCCMVer>CM16</sSCCMVer>",
+                                "<sSQLVer>Microsoft SQL Server 2019 -</sSQLVer>", "<sRBA>True</sRBA>", "<sErrors>False</sErrors>", "<sRemoteSQL>True</sRemoteSQL>"}
+                Assert.Contains(sField, sTracker)
+            Next
+            Assert.Contains("Telemetry: Record 1 stored", Log())
+        End Using
+    End Sub
+
+    Private Const DataSourceGuid As String = "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
+
+    Private Shared Function Rdl(sParameter As String) As String
+        Return "<Report xmlns=""http://schemas.microsoft.com/sqlserver/reporting/2010/01/reportdefinition""><DataSources><DataSource Name=""CM"">" &
+            "<DataSourceReference>" & DataSourceGuid & "</DataSourceReference></DataSource></DataSources>" &
+            "<ReportParameters><ReportParameter Name=""" & sParameter & """><DataType>String</DataType><Prompt>" & sParameter & "</Prompt></ReportParameter></ReportParameters></Report>"
+    End Function
+
+    Private Shared Function Report(sName As String, sRdl As String, bHidden As Boolean) As String
+        Return "<Report><Name>" & sName & "</Name><NumRDL>1</NumRDL><RDL_Version1>CM12</RDL_Version1><RDL_FileName1>" & sRdl & "</RDL_FileName1>" &
+            "<Hidden>" & bHidden & "</Hidden><Link>1</Link><NumSQL>0</NumSQL></Report>"
+    End Function
+
+    <Fact>
+    Public Sub ReportsAreCreatedInTheirFolderWithDataSourceAndTheLinkedReportHidden()
+        Dim sDir = NewSite()
+        Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe")
+            File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/>" &
+                "<Item Path=""/ConfigMgr_ABC/" & DataSourceGuid & """ Type=""DataSource""/></Catalog>")
+            MakePackage(sDir, "Reports/XML/Hardware.xml", "<EWR><Category>Hardware</Category><Reports>" & Report("Summary", "Summary12", False) &
+                        Report("Summary Detail", "Detail12", True) & "</Reports></EWR>",
+                        "Reports/Hardware/CM12/Summary12.rdl", Rdl("Machine"), "Reports/Hardware/CM12/Detail12.rdl", Rdl("PC"))
+            gsSCCMVer = "CM12" : gbRBA = True
+            ReadNewXMLFileFormat()
+            gbCreateReports = True
+            gsSRSConnect = {"http://127.0.0.1:" & oServer.Port & "/ReportServer/ReportService2010.asmx"}
+            gsSRSFolder = "ConfigMgr_ABC" : gsParentFolder = "MidaTia"
+            gsReports.Add("Hardware-Summary")
+
+            RunStep("CreateReports")
+
+            Dim oItems = XDocument.Parse(oServer.DataFile("catalog.xml")).Root.Elements("Item").ToDictionary(Function(e) e.@Path, Function(e) e)
+            Assert.Equal("Folder", oItems("/ConfigMgr_ABC/MidaTia").@Type)
+            Assert.Equal("Folder", oItems("/ConfigMgr_ABC/MidaTia/Hardware").@Type)
+            For Each sReport In {"Summary", "Summary Detail"}
+                Dim oReport = oItems("/ConfigMgr_ABC/MidaTia/Hardware/" & sReport)
+                Assert.Equal("Report", oReport.@Type)
+                Assert.Equal("/ConfigMgr_ABC/" & DataSourceGuid, oReport.<DataSource>.@Reference)
+            Next
+            Assert.Null(oItems("/ConfigMgr_ABC/MidaTia/Hardware/Summary").<Property>.FirstOrDefault())
+            Assert.Equal("True", oItems("/ConfigMgr_ABC/MidaTia/Hardware/Summary Detail").<Property>.Single(Function(p) p.@Name = "Hidden").@Value)
+            Assert.Equal({"ConfigMgr_ABC", "MidaTia"}, {gsSRSFolder, gsParentFolder})
+        End Using
+    End Sub
+
+End Class
