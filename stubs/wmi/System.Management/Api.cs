@@ -1,0 +1,553 @@
+// Stands in for the public WMI client API of the .NET Framework's System.Management (the members the
+// programs call), answering from the file repository (Repository.cs, Wql.cs, Behaviours.cs).
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Globalization;
+using System.Linq;
+
+namespace System.Management
+{
+    public enum CimType
+    {
+        None = 0, SInt8 = 16, UInt8 = 17, SInt16 = 2, UInt16 = 18, SInt32 = 3, UInt32 = 19, SInt64 = 20, UInt64 = 21,
+        Real32 = 4, Real64 = 5, Boolean = 11, String = 8, DateTime = 101, Reference = 102, Char16 = 103, Object = 13,
+    }
+
+    public enum ManagementStatus
+    {
+        NoError = 0, Failed = unchecked((int)0x80041001), NotFound = unchecked((int)0x80041002), TypeMismatch = unchecked((int)0x80041005),
+        InvalidParameter = unchecked((int)0x80041008), NotSupported = unchecked((int)0x8004100C), InvalidNamespace = unchecked((int)0x8004100E),
+        InvalidClass = unchecked((int)0x80041010), InvalidQuery = unchecked((int)0x80041017), InvalidMethod = unchecked((int)0x8004102E),
+        InvalidObjectPath = unchecked((int)0x8004103A),
+    }
+
+    [Serializable]
+    public class ManagementException : SystemException
+    {
+        [NonSerialized] readonly ManagementBaseObject info;
+        readonly ManagementStatus code;
+
+        public ManagementException() : this("Generic failure", ManagementStatus.Failed, null) { }
+        public ManagementException(string message) : this(message, ManagementStatus.Failed, null) { }
+        public ManagementException(string message, Exception innerException) : base(message, innerException) { code = ManagementStatus.Failed; }
+
+        internal ManagementException(string message, ManagementStatus code, string ns) : base(message)
+        {
+            this.code = code;
+            var o = new WmiObj { ClassName = "__ExtendedStatus", Namespace = ObjPath.NormNs(ns) ?? ObjPath.DefaultNs };
+            o.Add("Description", CimType.String, false, message);
+            o.Add("StatusCode", CimType.UInt32, false, unchecked((uint)code));
+            info = new ManagementBaseObject(o);
+        }
+
+        public ManagementStatus ErrorCode => code;
+        public ManagementBaseObject ErrorInformation => info;
+    }
+
+    public abstract class ManagementOptions : ICloneable
+    {
+        public static readonly TimeSpan InfiniteTimeout = TimeSpan.MaxValue;
+        public TimeSpan Timeout { get; set; } = TimeSpan.MaxValue;
+        public abstract object Clone();
+    }
+
+    public class EnumerationOptions : ManagementOptions
+    {
+        public override object Clone() => MemberwiseClone();
+    }
+
+    public class ObjectGetOptions : ManagementOptions
+    {
+        public override object Clone() => MemberwiseClone();
+    }
+
+    public class InvokeMethodOptions : ManagementOptions
+    {
+        public override object Clone() => MemberwiseClone();
+    }
+
+    public class ManagementPath : ICloneable
+    {
+        string path;
+
+        public ManagementPath() { path = ""; }
+        public ManagementPath(string path) { this.path = path ?? ""; }
+
+        public string Path { get => path; set => path = value ?? ""; }
+        internal ObjPath Parsed(string defaultNs = null) => ObjPath.Parse(path, defaultNs);
+        public string ClassName => Parsed().ClassName ?? "";
+        public string Server => Parsed().Server ?? "";
+        public string NamespacePath
+        {
+            get
+            {
+                var p = Parsed();
+                if (string.IsNullOrEmpty(path)) return "";
+                return (p.Server != null ? @"\\" + p.Server + @"\" : "") + p.Namespace;
+            }
+        }
+        public string RelativePath
+        {
+            get
+            {
+                var s = path; int c = -1;
+                for (int i = 0; i < s.Length && s[i] != '.' && s[i] != '=' && s[i] != '"' && s[i] != '\''; i++) if (s[i] == ':') c = i;
+                return c < 0 && (s.StartsWith(@"\\") || s.Contains("\\")) ? "" : s.Substring(c + 1);
+            }
+        }
+        public bool IsClass => Parsed().ClassName != null && !Parsed().IsInstance;
+        public bool IsInstance => Parsed().IsInstance;
+        public override string ToString() => path;
+        public ManagementPath Clone() => new ManagementPath(path);
+        object ICloneable.Clone() => Clone();
+    }
+
+    public class ManagementScope : ICloneable
+    {
+        public ManagementScope() : this(@"root\cimv2") { }
+        public ManagementScope(string path) { Path = new ManagementPath(path); }
+        public ManagementScope(ManagementPath path) { Path = path ?? new ManagementPath(@"root\cimv2"); }
+
+        public ManagementPath Path { get; set; }
+        internal string Ns => string.IsNullOrEmpty(Path?.Path) ? ObjPath.DefaultNs : ObjPath.NormNs(Path.Path);
+        public bool IsConnected { get; private set; }
+        public void Connect() { Repo.RequireNs(Ns); IsConnected = true; }
+        public ManagementScope Clone() => new ManagementScope(Path?.Clone());
+        object ICloneable.Clone() => Clone();
+    }
+
+    public abstract class ManagementQuery : ICloneable
+    {
+        public virtual string QueryString { get; set; } = "";
+        public virtual string QueryLanguage { get; set; } = "WQL";
+        public abstract object Clone();
+    }
+
+    public class ObjectQuery : ManagementQuery
+    {
+        public ObjectQuery() { }
+        public ObjectQuery(string query) { QueryString = query; }
+        public ObjectQuery(string language, string query) { QueryLanguage = language; QueryString = query; }
+        public override object Clone() => new ObjectQuery(QueryLanguage, QueryString);
+    }
+
+    public class WqlObjectQuery : ObjectQuery
+    {
+        public WqlObjectQuery() { }
+        public WqlObjectQuery(string query) : base(query) { }
+        public override string QueryLanguage { get => "WQL"; }
+        public override object Clone() => new WqlObjectQuery(QueryString);
+    }
+
+    public class QualifierData
+    {
+        readonly WmiProp prop; readonly string name;
+        internal QualifierData(WmiProp prop, string name) { this.prop = prop; this.name = name; }
+        public string Name => name;
+        public object Value
+        {
+            get => prop.Qualifiers.TryGetValue(name, out var v) ? v : null;
+            set => QualifierDataCollection.Set(prop, name, value);
+        }
+    }
+
+    public class QualifierDataCollection : ICollection, IEnumerable
+    {
+        readonly WmiProp prop;
+        internal QualifierDataCollection(WmiProp prop) { this.prop = prop; }
+
+        internal static void Set(WmiProp p, string name, object value)
+        {
+            p.Qualifiers[name] = value;
+            if (string.Equals(name, "Key", StringComparison.OrdinalIgnoreCase)) p.Key = value is bool b ? b : Convert.ToBoolean(value, CultureInfo.InvariantCulture);
+        }
+
+        public virtual void Add(string qualifierName, object qualifierValue) => Set(prop, qualifierName, qualifierValue);
+        public virtual void Remove(string qualifierName)
+        {
+            prop.Qualifiers.Remove(qualifierName);
+            if (string.Equals(qualifierName, "Key", StringComparison.OrdinalIgnoreCase)) prop.Key = false;
+        }
+        public virtual QualifierData this[string qualifierName] => prop.Qualifiers.ContainsKey(qualifierName) ? new QualifierData(prop, qualifierName) : throw Err.NotFound();
+        public int Count => prop.Qualifiers.Count;
+        public bool IsSynchronized => false;
+        public object SyncRoot => this;
+        public void CopyTo(Array array, int index) { foreach (var q in All()) array.SetValue(q, index++); }
+        List<QualifierData> All() => prop.Qualifiers.Keys.Select(k => new QualifierData(prop, k)).ToList();
+        public QualifierDataEnumerator GetEnumerator() => new QualifierDataEnumerator(All());
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+
+        public class QualifierDataEnumerator : IEnumerator
+        {
+            readonly List<QualifierData> items; int i = -1;
+            internal QualifierDataEnumerator(List<QualifierData> items) { this.items = items; }
+            public QualifierData Current => items[i];
+            object IEnumerator.Current => Current;
+            public bool MoveNext() => ++i < items.Count;
+            public void Reset() => i = -1;
+        }
+    }
+
+    public class PropertyData
+    {
+        readonly ManagementBaseObject owner; readonly WmiProp prop;
+        internal PropertyData(ManagementBaseObject owner, WmiProp prop) { this.owner = owner; this.prop = prop; }
+        public string Name => prop.Name;
+        public CimType Type => prop.Type;
+        public bool IsArray => prop.IsArray;
+        public bool IsLocal => true;
+        public string Origin => owner.Data.ClassName;
+        public object Value { get => Cim.Out(prop.Value); set => prop.Value = Cim.Convert(value, prop.Type, prop.IsArray); }
+        public QualifierDataCollection Qualifiers => new QualifierDataCollection(prop);
+    }
+
+    public class PropertyDataCollection : ICollection, IEnumerable
+    {
+        readonly ManagementBaseObject owner;
+        internal PropertyDataCollection(ManagementBaseObject owner) { this.owner = owner; }
+
+        List<PropertyData> All() => owner.Data.Props.Select(p => new PropertyData(owner, p)).ToList();
+        public int Count => owner.Data.Props.Count;
+        public bool IsSynchronized => false;
+        public object SyncRoot => this;
+        public virtual PropertyData this[string propertyName] => new PropertyData(owner, owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace));
+
+        public void Add(string propertyName, CimType propertyType, bool isArray) => owner.Data.Add(propertyName, propertyType, isArray, null);
+        public void Add(string propertyName, object propertyValue, CimType propertyType)
+            => owner.Data.Add(propertyName, propertyType, propertyValue is Array && !(propertyValue is string), propertyValue);
+        public virtual void Add(string propertyName, object propertyValue)
+            => owner.Data.Add(propertyName, Cim.Infer(propertyValue, out bool arr), arr, propertyValue);
+        public virtual void Remove(string propertyName)
+        {
+            var p = owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace);
+            owner.Data.Props.Remove(p);
+        }
+
+        public void CopyTo(Array array, int index) { foreach (var p in All()) array.SetValue(p, index++); }
+        public void CopyTo(PropertyData[] propertyArray, int index) => CopyTo((Array)propertyArray, index);
+        public PropertyDataEnumerator GetEnumerator() => new PropertyDataEnumerator(All());
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+
+        public class PropertyDataEnumerator : IEnumerator
+        {
+            readonly List<PropertyData> items; int i = -1;
+            internal PropertyDataEnumerator(List<PropertyData> items) { this.items = items; }
+            public PropertyData Current => items[i];
+            object IEnumerator.Current => Current;
+            public bool MoveNext() => ++i < items.Count;
+            public void Reset() => i = -1;
+        }
+    }
+
+    [Serializable]
+    public class ManagementBaseObject : Component, ICloneable
+    {
+        internal WmiObj data;
+        internal ManagementBaseObject(WmiObj data) { this.data = data; }
+
+        internal virtual WmiObj Data => data;
+
+        public virtual PropertyDataCollection Properties => new PropertyDataCollection(this);
+
+        public object this[string propertyName]
+        {
+            get
+            {
+                var d = Data;
+                if (propertyName != null && propertyName.StartsWith("__")) return Wql.Value(d, propertyName);
+                var p = d.Find(propertyName) ?? throw Err.NotFound(d.Namespace);
+                return Cim.Out(p.Value);
+            }
+            set
+            {
+                var d = Data;
+                if (string.Equals(propertyName, "__class", StringComparison.OrdinalIgnoreCase)) { d.ClassName = (string)value; return; }
+                var p = d.Find(propertyName);
+                if (p == null && d.IsClass) { var t = Cim.Infer(value, out bool arr); d.Add(propertyName, t, arr, value); return; }
+                if (p == null) throw Err.NotFound(d.Namespace);
+                p.Value = Cim.Convert(value, p.Type, p.IsArray);
+            }
+        }
+
+        public object GetPropertyValue(string propertyName) => this[propertyName];
+        public void SetPropertyValue(string propertyName, object propertyValue) => this[propertyName] = propertyValue;
+
+        public virtual ManagementPath ClassPath
+        {
+            get
+            {
+                var d = Data;
+                return new ManagementPath(@"\\" + Environment.MachineName + @"\" + (d.Namespace ?? ObjPath.DefaultNs) + ":" + d.ClassName);
+            }
+        }
+
+        public virtual object Clone() => new ManagementBaseObject(Data.Clone());
+    }
+
+    [Serializable]
+    public class ManagementObject : ManagementBaseObject
+    {
+        internal string ns;           // namespace this object lives in
+        internal ObjPath target;      // what an unbound object names (class or instance path)
+        internal string pathText;     // its path as reported; "" for a new instance
+        internal bool bound;
+
+        public ManagementObject() : base(new WmiObj { Namespace = ObjPath.DefaultNs }) { ns = ObjPath.DefaultNs; bound = true; pathText = ""; }
+        public ManagementObject(string path) : this(null, new ManagementPath(path), null) { }
+        public ManagementObject(ManagementPath path) : this(null, path, null) { }
+        public ManagementObject(string scopeString, string pathString, ObjectGetOptions options) : this(new ManagementScope(scopeString), new ManagementPath(pathString), options) { }
+
+        public ManagementObject(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(null)
+        {
+            Bind(scope, path, false);
+        }
+
+        internal ManagementObject(WmiObj stored, string ns) : base(stored)
+        {
+            this.ns = ns ?? stored.Namespace; bound = true;
+            pathText = stored.FullPath;
+        }
+
+        /// <summary>Names a class or an instance without reading it yet (read on first use).</summary>
+        internal void Bind(ManagementScope scope, ManagementPath path, bool isClass)
+        {
+            string scopeNs = scope?.Ns ?? ObjPath.DefaultNs;
+            var text = path?.Path ?? "";
+            target = ObjPath.Parse(text, scopeNs);
+            if (!text.Contains(":") && !text.StartsWith(@"\\")) target.Namespace = scopeNs;
+            ns = target.Namespace;
+            pathText = target.ClassName == null ? "" : target.Format();
+            if (target.ClassName == null)
+            {   // an empty path: a new class definition in the scope
+                data = new WmiObj { Namespace = ns, IsClass = true };
+                bound = true;
+            }
+            else { data = null; bound = false; }
+        }
+
+        internal override WmiObj Data { get { if (!bound) Get(); return data; } }
+
+        internal bool IsClassObject => this is ManagementClass;
+
+        public void Get()
+        {
+            if (target?.ClassName == null) { bound = true; return; }
+            if (IsClassObject || !target.IsInstance) data = Repo.RequireClass(ns, target.ClassName);
+            else data = Repo.GetInstance(ns, target.ClassName, target.Keys);
+            bound = true;
+            pathText = data.FullPath;
+        }
+
+        public virtual ManagementPath Path
+        {
+            get => new ManagementPath(pathText ?? "");
+            set => Bind(null, value, IsClassObject);
+        }
+
+        public ManagementPath Put()
+        {
+            var d = Data;
+            if (d.IsClass)
+            {
+                d.Namespace = ns;
+                Repo.PutClass(d);
+            }
+            else
+            {
+                d.Namespace = ns;
+                var stored = Repo.PutInstance(d);
+                foreach (var p in stored.Props) { var mine = d.Find(p.Name); if (mine != null) mine.Value = Cim.CloneValue(p.Value); }
+                d.ClassName = stored.ClassName ?? d.ClassName;
+            }
+            pathText = d.FullPath;
+            return new ManagementPath(pathText);
+        }
+
+        public void Delete()
+        {
+            if (!bound && target != null)
+            {
+                if (IsClassObject || !target.IsInstance) Repo.DeleteClass(ns, target.ClassName);
+                else Repo.DeleteInstance(ns, target.ClassName, target.Keys);
+                return;
+            }
+            if (data.IsClass) Repo.DeleteClass(ns, data.ClassName);
+            else Repo.DeleteInstance(ns, data.ClassName, data.KeyValues());
+        }
+
+        string MethodClass() => bound ? data.ClassName : target?.ClassName;
+
+        WmiObj MethodTarget()
+        {
+            if (IsClassObject || (!bound && target != null && !target.IsInstance))
+            {
+                if (!bound) Get();   // the class must exist
+                return null;
+            }
+            return Data;
+        }
+
+        public ManagementBaseObject GetMethodParameters(string methodName)
+        {
+            if (!bound && IsClassObject) Get();
+            return new ManagementBaseObject(Behaviours.InParams(ns, MethodClass(), methodName));
+        }
+
+        public ManagementBaseObject InvokeMethod(string methodName, ManagementBaseObject inParameters, InvokeMethodOptions options)
+        {
+            var t = MethodTarget();
+            return new ManagementBaseObject(Behaviours.Invoke(ns, MethodClass(), methodName, t, inParameters?.Data));
+        }
+
+        public object InvokeMethod(string methodName, object[] args)
+        {
+            var t = MethodTarget();
+            var m = Behaviours.Method(ns, MethodClass(), methodName);
+            var inp = Behaviours.InParams(ns, MethodClass(), methodName);
+            for (int i = 0; i < m.Params.Length; i++)
+                if (m.Params[i].In && args != null && i < args.Length && args[i] != null) inp.Set(m.Params[i].Name, args[i]);
+            var outp = Behaviours.Invoke(ns, MethodClass(), methodName, t, inp);
+            for (int i = 0; i < m.Params.Length; i++)
+                if (!m.Params[i].In && args != null && i < args.Length) args[i] = Cim.Out(outp.Get(m.Params[i].Name));
+            return outp.Get(m.ReturnName);
+        }
+
+        public override ManagementPath ClassPath => new ManagementPath(@"\\" + Environment.MachineName + @"\" + ns + ":" + MethodClass());
+
+        public override string ToString() => Path.ToString();
+
+        public override object Clone() => new ManagementObject(Data.Clone(), ns) { pathText = pathText };
+    }
+
+    [Serializable]
+    public class ManagementClass : ManagementObject
+    {
+        public ManagementClass() : base(new ManagementScope(), new ManagementPath(), null) { }
+        public ManagementClass(string path) : base(null, new ManagementPath(path), null) { }
+        public ManagementClass(ManagementPath path) : base(null, path, null) { }
+        public ManagementClass(string scope, string path, ObjectGetOptions options) : base(new ManagementScope(scope), new ManagementPath(path), options) { }
+        public ManagementClass(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(scope, path, options) { }
+        internal ManagementClass(WmiObj def, string ns) : base(def, ns) { }
+
+        public override ManagementPath Path { get => base.Path; set => base.Path = value; }
+
+        public ManagementObjectCollection GetInstances() => GetInstances(null);
+
+        public ManagementObjectCollection GetInstances(EnumerationOptions options)
+        {
+            var cls = bound ? Data.ClassName : target?.ClassName;
+            if (cls == null) throw Err.NotFound(ns);
+            return new ManagementObjectCollection(Repo.Instances(ns, cls).Select(i => (ManagementBaseObject)new ManagementObject(i, ns)).ToList());
+        }
+
+        public ManagementObject CreateInstance()
+        {
+            var o = new ManagementObject(Data.Spawn(), ns);
+            o.pathText = "";
+            return o;
+        }
+
+        public override object Clone() => new ManagementClass(Data.Clone(), ns);
+    }
+
+    public class ManagementObjectCollection : ICollection, IEnumerable, IDisposable
+    {
+        readonly List<ManagementBaseObject> items;
+        internal ManagementObjectCollection(List<ManagementBaseObject> items) { this.items = items; }
+
+        public int Count => items.Count;
+        public bool IsSynchronized => false;
+        public object SyncRoot => this;
+        public void CopyTo(Array array, int index) { foreach (var o in items) array.SetValue(o, index++); }
+        public void CopyTo(ManagementBaseObject[] objectCollection, int index) => CopyTo((Array)objectCollection, index);
+        public void Dispose() { }
+        public ManagementObjectEnumerator GetEnumerator() => new ManagementObjectEnumerator(items);
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
+
+        public class ManagementObjectEnumerator : IEnumerator, IDisposable
+        {
+            readonly List<ManagementBaseObject> items; int i = -1;
+            internal ManagementObjectEnumerator(List<ManagementBaseObject> items) { this.items = items; }
+            public ManagementBaseObject Current => items[i];
+            object IEnumerator.Current => Current;
+            public bool MoveNext() => ++i < items.Count;
+            public void Reset() => i = -1;
+            public void Dispose() { }
+        }
+    }
+
+    public class ManagementObjectSearcher : Component
+    {
+        public ManagementObjectSearcher() : this(new ManagementScope(), new ObjectQuery(), null) { }
+        public ManagementObjectSearcher(string queryString) : this(new ManagementScope(), new ObjectQuery(queryString), null) { }
+        public ManagementObjectSearcher(ObjectQuery query) : this(new ManagementScope(), query, null) { }
+        public ManagementObjectSearcher(string scope, string queryString) : this(new ManagementScope(scope), new ObjectQuery(queryString), null) { }
+        public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query) : this(scope, query, null) { }
+        public ManagementObjectSearcher(string scope, string queryString, EnumerationOptions options) : this(new ManagementScope(scope), new ObjectQuery(queryString), options) { }
+        public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query, EnumerationOptions options)
+        {
+            Scope = scope ?? new ManagementScope(); Query = query ?? new ObjectQuery(); Options = options ?? new EnumerationOptions();
+        }
+
+        public ManagementScope Scope { get; set; }
+        public ObjectQuery Query { get; set; }
+        public EnumerationOptions Options { get; set; }
+
+        public ManagementObjectCollection Get()
+        {
+            var ns = Scope.Ns;
+            return new ManagementObjectCollection(Wql.Run(ns, Query.QueryString)
+                .Select(o => o.IsClass ? new ManagementClass(o, ns) : (ManagementBaseObject)new ManagementObject(o, ns)).ToList());
+        }
+    }
+
+    public sealed class ManagementDateTimeConverter
+    {
+        ManagementDateTimeConverter() { }
+
+        /// <summary>yyyymmddHHMMSS.mmmmmmsUUU (UUU: offset from UTC in minutes), as the framework writes it.</summary>
+        public static string ToDmtfDateTime(DateTime date)
+        {
+            var inv = CultureInfo.InvariantCulture;
+            TimeSpan off = TimeZone.CurrentTimeZone.GetUtcOffset(date);
+            long mins = off.Ticks / TimeSpan.TicksPerMinute;
+            string utc;
+            if (Math.Abs(mins) > 999) { date = date.ToUniversalTime(); utc = "+000"; }
+            else utc = (off.Ticks >= 0 ? "+" : "-") + Math.Abs(mins).ToString(inv).PadLeft(3, '0');
+            var whole = new DateTime(date.Year, date.Month, date.Day, date.Hour, date.Minute, date.Second, 0);
+            var micro = ((date.Ticks - whole.Ticks) * 1000 / TimeSpan.TicksPerMillisecond).ToString(inv);
+            if (micro.Length > 6) micro = micro.Substring(0, 6);
+            return date.ToString("yyyyMMddHHmmss", inv) + "." + micro.PadLeft(6, '0') + utc;
+        }
+
+        /// <summary>The local DateTime of a DMTF date; '*' fields take their smallest value.</summary>
+        public static DateTime ToDateTime(string dmtfDate)
+        {
+            if (dmtfDate == null) throw new ArgumentOutOfRangeException(nameof(dmtfDate));
+            if (dmtfDate.Length != 25) throw new ArgumentOutOfRangeException(nameof(dmtfDate));
+            int Field(int at, int len, int dflt)
+            {
+                var s = dmtfDate.Substring(at, len);
+                if (s.Trim('*').Length == 0) return dflt;
+                return int.Parse(s, NumberStyles.None, CultureInfo.InvariantCulture);
+            }
+            try
+            {
+                int year = Field(0, 4, DateTime.MinValue.Year), month = Field(4, 2, 1), day = Field(6, 2, 1);
+                int hour = Field(8, 2, 0), minute = Field(10, 2, 0), second = Field(12, 2, 0);
+                long micro = Field(15, 6, 0);
+                var dt = new DateTime(year, month, day, hour, minute, second, 0, DateTimeKind.Local).AddTicks(micro * 10);
+                var utcText = dmtfDate.Substring(22, 3);
+                if (utcText != "***")
+                {
+                    int utc = int.Parse(utcText, CultureInfo.InvariantCulture) * (dmtfDate[21] == '-' ? -1 : 1);
+                    long local = TimeZone.CurrentTimeZone.GetUtcOffset(dt).Ticks / TimeSpan.TicksPerMinute;
+                    dt = dt.AddMinutes(local - utc);
+                }
+                return dt;
+            }
+            catch (FormatException) { throw new ArgumentOutOfRangeException(nameof(dmtfDate)); }
+        }
+    }
+}
