@@ -96,4 +96,29 @@ Public Class SetupStepTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ConfigurationMofIsEditedAndTheCategoryMofImported()
+        Dim sDir = NewSite()
+        Directory.CreateDirectory(Path.Combine(sDir, "hinv"))
+        File.WriteAllText(Path.Combine(sDir, "hinv", "Configuration.mof"), "// site configuration" & vbCrLf)
+        MakePackage(sDir, "Reports/XML/Volumes.xml", "<EWR><Category>Volumes</Category><Reports>" & Report("Summary", "Summary12", False) & "</Reports>" &
+            "<ConfigurationMof><NumEdits>1</NumEdits><Mof1>Class ESP_Volume_Config {};</Mof1></ConfigurationMof>" &
+            "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Volume0</ViewName><MOF_Edit>Class ESP_Volume {};</MOF_Edit></Mof1></smsdefMof></EWR>")
+        gsSCCMVer = "CM12" : gsSiteCode = "ABC" : gbConfigMOFExists = True
+        gsSMSDefMof = sDir & "\hinv\configuration.mof"
+        SeedWmi("root/sms/site_ABC", "SMS_InventoryReport", "  InventoryReportID : string key" & vbLf)
+        ReadNewXMLFileFormat()
+        gsReports.Add("Volumes-Summary")
+
+        RunStep("EditSMSDefMof")
+
+        Assert.Equal("// site configuration" & vbCrLf, File.ReadAllText(Path.Combine(sDir, "hinv", "ConfigurationBackup.mof")))
+        Assert.Equal("// site configuration" & vbLf & "Class ESP_Volume_Config {};" & vbLf, File.ReadAllText(Path.Combine(sDir, "hinv", "Configuration.mof")).Replace(vbCr, ""))
+        Dim sCalls = File.ReadAllText(Path.Combine(sDir, "wmi", "root", "sms", "site_ABC", "__MethodCall.txt"))
+        Assert.Contains("ImportInventoryReport", sCalls)
+        Assert.Contains("Class ESP_Volume {};", sCalls)
+        Assert.DoesNotContain("ESP_Volume_Config", sCalls)
+        Assert.Contains("Volumes1.mof MOF File was imported", Log())
+    End Sub
+
 End Class

@@ -53,6 +53,7 @@ Friend Module Site
         Directory.CreateDirectory(Path.Combine(sDir, "Reports"))
         gsLogFileName = Path.Combine(sDir, "MidaTia.log")
         gsDIR = sDir
+        Environment.SetEnvironmentVariable("WMI_REPOSITORY", Path.Combine(sDir, "wmi"))
         giReportCount = 0 : gnTotalSQL = 0 : giMOFEdits = 0 : giValue = 0
         gsListofReports = Nothing : goSQL = Nothing
         gdViewNames.Clear() : gsReports.Clear()
@@ -71,6 +72,13 @@ Friend Module Site
                 End Using
             Next
         End Using
+    End Sub
+
+    ''' <summary>Writes a class file (definition and instances) into the site's WMI repository.</summary>
+    Public Sub SeedWmi(sNamespace As String, sClass As String, sText As String)
+        Dim sFolder = Path.Combine(gsDIR, "wmi", sNamespace.Replace("\", "/"))
+        Directory.CreateDirectory(sFolder)
+        File.WriteAllText(Path.Combine(sFolder, sClass & ".txt"), "class " & sClass & vbLf & sText)
     End Sub
 
     Public Function Log() As String

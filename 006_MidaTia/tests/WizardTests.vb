@@ -57,4 +57,13 @@ Public Class WizardTests
         Assert.Equal("4.2", Registry.LocalMachine.OpenSubKey("Software\Ralrato\MidaTia\" & sCat).GetValue("XML_Version"))
     End Sub
 
+    <Fact>
+    Public Sub DomainBrowseThatCannotReachADomainSaysSoAndCloses()
+        NewSite()
+        Using oForm As New frmAD
+            Assert.Equal(Windows.Forms.DialogResult.Abort, oForm.ShowDialog())
+        End Using
+        Assert.Equal({"Error Encountered During Domain Tree Load"}, DisplayFixture.Boxes)
+    End Sub
+
 End Class
