@@ -121,4 +121,32 @@ Public Class SetupStepTests
         Assert.Contains("Volumes1.mof MOF File was imported", Log())
     End Sub
 
+    Private Shared Function SqlEntry(i As Integer, sName As String, sType As String, Optional sDeclare As String = "(@PC varchar(50))") As String
+        Return String.Format("<SQLVersion{0}>Both</SQLVersion{0}><SQLName{0}>{1}</SQLName{0}><SQLDeclare{0}>{3}</SQLDeclare{0}>" &
+                             "<SQL{0}>AAAAAAAAAAAAAAAAAAAAAA==</SQL{0}><SQLType{0}>{2}</SQLType{0}>", i, sName, sType, sDeclare)
+    End Function
+
+    <Fact>
+    Public Sub SqlObjectsOfTheReportsAreCreatedWithTheirGrants()
+        Dim sDir = NewSite()
+        Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "rpt_Summary" & vbTab & "P" & vbTab & "ENCRYPTION")
+            MakePackage(sDir, "Reports/XML/Hardware.xml", "<EWR><Category>Hardware</Category><Reports><Report><Name>Summary</Name><NumRDL>0</NumRDL>" &
+                        "<RDL_Version1>CM12</RDL_Version1><Hidden>False</Hidden><Link>0</Link><NumSQL>2</NumSQL>" &
+                        SqlEntry(1, "rpt_Summary", "P") & SqlEntry(2, "fn_Machines", "TF", "(@PC varchar(50)) RETURNS @T TABLE (Name varchar(50))") & "</Report></Reports></EWR>")
+            gsSCCMVer = "CM12"
+            ReadNewXMLFileFormat()
+
+            For i = 1 To gnTotalSQL
+                RunStep("CreateSQL", i, goSQL(i).sType)
+            Next
+
+            Dim sCatalog = oSql.DataFile("catalog.txt")
+            For Each sLine In {"object|CM_ABC|rpt_Summary|P|ENCRYPTION", "grant|CM_ABC|EXECUTE|rpt_Summary|smsschm_users",
+                               "object|CM_ABC|fn_Machines|TF|ENCRYPTION", "grant|CM_ABC|SELECT|fn_Machines|smsschm_users"}
+                Assert.Contains(sLine.Replace("|", vbTab), sCatalog)
+            Next
+            Assert.Contains("DROP PROCEDURE rpt_Summary", oSql.DataFile("batches.log"))
+        End Using
+    End Sub
+
 End Class

@@ -81,6 +81,19 @@ Friend Module Site
         File.WriteAllText(Path.Combine(sFolder, sClass & ".txt"), "class " & sClass & vbLf & sText)
     End Sub
 
+    ''' <summary>Starts the SQL Server stand-in with master and CM_ABC (role smsschm_users) and the given catalog lines, and
+    ''' points the setup's connection at it as GetDatabaseName would (database CM_ABC, Windows login).</summary>
+    Public Function SqlServer(ParamArray lines() As String) As StandIn
+        Dim sUsers = Path.Combine(gsDIR, "ntlm-users")
+        File.WriteAllText(sUsers, "SITE:setup:secret" & vbLf)
+        Environment.SetEnvironmentVariable("NTLM_USER_FILE", sUsers)
+        Dim oSql As New StandIn("sqlserver/bin/Debug/SqlServerStandIn.exe", {"database" & vbTab & "master" & vbTab & "130", "database" & vbTab & "CM_ABC" & vbTab & "130",
+                                "role" & vbTab & "CM_ABC" & vbTab & "smsschm_users"}.Concat(lines).ToArray())
+        GetType(SetupModule).GetField("msSQLConnectionString", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing,
+            "Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC; Trusted_Connection=True;")
+        Return oSql
+    End Function
+
     Public Function Log() As String
         Return File.ReadAllText(gsLogFileName)
     End Function
@@ -93,12 +106,13 @@ Friend Class StandIn
     Public ReadOnly Data As String = Path.Combine(Path.GetTempPath(), "standin-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly moProcess As Process
 
-    Public Sub New(sExe As String)
+    Public Sub New(sExe As String, Optional catalog() As String = Nothing)
         Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start()
         Port = CType(l.LocalEndpoint, Net.IPEndPoint).Port
         l.Stop()
         Directory.CreateDirectory(Data)
+        If catalog IsNot Nothing Then File.WriteAllLines(Path.Combine(Data, "catalog.txt"), catalog)
         Dim sPath = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs", sExe))
         moProcess = Process.Start(New ProcessStartInfo("mono", """" & sPath & """ " & Port & " """ & Data & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         moProcess.StandardOutput.ReadLine()
