@@ -149,4 +149,57 @@ Public Class SetupStepTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ViewsOfTheChosenReportsAreCheckedAndAMissingOneStopsTheReports()
+        NewSite()
+        Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID")
+            gdViewNames.Add("1", New MOFEdit With {.sCategory = "Volumes", .sViewName = "v_GS_ESP_Volume0", .bSelected = True})
+            gdViewNames.Add("2", New MOFEdit With {.sCategory = "Share", .sViewName = "v_GS_ESP_Share0", .bSelected = True})
+            gdViewNames.Add("3", New MOFEdit With {.sCategory = "NIC", .sViewName = "v_GS_ESP_NIC0", .bSelected = False})
+            gbCreateReports = True
+
+            RunStep("CheckForSQLViews")
+
+            Dim sLog = Log()
+            Assert.Contains("v_GS_ESP_Volume0 View exists.", sLog)
+            Assert.Contains("v_GS_ESP_Share0 View does not exist.", sLog)
+            Assert.DoesNotContain("v_GS_ESP_NIC0", oSql.DataFile("batches.log"))
+            Assert.False(gbCreateReports)
+            Assert.Equal(2, DisplayFixture.Boxes.Count)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ComputerDetailsGetsReaderLoginLinkedServerAndHiddenPrompt()
+        Dim sDir = NewSite()
+        Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe"),
+              oSql = SqlServer("database" & vbTab & "ReportServer" & vbTab & "130")
+            File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/>" &
+                "<Item Path=""/ConfigMgr_ABC/" & DataSourceGuid & """ Type=""DataSource""/></Catalog>")
+            MakePackage(sDir, "Reports/XML/CD.xml", "<EWR><Category>Computer Details</Category><Reports>" & Report("Computer Details", "CD12", False) & "</Reports></EWR>",
+                        "Reports/Computer Details/CM12/CD12.rdl", Rdl("RPS2").Replace("</ReportParameters>", "<ReportParameter Name=""PC""><DataType>String</DataType></ReportParameter></ReportParameters>"))
+            gsSCCMVer = "CM12" : gbRBA = True
+            ReadNewXMLFileFormat()
+            gbCreateReports = True : gbLinkedServer = False
+            gsSRSConnect = {"http://127.0.0.1:" & oServer.Port & "/ReportServer/ReportService2010.asmx"}
+            gsSRSFolder = "ConfigMgr_ABC" : gsParentFolder = "MidaTia"
+            gsServer = "sql01" : gsSRSServer = {"rs02.corp.example", Nothing}
+            gsSRSReaderAccount = "SITE\Report Readers"
+            gsReports.Add("Computer Details-Computer Details")
+
+            RunStep("CreateReports")
+
+            Dim sCatalog = oSql.DataFile("catalog.txt")
+            For Each sLine In {"login|SITE\Report Readers|master", "user|ReportServer|SITE\Report Readers|SITE\Report Readers",
+                               "member|ReportServer|db_datareader|SITE\Report Readers", "linkedserver|rs02.corp.example", "linkedlogin|rs02.corp.example||True"}
+                Assert.Contains(sLine.Replace("|", vbTab), sCatalog)
+            Next
+            Dim oReport = XDocument.Parse(oServer.DataFile("catalog.xml")).Root.Elements("Item").Single(Function(e) e.@Path = "/ConfigMgr_ABC/MidaTia/Computer Details/Computer Details")
+            Dim oRps2 = oReport.<Parameter>.Single(Function(p) p.@Name = "RPS2")
+            Assert.Equal({"[rs02.corp.example].ReportServer", "false"}, {oRps2.<Value>.Value, oRps2.@PromptUser.ToLower()})
+            Dim oPc = oReport.<Parameter>.Single(Function(p) p.@Name = "PC")
+            Assert.Equal({"PC1", "true", "Select Computer Name"}, {oPc.<Value>.Value, oPc.@PromptUser.ToLower(), oPc.@Prompt})
+        End Using
+    End Sub
+
 End Class

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>The wizard's steps touch its form, so the tests of this part run one after another on a display of their
-''' own (Xvfb). Every message box the code shows is answered (as closed, not Yes) and its caption noted.</summary>
+''' own (Xvfb). Every message box the code shows is answered No and its caption noted.</summary>
 Public Class DisplayFixture
     Implements IDisposable
     Private ReadOnly moXvfb As Process
@@ -27,7 +27,7 @@ Public Class DisplayFixture
                         SyncLock Boxes
                             Boxes.Add(f.Text)
                         End SyncLock
-                        f.BeginInvoke(New Action(AddressOf f.Close))
+                        f.BeginInvoke(New Action(Sub() f.DialogResult = DialogResult.No))
                     End If
                 Next
             Catch
