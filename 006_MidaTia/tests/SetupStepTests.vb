@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Xml.Linq
+Imports System.Management
 Imports System.Reflection
 Imports Xunit
 
@@ -200,6 +201,85 @@ Public Class SetupStepTests
             Dim oPc = oReport.<Parameter>.Single(Function(p) p.@Name = "PC")
             Assert.Equal({"PC1", "true", "Select Computer Name"}, {oPc.<Value>.Value, oPc.@PromptUser.ToLower(), oPc.@Prompt})
         End Using
+    End Sub
+
+    Private Shared Function Instances(sNamespace As String, sClass As String) As List(Of ManagementBaseObject)
+        Using oSearcher As New ManagementObjectSearcher(sNamespace, "select * from " & sClass)
+            Return oSearcher.Get().Cast(Of ManagementBaseObject).ToList()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub AssignVariablesReadsTheSiteFromWmiAndItsDatabase()
+        NewSite()
+        Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "V" & vbTab & "MonthlyReleaseVersion", "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810")
+            SeedSiteWmi(oSql.Port, "http://127.0.0.1:8080/ReportServer")
+
+            GetType(LicenseKeyModule).GetMethod("AssignVariables", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+
+            Assert.Equal({"ABC", "CM16", "127.0.0.1", "CM_ABC", CStr(oSql.Port), "ConfigMgr_ABC", "1810"}, {gsSiteCode, gsSCCMVer, gsServer, gsDB, gsPort, gsSRSFolder, gsCBFlag})
+            Assert.True(gbRBA)
+            Assert.Equal("127.0.0.1", gsSRSServer(0))
+            Assert.Equal("http://127.0.0.1:8080/ReportServer", gsReportServerURI(1))
+            Assert.Contains("Connection string: Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC;", Log())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PackagesForMirAndErAreCreatedWithTheirPrograms()
+        Dim sDir = NewSite()
+        SeedSiteWmi(1433, "http://127.0.0.1/ReportServer")
+        SeedWmi("root/sms/site_ABC", "SMS_Package", "  PackageID : string key" & vbLf & "  Name : string" & vbLf & "  Description : string" & vbLf & "  PkgSourceFlag : uint32" & vbLf &
+                "  PkgSourcePath : string" & vbLf & "  Version : string" & vbLf & "  Language : string" & vbLf & "  ForcedDisconnectDelay : uint32" & vbLf &
+                "  ForcedDisconnectEnabled : boolean" & vbLf & "  ForcedDisconnectNumRetries : uint32" & vbLf & "  Manufacturer : string" & vbLf & "  Priority : uint32" & vbLf &
+                "  ShareType : uint32" & vbLf)
+        SeedWmi("root/sms/site_ABC", "SMS_Program", "  PackageID : string key" & vbLf & "  ProgramName : string key" & vbLf & "  Comment : string" & vbLf & "  CommandLine : string" & vbLf &
+                "  Duration : uint32" & vbLf & "  ProgramFlags : uint32" & vbLf)
+        goWQLConnection = ConnectToWMI("", "", "")
+        gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gbCreatePkg = True
+
+        RunStep("CreatePackageandProgram")
+
+        Dim oPackages = Instances("root\sms\site_ABC", "SMS_Package").ToDictionary(Function(o) CStr(o("Name")), Function(o) o)
+        Assert.Equal(sDir & "\bin\MIR\", oPackages("MidaTia -MIR")("PkgSourcePath"))
+        Assert.Equal(sDir & "\bin\ER\", oPackages("MidaTia -ER")("PkgSourcePath"))
+        Dim oPrograms = Instances("root\sms\site_ABC", "SMS_Program").ToDictionary(Function(o) CStr(o("ProgramName")), Function(o) o)
+        Assert.Equal({"MIRv5", "MIRv5_Uninstall", "ER-User", "ER-Computer", "ER-Uninstall"}.OrderBy(Function(n) n), oPrograms.Keys.OrderBy(Function(n) n))
+        Assert.Equal(oPackages("MidaTia -MIR")("PackageID"), oPrograms("MIRv5")("PackageID"))
+        Assert.Equal("MIRClientInstall.exe /CO""Acme"" /LK""K-123"" /qn", oPrograms("MIRv5")("CommandLine"))
+        Assert.Equal(oPackages("MidaTia -ER")("PackageID"), oPrograms("ER-Uninstall")("PackageID"))
+        Assert.Equal(152077376UI, oPrograms("ER-Uninstall")("ProgramFlags"))
+    End Sub
+
+    <Fact>
+    Public Sub MirQueryReplacesTheOldOne()
+        NewSite()
+        SeedSiteWmi(1433, "http://127.0.0.1/ReportServer")
+        SeedWmi("root/sms/site_ABC", "SMS_Query", "  QueryID : string key" & vbLf & "  Name : string" & vbLf & "  Comments : string" & vbLf & "  Expression : string" & vbLf & "  LimitToCollectionID : string" & vbLf & "  TargetClassName : string" & vbLf &
+                "instance" & vbLf & "  QueryID = ABC00007" & vbLf & "  Name = MIR_Query" & vbLf & "  Expression = select old" & vbLf &
+                "instance" & vbLf & "  QueryID = ABC00008" & vbLf & "  Name = Other" & vbLf & "  Expression = select other" & vbLf)
+        goWQLConnection = ConnectToWMI("", "", "")
+
+        RunStep("CreateCMQuery")
+
+        Dim oQueries = Instances("root\sms\site_ABC", "SMS_Query")
+        Assert.Equal({"MIR_Query", "Other"}, oQueries.Select(Function(o) CStr(o("Name"))).OrderBy(Function(n) n))
+        Dim oMir = oQueries.Single(Function(o) CStr(o("Name")) = "MIR_Query")
+        Assert.NotEqual("ABC00007", oMir("QueryID"))
+        Assert.StartsWith("select * from SMS_R_System left join SMS_G_System_Ralrato_MIR_v5_1_0", CStr(oMir("Expression")))
+        Assert.Equal("SMS_R_System", oMir("TargetClassName"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientActionTriggersItsSchedule()
+        NewSite()
+        SeedWmi("root/ccm", "SMS_Client", "  ClientVersion : string" & vbLf)
+        gsComputerName = Environment.MachineName
+
+        RunStep("RunSCCMAction", "Hardware Inventory Collection Cycle")
+
+        Dim oCall = Instances("root\ccm", "__MethodCall").Single()
+        Assert.Equal({"SMS_Client", "TriggerSchedule", "{00000000-0000-0000-0000-000000000001}"}, {oCall("Class"), oCall("Method"), oCall("sScheduleID")})
     End Sub
 
 End Class

@@ -94,6 +94,31 @@ Friend Module Site
         Return oSql
     End Function
 
+    ''' <summary>Seeds the site ABC in WMI: its provider, a current-branch site (build 8790) with its SQL Server on
+    ''' 127.0.0.1 (database CM_ABC, port iSqlPort) and a reporting point whose report server URI is sReportServer.</summary>
+    Public Sub SeedSiteWmi(iSqlPort As Integer, sReportServer As String)
+        SeedWmi("root/sms", "SMS_ProviderLocation", "  Machine : string key" & vbLf & "  SiteCode : string" & vbLf & "  ProviderForLocalSite : boolean" & vbLf &
+                "instance" & vbLf & "  Machine = " & Environment.MachineName & vbLf & "  SiteCode = ABC" & vbLf & "  ProviderForLocalSite = True" & vbLf)
+        SeedWmi("root/sms/site_ABC", "SMS_Site", "  SiteCode : string key" & vbLf & "  Version : string" & vbLf & "  BuildNumber : uint32" & vbLf &
+                "instance" & vbLf & "  SiteCode = ABC" & vbLf & "  Version = 5.00.8790.1000" & vbLf & "  BuildNumber = 8790" & vbLf)
+        SeedWmi("root/sms/site_ABC", "SMS_FeatureExtension", "  FeatureId : string key" & vbLf & "  IsExposed : boolean" & vbLf &
+                "instance" & vbLf & "  FeatureId = 1D4E9459-1A0C-4A8F-8F47-4010AAA8F9FC" & vbLf & "  IsExposed = True" & vbLf)
+        SeedWmi("root/sms/site_ABC", "SMS_SiteSystemSummarizer", "  SiteSystem : string key" & vbLf & "  Role : string key" & vbLf & "  SiteCode : string" & vbLf &
+                "  ObjectType : uint32" & vbLf & "  SiteObject : string" & vbLf & "instance" & vbLf & "  SiteSystem = [""Display=\\127.0.0.1\""]MSWNET:[""SMS_SITE=ABC""]\\127.0.0.1\" & vbLf &
+                "  Role = SMS SQL Server" & vbLf & "  SiteCode = ABC" & vbLf & "  ObjectType = 1" & vbLf & "  SiteObject = [""Display=\\127.0.0.1\""]MSWNET:[""SMS_SITE=ABC""]\\127.0.0.1\CM_ABC\" & vbLf)
+        SeedWmi("root/sms/site_ABC", "SMS_CMSiteConfiguration", "  RoleID : uint32 key" & vbLf & "  SiteCode : string key" & vbLf & "  Configuration : string" & vbLf &
+                "instance" & vbLf & "  RoleID = 3" & vbLf & "  SiteCode = ABC" & vbLf & "  Configuration = " & iSqlPort & vbLf)
+        Dim sProps = ""
+        For Each p In {"ReportServerURI||" & sReportServer, "Server Remote Name|127.0.0.1|", "RootFolder||ConfigMgr_ABC", "USERNAME||SITE\svc-reports"}
+            Dim f = p.Split("|"c)
+            sProps &= "  Props[] = {" & vbLf & "    __class = SMS_EmbeddedProperty" & vbLf & "    PropertyName = " & f(0) & vbLf & "    Value : uint32 = 0" & vbLf &
+                      "    Value1 = " & f(1) & vbLf & "    Value2 = " & f(2) & vbLf & "  }" & vbLf
+        Next
+        SeedWmi("root/sms/site_ABC", "SMS_SCI_SysResUse", "  NALPath : string key" & vbLf & "  RoleName : string key" & vbLf & "  SiteCode : string" & vbLf &
+                "  Props : object[]" & vbLf & "instance" & vbLf & "  NALPath = [""Display=\\127.0.0.1\""]MSWNET:[""SMS_SITE=ABC""]\\127.0.0.1\" & vbLf &
+                "  RoleName = SMS SRS Reporting Point" & vbLf & "  SiteCode = ABC" & vbLf & sProps)
+    End Sub
+
     Public Function Log() As String
         Return File.ReadAllText(gsLogFileName)
     End Function
