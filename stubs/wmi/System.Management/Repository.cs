@@ -161,7 +161,17 @@ namespace System.Management
             return CimType.String;
         }
 
+        /// <summary>A value as the CLR type of a CIM type (arrays element-wise); "Type mismatch" when it cannot be.</summary>
         public static object Convert(object v, CimType t, bool isArray)
+        {
+            try { return ConvertCore(v, t, isArray); }
+            catch (Exception e) when (e is FormatException || e is InvalidCastException || e is OverflowException)
+            {
+                throw Err.Make(ManagementStatus.TypeMismatch, "Type mismatch");
+            }
+        }
+
+        static object ConvertCore(object v, CimType t, bool isArray)
         {
             if (v == null || v is DBNull) return null;
             if (isArray)
@@ -169,7 +179,7 @@ namespace System.Management
                 var src = v is Array a && !(v is string) ? a : new[] { v };
                 var et = ClrType(t);
                 var dst = Array.CreateInstance(et, src.Length);
-                for (int i = 0; i < src.Length; i++) dst.SetValue(Convert(src.GetValue(i), t, false), i);
+                for (int i = 0; i < src.Length; i++) dst.SetValue(ConvertCore(src.GetValue(i), t, false), i);
                 return dst;
             }
             if (v is Array arr && !(v is string) && arr.Length > 0 && t != CimType.UInt8) v = arr.GetValue(0);
@@ -388,8 +398,8 @@ namespace System.Management
             foreach (var p in def.Props)
             {
                 sb.Append("  ").Append(p.Name).Append(" : ").Append(TypeName(p)).Append(p.Key ? " key" : "");
-                if (p.Value != null) WriteValue(sb, "  ", p, true);
-                else sb.Append('\n');
+                if (p.Value != null && !p.IsArray) WriteValue(sb, "  ", p);
+                else { sb.Append('\n'); if (p.Value != null) WriteValue(sb, "  ", p); }
             }
             foreach (var inst in instances)
             {
@@ -410,28 +420,28 @@ namespace System.Management
 
         static void WriteProp(StringBuilder sb, string ind, WmiProp p, bool typed)
         {
-            if (typed && (p.Type != CimType.String || p.IsArray || p.Key))
+            bool decl = typed && (p.Type != CimType.String || p.IsArray || p.Key);
+            if (p.IsArray)
             {
-                sb.Append(ind).Append(p.Name).Append(" : ").Append(TypeName(p)).Append(p.Key ? " key" : "");
-                if (p.IsArray) { sb.Append('\n'); WriteValue(sb, ind, p, false); }
-                else WriteValue(sb, ind, p, true);
+                if (decl) sb.Append(ind).Append(p.Name).Append(" : ").Append(TypeName(p)).Append(p.Key ? " key" : "").Append('\n');
+                WriteValue(sb, ind, p);
                 return;
             }
             sb.Append(ind).Append(p.Name);
-            WriteValue(sb, ind, p, true);
+            if (decl) sb.Append(" : ").Append(TypeName(p)).Append(p.Key ? " key" : "");
+            WriteValue(sb, ind, p);
         }
 
-        // Writes " = value\n" after the name (sameLine) or whole "Name[] = v" lines for arrays.
-        static void WriteValue(StringBuilder sb, string ind, WmiProp p, bool sameLine)
+        // Writes " = value" after the name, or whole "Name[] = v" lines for arrays.
+        static void WriteValue(StringBuilder sb, string ind, WmiProp p)
         {
             if (p.IsArray && p.Value is Array a)
             {
-                if (sameLine) { sb.Append('\n'); }
                 if (a.Length == 0) { sb.Append(ind).Append(p.Name).Append(" = []\n"); return; }
-                foreach (var e in a) { sb.Append(ind).Append(p.Name).Append("[] = "); WriteScalar(sb, ind, e); }
+                foreach (var e in a) { sb.Append(ind).Append(p.Name).Append("[] ="); WriteScalar(sb, ind, e); }
                 return;
             }
-            sb.Append(" = ");
+            sb.Append(" =");
             WriteScalar(sb, ind, p.Value);
         }
 
@@ -439,13 +449,14 @@ namespace System.Management
         {
             if (v is WmiObj o)
             {
-                sb.Append("{\n");
+                sb.Append(" {\n");
                 if (o.ClassName != null) sb.Append(ind).Append("  __class = ").Append(o.ClassName).Append('\n');
                 foreach (var p in o.Props) if (p.Value != null) WriteProp(sb, ind + "  ", p, true);
                 sb.Append(ind).Append("}\n");
                 return;
             }
-            sb.Append(v == null ? "" : Quote(Cim.ToText(v))).Append('\n');
+            var t = v == null ? "" : Quote(Cim.ToText(v));
+            sb.Append(t.Length > 0 ? " " : "").Append(t).Append('\n');
         }
     }
 
