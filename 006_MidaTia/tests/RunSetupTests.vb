@@ -1,0 +1,92 @@
+Imports System.IO
+Imports System.Management
+Imports System.Reflection
+Imports System.Xml.Linq
+Imports Microsoft.Win32
+Imports Xunit
+
+''' <summary>The whole setup run as the wizard starts it once the licence page has passed: the site read by
+''' AssignVariables, the package read, the pages' choices made, then RunSetup on the stand-ins.</summary>
+<Collection("MidaTia")>
+Public Class RunSetupTests
+
+    Private Shared Function Count(sNamespace As String, sQuery As String) As Integer
+        Using oSearcher As New ManagementObjectSearcher(sNamespace, sQuery)
+            Return oSearcher.Get().Count
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub RunSetupLeavesMofPackagesQuerySqlReportsAndTrackingOnTheStandIns()
+        Dim sDir = NewSite()
+        Dim sGuid = "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
+        Dim sRdl = "<Report><DataSources><DataSource Name=""CM""><DataSourceReference>" & sGuid & "</DataSourceReference></DataSource></DataSources></Report>"
+        Dim sReport = "<Report><Name>{0}</Name><NumRDL>1</NumRDL><RDL_Version1>CM16</RDL_Version1><RDL_FileName1>{0}</RDL_FileName1><Hidden>False</Hidden>" &
+            "<Link>0</Link><NumSQL>1</NumSQL><SQLVersion1>CM16</SQLVersion1><SQLName1>{1}</SQLName1><SQL1>AAAAAAAAAAAAAAAAAAAAAA==</SQL1><SQLType1>P</SQLType1></Report>"
+        Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe"),
+              oSql = SqlServer("database" & vbTab & "ReportServer" & vbTab & "130", "object" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "V" & vbTab & "MonthlyReleaseVersion",
+                               "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810", "object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID"),
+              oDisplayKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Enum\Display")
+            Try
+                File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/>" &
+                    "<Item Path=""/ConfigMgr_ABC/" & sGuid & """ Type=""DataSource""/></Catalog>")
+                SeedSiteWmi(oSql.Port, "http://127.0.0.1:" & oServer.Port & "/ReportServer")
+                SeedWmi("root/sms/site_ABC", "SMS_InventoryReport", "  InventoryReportID : string key" & vbLf)
+                SeedWmi("root/sms/site_ABC", "SMS_Package", "  PackageID : string key" & vbLf & "  Name : string" & vbLf & "  Description : string" & vbLf & "  PkgSourceFlag : uint32" & vbLf &
+                        "  PkgSourcePath : string" & vbLf & "  Version : string" & vbLf & "  Language : string" & vbLf & "  ForcedDisconnectDelay : uint32" & vbLf &
+                        "  ForcedDisconnectEnabled : boolean" & vbLf & "  ForcedDisconnectNumRetries : uint32" & vbLf & "  Manufacturer : string" & vbLf & "  Priority : uint32" & vbLf & "  ShareType : uint32" & vbLf)
+                SeedWmi("root/sms/site_ABC", "SMS_Program", "  PackageID : string key" & vbLf & "  ProgramName : string key" & vbLf & "  Comment : string" & vbLf & "  CommandLine : string" & vbLf &
+                        "  Duration : uint32" & vbLf & "  ProgramFlags : uint32" & vbLf)
+                SeedWmi("root/sms/site_ABC", "SMS_Query", "  QueryID : string key" & vbLf & "  Name : string" & vbLf & "  Comments : string" & vbLf & "  Expression : string" & vbLf &
+                        "  LimitToCollectionID : string" & vbLf & "  TargetClassName : string" & vbLf)
+                SeedWmi("root/ccm", "SMS_Client", "  ClientVersion : string" & vbLf)
+                Directory.CreateDirectory(Path.Combine(sDir, "hinv"))
+                File.WriteAllText(Path.Combine(sDir, "hinv", "Configuration.mof"), "// site configuration" & vbCrLf)
+                Directory.CreateDirectory(Path.Combine(sDir, "bin", "ER"))
+                For Each sExe In {"ER-Computer", "ER-User"}
+                    File.WriteAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"), "<add key=""LicenseKey"" value="""" />" & vbCrLf & "<add key=""CompanyName"" value="""" />")
+                Next
+                MakePackage(sDir, "Reports/XML/Volumes.xml", "<EWR><Category>Volumes</Category><Reports>" & String.Format(sReport, "Volumes Summary", "rpt_Volumes") & "</Reports>" &
+                            "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Volume0</ViewName><MOF_Edit>Class ESP_Volume {};</MOF_Edit></Mof1></smsdefMof></EWR>",
+                            "Reports/XML/CD.xml", "<EWR><Category>Computer Details</Category><Reports>" & String.Format(sReport, "Computer Details", "rpt_CD") & "</Reports></EWR>",
+                            "Reports/Volumes/CM12/Volumes Summary.rdl", sRdl, "Reports/Computer Details/CM12/Computer Details.rdl", sRdl)
+                Global.MidaTia.My.MySettings.Default("MidaTia_com_ralratodownloads_Tracker_Service") = "http://127.0.0.1:" & oServer.Port & "/Tracker_Service.svc"
+                gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gsComputerName = Environment.MachineName
+
+                GetType(LicenseKeyModule).GetMethod("AssignVariables", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+                gbTrack = True
+                gbEditMof = True : gsSMSDefMof = sDir & "\hinv\configuration.mof" : gbConfigMOFExists = True
+                gbCreatePkg = True : gbCreateReports = True : gsSRSReaderAccount = "SITE\Report Readers"
+                ReadNewXMLFileFormat()
+                gsSRSConnect = {gsReportServerURI(1) & "/ReportService2010.asmx"}
+                gsSRSFolder = "ConfigMgr_ABC" : gsParentFolder = "MidaTia"
+                gsReports.AddRange({"Volumes-Volumes Summary", "Computer Details-Computer Details"})
+
+                RunSetup()
+
+                Assert.Equal(1, Count("root\sms\site_ABC", "select * from __MethodCall where Method = 'ImportInventoryReport'"))
+                Assert.Equal(2, Count("root\ccm", "select * from __MethodCall where Method = 'TriggerSchedule'"))
+                Assert.Equal(2, Count("root\sms\site_ABC", "select * from SMS_Package"))
+                Assert.Equal(5, Count("root\sms\site_ABC", "select * from SMS_Program"))
+                Assert.Equal(1, Count("root\sms\site_ABC", "select * from SMS_Query where Name = 'MIR_Query'"))
+                Assert.Contains("value=""K-123""", File.ReadAllText(Path.Combine(sDir, "bin", "ER", "ER-User.exe.Config")))
+                Dim sCatalog = oSql.DataFile("catalog.txt")
+                For Each sLine In {"object|CM_ABC|rpt_Volumes|P", "grant|CM_ABC|EXECUTE|rpt_Volumes|smsschm_users", "object|CM_ABC|rpt_CD|P",
+                                   "login|SITE\Report Readers|master", "login|SITE\svc-reports|master"}
+                    Assert.Contains(sLine.Replace("|", vbTab), sCatalog)
+                Next
+                Dim oItems = XDocument.Parse(oServer.DataFile("catalog.xml")).Root.Elements("Item").ToDictionary(Function(e) e.@Path, Function(e) e)
+                For Each sReport In {"/ConfigMgr_ABC/MidaTia/Volumes/Volumes Summary", "/ConfigMgr_ABC/MidaTia/Computer Details/Computer Details"}
+                    Assert.Equal("/ConfigMgr_ABC/" & sGuid, oItems(sReport).<DataSource>.@Reference)
+                Next
+                Assert.Contains("<sCompany>Acme</sCompany>", oServer.DataFile("tracker.xml"))
+                Assert.Empty(Directory.GetDirectories(Path.Combine(sDir, "Reports")))
+                Assert.Contains("Setup complete.", Log())
+                Assert.Empty(DisplayFixture.Boxes)
+            Finally
+                Registry.LocalMachine.DeleteSubKeyTree("SYSTEM\CurrentControlSet\Enum\Display")
+            End Try
+        End Using
+    End Sub
+
+End Class
