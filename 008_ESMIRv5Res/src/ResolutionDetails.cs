@@ -1940,10 +1940,9 @@ namespace ES_MIR_v5_Res
                 {
                     AddLine("WMI date offset" + TimeZoneDifference, 1);
                 }
-                // Only the first four characters of the offset in minutes are kept. For example,
-                // -240 gives "-240", and 60 gives "60" only if the string has four characters,
-                // otherwise Substring throws and the fallback text is returned.
-                TimeZoneDifference = TimeZoneDifference.Substring(0, 4);
+                // The offset in minutes is written as a sign and three digits, for example "-240"
+                // or "+060".
+                TimeZoneDifference = (p < 0 ? "-" : "+") + Math.Abs(p).ToString("000");
 
                 int iyear = System.DateTime.Today.Year;
                 string sMonth = System.DateTime.Today.Month.ToString();
