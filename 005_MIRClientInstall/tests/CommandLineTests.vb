@@ -24,6 +24,7 @@ Public Class CommandLineTests
         Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ " & sArgs) With {.UseShellExecute = False}
         If bMsiexec Then oStart.EnvironmentVariables("PATH") = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/msiexec")) & ":" & oStart.EnvironmentVariables("PATH")
         oStart.EnvironmentVariables("MSIEXEC_CALLS") = Path.Combine(sDir, "msiexec-calls.log")
+        oStart.EnvironmentVariables("WMI_REPOSITORY") = Path.Combine(sDir, "wmi")
         Using p = Process.Start(oStart)
             p.WaitForExit()
             Return p.ExitCode

@@ -33,6 +33,9 @@ Public Class LeftoverTests
         Directory.CreateDirectory(Path.Combine(sDir, "MIR"))
         File.WriteAllText(Path.Combine(sDir, "MIR", "MIRv5.InstallState"), "")
         SetValues(Registry.LocalMachine, "Software\Ralrato\MIR v5 Client", "PNPIDXML", sDir & "/MIR\MIRv5.xml")
+        Dim sExtensions = Path.Combine(sDir, "wmi", "root", "cimv2", "WMI_extension.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(sExtensions))
+        File.WriteAllLines(sExtensions, {"class WMI_extension", "  Name : string key", "instance", "  Name = MIRv5", "instance", "  Name = Other Provider", "instance", "  Name = MIRv5_Res"})
 
         Assert.Equal(0, CommandLineTests.RunInstaller(sDir, CommandLineTests.ConfigValues, "/QN"))
 
@@ -41,6 +44,9 @@ Public Class LeftoverTests
         Assert.True(KeyOnDisk("ClassesRoot", "Installer\Products\22BB"))
         Assert.False(KeyOnDisk("LocalMachine", "Software\Classes\Installer\Products\33CC"))
         Assert.False(Directory.Exists(Path.Combine(sDir, "MIR")))
+        Dim sLeft = File.ReadAllText(sExtensions)
+        Assert.Contains("Other Provider", sLeft)
+        Assert.DoesNotContain("MIRv5", sLeft)
     End Sub
 
 End Class
