@@ -14,18 +14,20 @@ namespace System.Management
     internal static class HostedProviders
     {
         static MethodInfo resolve;
+        static bool absent;
 
         [Runtime.CompilerServices.ModuleInitializer]
         internal static void Hook() => Behaviours.Resolvers.Add(Resolve);
 
         static Behaviour Resolve(string ns, string cls)
         {
+            if (absent) return null;
             if (resolve == null)
             {
                 const string name = "System.Management.Instrumentation";
                 Assembly host;
                 try { host = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name) ?? Assembly.Load(name + ", Version=4.0.0.0"); }
-                catch (Exception) { return null; }   // no provider host beside the program
+                catch (Exception) { absent = true; return null; }   // no provider host beside the program
                 resolve = host.GetType(name + ".ProviderHost", true).GetMethod("Resolve", BindingFlags.Public | BindingFlags.Static);
             }
             try { return (Behaviour)resolve.Invoke(null, new object[] { ns, cls }); }
