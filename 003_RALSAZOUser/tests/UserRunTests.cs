@@ -64,7 +64,8 @@ namespace RALSAZO_User.Tests
 
         /// <summary>
         /// Licence check in force: Run with no key prepares the classes and status rows and stops there;
-        /// the licensed part of the run is then called directly for the one module.
+        /// the licensed part of the run is then called directly for the one module, after a row of
+        /// another user and a stale row of the current user are seeded.
         /// </summary>
         static void RunPastLicence(RalratoModuleType module, params object[] otherUserRow)
         {
@@ -73,6 +74,8 @@ namespace RALSAZO_User.Tests
             string key = "", company = "";
             EWR_Plus.Run(ref key, ref company, ref modules);
             Environment.ExitCode = 0;
+            // The status entry as the reset before the check leaves an enabled module.
+            EWR_Plus.EWR5Objects[module.ToString()]["Error"] = RalratoUtils.strNotAvailable;
             Seed(RalratoUtils.RalratoScope, module.ToString(), new object[] { "UserDomain", OtherDomain, "UserName", OtherUser }.Concat(otherUserRow).ToArray());
             Seed(RalratoUtils.RalratoScope, module.ToString(), new object[] { "UserDomain", Logger.CurrentUserDomain, "UserName", Logger.CurrentUserName }.Concat(otherUserRow).ToArray());
             EWR_Plus.CollectAndWrite(modules);
