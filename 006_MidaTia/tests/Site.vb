@@ -8,7 +8,8 @@ Imports Xunit
 Public Class DisplayFixture
     Implements IDisposable
     Private ReadOnly moXvfb As Process
-    Private ReadOnly msOldDisplay As String = Environment.GetEnvironmentVariable("DISPLAY")
+    ''' <summary>The environment the tests change (display, WMI repository, NTLM account), set back when they end.</summary>
+    Private ReadOnly moOldEnvironment As Dictionary(Of String, String) = {"DISPLAY", "WMI_REPOSITORY", "NTLM_USER_FILE"}.ToDictionary(Function(n) n, Function(n) Environment.GetEnvironmentVariable(n))
     Public Shared ReadOnly Boxes As New List(Of String)
 
     Public Sub New()
@@ -36,7 +37,9 @@ Public Class DisplayFixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Environment.SetEnvironmentVariable("DISPLAY", msOldDisplay)
+        For Each kvp In moOldEnvironment
+            Environment.SetEnvironmentVariable(kvp.Key, kvp.Value)
+        Next
         moXvfb.Kill()
     End Sub
 End Class
@@ -57,6 +60,7 @@ Friend Module Site
         giReportCount = 0 : gnTotalSQL = 0 : giMOFEdits = 0 : giValue = 0
         gsListofReports = Nothing : goSQL = Nothing
         gdViewNames.Clear() : gsReports.Clear()
+        SetupField("msSQLConnectionString", Nothing)
         SyncLock DisplayFixture.Boxes
             DisplayFixture.Boxes.Clear()
         End SyncLock
@@ -89,8 +93,7 @@ Friend Module Site
         Environment.SetEnvironmentVariable("NTLM_USER_FILE", sUsers)
         Dim oSql As New StandIn("sqlserver/bin/Debug/SqlServerStandIn.exe", {"database" & vbTab & "master" & vbTab & "130", "database" & vbTab & "CM_ABC" & vbTab & "130",
                                 "role" & vbTab & "CM_ABC" & vbTab & "smsschm_users"}.Concat(lines).ToArray())
-        GetType(SetupModule).GetField("msSQLConnectionString", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing,
-            "Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC; Trusted_Connection=True;")
+        SetupField("msSQLConnectionString", "Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC; Trusted_Connection=True;")
         Return oSql
     End Function
 
@@ -117,6 +120,10 @@ Friend Module Site
         SeedWmi("root/sms/site_ABC", "SMS_SCI_SysResUse", "  NALPath : string key" & vbLf & "  RoleName : string key" & vbLf & "  SiteCode : string" & vbLf &
                 "  Props : object[]" & vbLf & "instance" & vbLf & "  NALPath = [""Display=\\127.0.0.1\""]MSWNET:[""SMS_SITE=ABC""]\\127.0.0.1\" & vbLf &
                 "  RoleName = SMS SRS Reporting Point" & vbLf & "  SiteCode = ABC" & vbLf & sProps)
+    End Sub
+
+    Private Sub SetupField(sName As String, oValue As Object)
+        GetType(SetupModule).GetField(sName, Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, oValue)
     End Sub
 
     Public Function Log() As String
