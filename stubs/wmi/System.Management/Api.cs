@@ -45,29 +45,18 @@ namespace System.Management
         public ManagementBaseObject ErrorInformation => info;
     }
 
-    public abstract class ManagementOptions : ICloneable
+    public abstract class ManagementOptions
     {
-        public static readonly TimeSpan InfiniteTimeout = TimeSpan.MaxValue;
         public TimeSpan Timeout { get; set; } = TimeSpan.MaxValue;
-        public abstract object Clone();
     }
 
-    public class EnumerationOptions : ManagementOptions
-    {
-        public override object Clone() => MemberwiseClone();
-    }
+    public class EnumerationOptions : ManagementOptions { }
 
-    public class ObjectGetOptions : ManagementOptions
-    {
-        public override object Clone() => MemberwiseClone();
-    }
+    public class ObjectGetOptions : ManagementOptions { }
 
-    public class InvokeMethodOptions : ManagementOptions
-    {
-        public override object Clone() => MemberwiseClone();
-    }
+    public class InvokeMethodOptions : ManagementOptions { }
 
-    public class ManagementPath : ICloneable
+    public class ManagementPath
     {
         string path;
 
@@ -76,8 +65,6 @@ namespace System.Management
 
         public string Path { get => path; set => path = value ?? ""; }
         internal ObjPath Parsed(string defaultNs = null) => ObjPath.Parse(path, defaultNs);
-        public string ClassName => Parsed().ClassName ?? "";
-        public string Server => Parsed().Server ?? "";
         public string NamespacePath
         {
             get
@@ -87,105 +74,44 @@ namespace System.Management
                 return (p.Server != null ? @"\\" + p.Server + @"\" : "") + p.Namespace;
             }
         }
-        public string RelativePath
-        {
-            get
-            {
-                var s = path; int c = -1;
-                for (int i = 0; i < s.Length && s[i] != '.' && s[i] != '=' && s[i] != '"' && s[i] != '\''; i++) if (s[i] == ':') c = i;
-                return c < 0 && (s.StartsWith(@"\\") || s.Contains("\\")) ? "" : s.Substring(c + 1);
-            }
-        }
-        public bool IsClass => Parsed().ClassName != null && !Parsed().IsInstance;
-        public bool IsInstance => Parsed().IsInstance;
         public override string ToString() => path;
-        public ManagementPath Clone() => new ManagementPath(path);
-        object ICloneable.Clone() => Clone();
     }
 
-    public class ManagementScope : ICloneable
+    public class ManagementScope
     {
         public ManagementScope() : this(@"root\cimv2") { }
         public ManagementScope(string path) { Path = new ManagementPath(path); }
-        public ManagementScope(ManagementPath path) { Path = path ?? new ManagementPath(@"root\cimv2"); }
 
         public ManagementPath Path { get; set; }
         internal string Ns => string.IsNullOrEmpty(Path?.Path) ? ObjPath.DefaultNs : ObjPath.NormNs(Path.Path);
-        public bool IsConnected { get; private set; }
-        public void Connect() { Repo.RequireNs(Ns); IsConnected = true; }
-        public ManagementScope Clone() => new ManagementScope(Path?.Clone());
-        object ICloneable.Clone() => Clone();
+        public void Connect() => Repo.RequireNs(Ns);
     }
 
-    public abstract class ManagementQuery : ICloneable
+    public abstract class ManagementQuery
     {
         public virtual string QueryString { get; set; } = "";
-        public virtual string QueryLanguage { get; set; } = "WQL";
-        public abstract object Clone();
     }
 
     public class ObjectQuery : ManagementQuery
     {
         public ObjectQuery() { }
         public ObjectQuery(string query) { QueryString = query; }
-        public ObjectQuery(string language, string query) { QueryLanguage = language; QueryString = query; }
-        public override object Clone() => new ObjectQuery(QueryLanguage, QueryString);
     }
 
     public class WqlObjectQuery : ObjectQuery
     {
-        public WqlObjectQuery() { }
         public WqlObjectQuery(string query) : base(query) { }
-        public override string QueryLanguage { get => "WQL"; }
-        public override object Clone() => new WqlObjectQuery(QueryString);
     }
 
-    public class QualifierData
-    {
-        readonly WmiProp prop; readonly string name;
-        internal QualifierData(WmiProp prop, string name) { this.prop = prop; this.name = name; }
-        public string Name => name;
-        public object Value
-        {
-            get => prop.Qualifiers.TryGetValue(name, out var v) ? v : null;
-            set => QualifierDataCollection.Set(prop, name, value);
-        }
-    }
-
-    public class QualifierDataCollection : ICollection, IEnumerable
+    public class QualifierDataCollection
     {
         readonly WmiProp prop;
         internal QualifierDataCollection(WmiProp prop) { this.prop = prop; }
 
-        internal static void Set(WmiProp p, string name, object value)
+        public virtual void Add(string qualifierName, object qualifierValue)
         {
-            p.Qualifiers[name] = value;
-            if (string.Equals(name, "Key", StringComparison.OrdinalIgnoreCase)) p.Key = value is bool b ? b : Convert.ToBoolean(value, CultureInfo.InvariantCulture);
-        }
-
-        public virtual void Add(string qualifierName, object qualifierValue) => Set(prop, qualifierName, qualifierValue);
-        public virtual void Remove(string qualifierName)
-        {
-            prop.Qualifiers.Remove(qualifierName);
-            if (string.Equals(qualifierName, "Key", StringComparison.OrdinalIgnoreCase)) prop.Key = false;
-        }
-        public virtual QualifierData this[string qualifierName] => prop.Qualifiers.ContainsKey(qualifierName) ? new QualifierData(prop, qualifierName) : throw Err.NotFound();
-        public int Count => prop.Qualifiers.Count;
-        public bool IsSynchronized => false;
-        public object SyncRoot => this;
-        public void CopyTo(Array array, int index) { foreach (var q in All()) array.SetValue(q, index++); }
-        List<QualifierData> All() => prop.Qualifiers.Keys.Select(k => new QualifierData(prop, k)).ToList();
-        public QualifierDataEnumerator GetEnumerator() => new QualifierDataEnumerator(All());
-        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
-
-        public class QualifierDataEnumerator : IEnumerator
-        {
-            readonly List<QualifierData> items; int i = -1;
-            internal QualifierDataEnumerator(List<QualifierData> items) { this.items = items; }
-            public QualifierData Current => items[i];
-            object IEnumerator.Current => Current;
-            public bool MoveNext() => ++i < items.Count;
-            public void Reset() => i = -1;
+            prop.Qualifiers[qualifierName] = qualifierValue;
+            if (string.Equals(qualifierName, "Key", StringComparison.OrdinalIgnoreCase)) prop.Key = Convert.ToBoolean(qualifierValue, CultureInfo.InvariantCulture);
         }
     }
 
@@ -196,36 +122,28 @@ namespace System.Management
         public string Name => prop.Name;
         public CimType Type => prop.Type;
         public bool IsArray => prop.IsArray;
-        public bool IsLocal => true;
-        public string Origin => owner.Data.ClassName;
         public object Value { get => Cim.Out(prop.Value); set => prop.Value = Cim.Convert(value, prop.Type, prop.IsArray); }
         public QualifierDataCollection Qualifiers => new QualifierDataCollection(prop);
     }
 
-    public class PropertyDataCollection : ICollection, IEnumerable
+    public class PropertyDataCollection : IEnumerable
     {
         readonly ManagementBaseObject owner;
         internal PropertyDataCollection(ManagementBaseObject owner) { this.owner = owner; }
 
         List<PropertyData> All() => owner.Data.Props.Select(p => new PropertyData(owner, p)).ToList();
         public int Count => owner.Data.Props.Count;
-        public bool IsSynchronized => false;
-        public object SyncRoot => this;
         public virtual PropertyData this[string propertyName] => new PropertyData(owner, owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace));
 
         public void Add(string propertyName, CimType propertyType, bool isArray) => owner.Data.Add(propertyName, propertyType, isArray, null);
         public void Add(string propertyName, object propertyValue, CimType propertyType)
             => owner.Data.Add(propertyName, propertyType, propertyValue is Array && !(propertyValue is string), propertyValue);
-        public virtual void Add(string propertyName, object propertyValue)
-            => owner.Data.Add(propertyName, Cim.Infer(propertyValue, out bool arr), arr, propertyValue);
         public virtual void Remove(string propertyName)
         {
             var p = owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace);
             owner.Data.Props.Remove(p);
         }
 
-        public void CopyTo(Array array, int index) { foreach (var p in All()) array.SetValue(p, index++); }
-        public void CopyTo(PropertyData[] propertyArray, int index) => CopyTo((Array)propertyArray, index);
         public PropertyDataEnumerator GetEnumerator() => new PropertyDataEnumerator(All());
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
 
@@ -240,8 +158,7 @@ namespace System.Management
         }
     }
 
-    [Serializable]
-    public class ManagementBaseObject : Component, ICloneable
+    public class ManagementBaseObject : Component
     {
         internal WmiObj data;
         internal ManagementBaseObject(WmiObj data) { this.data = data; }
@@ -270,9 +187,6 @@ namespace System.Management
             }
         }
 
-        public object GetPropertyValue(string propertyName) => this[propertyName];
-        public void SetPropertyValue(string propertyName, object propertyValue) => this[propertyName] = propertyValue;
-
         public virtual ManagementPath ClassPath
         {
             get
@@ -281,11 +195,8 @@ namespace System.Management
                 return new ManagementPath(@"\\" + Environment.MachineName + @"\" + (d.Namespace ?? ObjPath.DefaultNs) + ":" + d.ClassName);
             }
         }
-
-        public virtual object Clone() => new ManagementBaseObject(Data.Clone());
     }
 
-    [Serializable]
     public class ManagementObject : ManagementBaseObject
     {
         internal string ns;           // namespace this object lives in
@@ -295,8 +206,6 @@ namespace System.Management
 
         public ManagementObject() : base(new WmiObj { Namespace = ObjPath.DefaultNs }) { ns = ObjPath.DefaultNs; bound = true; pathText = ""; }
         public ManagementObject(string path) : this(null, new ManagementPath(path), null) { }
-        public ManagementObject(ManagementPath path) : this(null, path, null) { }
-        public ManagementObject(string scopeString, string pathString, ObjectGetOptions options) : this(new ManagementScope(scopeString), new ManagementPath(pathString), options) { }
 
         public ManagementObject(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(null)
         {
@@ -416,16 +325,11 @@ namespace System.Management
         public override ManagementPath ClassPath => new ManagementPath(@"\\" + Environment.MachineName + @"\" + ns + ":" + MethodClass());
 
         public override string ToString() => Path.ToString();
-
-        public override object Clone() => new ManagementObject(Data.Clone(), ns) { pathText = pathText };
     }
 
-    [Serializable]
     public class ManagementClass : ManagementObject
     {
-        public ManagementClass() : base(new ManagementScope(), new ManagementPath(), null) { }
         public ManagementClass(string path) : base(null, new ManagementPath(path), null) { }
-        public ManagementClass(ManagementPath path) : base(null, path, null) { }
         public ManagementClass(string scope, string path, ObjectGetOptions options) : base(new ManagementScope(scope), new ManagementPath(path), options) { }
         public ManagementClass(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(scope, path, options) { }
         internal ManagementClass(WmiObj def, string ns) : base(def, ns) { }
@@ -447,20 +351,14 @@ namespace System.Management
             o.pathText = "";
             return o;
         }
-
-        public override object Clone() => new ManagementClass(Data.Clone(), ns);
     }
 
-    public class ManagementObjectCollection : ICollection, IEnumerable, IDisposable
+    public class ManagementObjectCollection : IEnumerable, IDisposable
     {
         readonly List<ManagementBaseObject> items;
         internal ManagementObjectCollection(List<ManagementBaseObject> items) { this.items = items; }
 
         public int Count => items.Count;
-        public bool IsSynchronized => false;
-        public object SyncRoot => this;
-        public void CopyTo(Array array, int index) { foreach (var o in items) array.SetValue(o, index++); }
-        public void CopyTo(ManagementBaseObject[] objectCollection, int index) => CopyTo((Array)objectCollection, index);
         public void Dispose() { }
         public ManagementObjectEnumerator GetEnumerator() => new ManagementObjectEnumerator(items);
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
@@ -480,11 +378,7 @@ namespace System.Management
     public class ManagementObjectSearcher : Component
     {
         public ManagementObjectSearcher() : this(new ManagementScope(), new ObjectQuery(), null) { }
-        public ManagementObjectSearcher(string queryString) : this(new ManagementScope(), new ObjectQuery(queryString), null) { }
-        public ManagementObjectSearcher(ObjectQuery query) : this(new ManagementScope(), query, null) { }
-        public ManagementObjectSearcher(string scope, string queryString) : this(new ManagementScope(scope), new ObjectQuery(queryString), null) { }
         public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query) : this(scope, query, null) { }
-        public ManagementObjectSearcher(string scope, string queryString, EnumerationOptions options) : this(new ManagementScope(scope), new ObjectQuery(queryString), options) { }
         public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query, EnumerationOptions options)
         {
             Scope = scope ?? new ManagementScope(); Query = query ?? new ObjectQuery(); Options = options ?? new EnumerationOptions();
