@@ -10,8 +10,10 @@ Imports Xunit
 <Collection("MidaTia")>
 Public Class RunSetupTests
 
+    Private Const DisplayKey As String = "SYSTEM\CurrentControlSet\Enum\Display"
+
     Private Shared Function Count(sNamespace As String, sQuery As String) As Integer
-        Using oSearcher As New ManagementObjectSearcher(sNamespace, sQuery)
+        Using oSearcher As New ManagementObjectSearcher(New ManagementScope(sNamespace), New ObjectQuery(sQuery))
             Return oSearcher.Get().Count
         End Using
     End Function
@@ -25,8 +27,10 @@ Public Class RunSetupTests
             "<Link>0</Link><NumSQL>1</NumSQL><SQLVersion1>CM16</SQLVersion1><SQLName1>{1}</SQLName1><SQL1>AAAAAAAAAAAAAAAAAAAAAA==</SQL1><SQLType1>P</SQLType1></Report>"
         Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe"),
               oSql = SqlServer("database" & vbTab & "ReportServer" & vbTab & "130", "object" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "V" & vbTab & "MonthlyReleaseVersion",
-                               "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810", "object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID"),
-              oDisplayKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Enum\Display")
+                               "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810", "object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID")
+            ' A monitor has been seen (the display key exists), as on a site server with a screen.
+            Dim bOwnDisplayKey = Registry.LocalMachine.OpenSubKey(DisplayKey) Is Nothing
+            Registry.LocalMachine.CreateSubKey(DisplayKey).Close()
             Try
                 File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/>" &
                     "<Item Path=""/ConfigMgr_ABC/" & sGuid & """ Type=""DataSource""/></Catalog>")
@@ -84,7 +88,7 @@ Public Class RunSetupTests
                 Assert.Contains("Setup complete.", Log())
                 Assert.Empty(DisplayFixture.Boxes)
             Finally
-                Registry.LocalMachine.DeleteSubKeyTree("SYSTEM\CurrentControlSet\Enum\Display")
+                If bOwnDisplayKey Then Registry.LocalMachine.DeleteSubKeyTree(DisplayKey, False)
             End Try
         End Using
     End Sub

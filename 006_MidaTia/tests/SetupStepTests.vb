@@ -204,7 +204,7 @@ Public Class SetupStepTests
     End Sub
 
     Private Shared Function Instances(sNamespace As String, sClass As String) As List(Of ManagementBaseObject)
-        Using oSearcher As New ManagementObjectSearcher(sNamespace, "select * from " & sClass)
+        Using oSearcher As New ManagementObjectSearcher(New ManagementScope(sNamespace), New ObjectQuery("select * from " & sClass))
             Return oSearcher.Get().Cast(Of ManagementBaseObject).ToList()
         End Using
     End Function
