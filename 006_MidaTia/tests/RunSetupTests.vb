@@ -2,15 +2,23 @@ Imports System.IO
 Imports System.Management
 Imports System.Reflection
 Imports System.Xml.Linq
+Imports System.Drawing
+Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Xunit
 
-''' <summary>The whole setup run as the wizard starts it once the licence page has passed: the site read by
-''' AssignVariables, the package read, the pages' choices made, then RunSetup on the stand-ins.</summary>
+''' <summary>The wizard once its licence page has passed (the site read by AssignVariables, as a valid key does): the
+''' next pages with their default choices and the reader account, ending in RunSetup on the stand-ins.</summary>
 <Collection("MidaTia")>
 Public Class RunSetupTests
 
-    Private Const DisplayKey As String = "SYSTEM\CurrentControlSet\Enum\Display"
+    ''' <summary>The site server's keys: site type and folder, inventory loader, a monitor seen, the wizard's own key.</summary>
+    Private ReadOnly msKeys() As String = {"SOFTWARE\Microsoft\SMS\Setup", "SOFTWARE\Microsoft\SMS\Components\SMS_Inventory_Data_Loader",
+                                          "SYSTEM\CurrentControlSet\Enum\Display", "Software\Ralrato\MidaTia"}
+
+    Private Shared Sub Click(oForm As Form, sHandler As String)
+        GetType(frmMain).GetMethod(sHandler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oForm, {oForm, EventArgs.Empty})
+    End Sub
 
     Private Shared Function Count(sNamespace As String, sQuery As String) As Integer
         Using oSearcher As New ManagementObjectSearcher(New ManagementScope(sNamespace), New ObjectQuery(sQuery))
@@ -19,18 +27,24 @@ Public Class RunSetupTests
     End Function
 
     <Fact>
-    Public Sub RunSetupLeavesMofPackagesQuerySqlReportsAndTrackingOnTheStandIns()
+    Public Sub WizardPagesAfterTheLicenceLeadToASetupRunWhoseResultsTheStandInsHold()
         Dim sDir = NewSite()
         Dim sGuid = "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
         Dim sRdl = "<Report><DataSources><DataSource Name=""CM""><DataSourceReference>" & sGuid & "</DataSourceReference></DataSource></DataSources></Report>"
-        Dim sReport = "<Report><Name>{0}</Name><NumRDL>1</NumRDL><RDL_Version1>CM16</RDL_Version1><RDL_FileName1>{0}</RDL_FileName1><Hidden>False</Hidden>" &
-            "<Link>0</Link><NumSQL>1</NumSQL><SQLVersion1>CM16</SQLVersion1><SQLName1>{1}</SQLName1><SQL1>AAAAAAAAAAAAAAAAAAAAAA==</SQL1><SQLType1>P</SQLType1></Report>"
+        Dim sReport = "<Report><Name>{0}</Name><NumRDL>1</NumRDL><RDL_Version1>CM12</RDL_Version1><RDL_FileName1>{0}</RDL_FileName1><Hidden>False</Hidden>" &
+            "<Link>0</Link><NumSQL>1</NumSQL><SQLVersion1>Both</SQLVersion1><SQLName1>{1}</SQLName1><SQL1>AAAAAAAAAAAAAAAAAAAAAA==</SQL1><SQLType1>P</SQLType1></Report>"
         Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe"),
               oSql = SqlServer("database" & vbTab & "ReportServer" & vbTab & "130", "object" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "V" & vbTab & "MonthlyReleaseVersion",
                                "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810", "object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID")
-            ' A monitor has been seen (the display key exists), as on a site server with a screen.
-            Dim bOwnDisplayKey = Registry.LocalMachine.OpenSubKey(DisplayKey) Is Nothing
-            Registry.LocalMachine.CreateSubKey(DisplayKey).Close()
+            Dim bOwnKeys = msKeys.Select(Function(k) Registry.LocalMachine.OpenSubKey(k) Is Nothing).ToArray()
+            Using oKey = Registry.LocalMachine.CreateSubKey(msKeys(0))
+                oKey.SetValue("Type", 1)
+                oKey.SetValue("Installation Directory", sDir & "\site")
+            End Using
+            Using oKey = Registry.LocalMachine.CreateSubKey(msKeys(1))
+                oKey.SetValue("Max MIF Size", 50000000)
+            End Using
+            Registry.LocalMachine.CreateSubKey(msKeys(2)).Close()
             Try
                 File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/>" &
                     "<Item Path=""/ConfigMgr_ABC/" & sGuid & """ Type=""DataSource""/></Catalog>")
@@ -44,8 +58,11 @@ Public Class RunSetupTests
                 SeedWmi("root/sms/site_ABC", "SMS_Query", "  QueryID : string key" & vbLf & "  Name : string" & vbLf & "  Comments : string" & vbLf & "  Expression : string" & vbLf &
                         "  LimitToCollectionID : string" & vbLf & "  TargetClassName : string" & vbLf)
                 SeedWmi("root/ccm", "SMS_Client", "  ClientVersion : string" & vbLf)
-                Directory.CreateDirectory(Path.Combine(sDir, "hinv"))
-                File.WriteAllText(Path.Combine(sDir, "hinv", "Configuration.mof"), "// site configuration" & vbCrLf)
+                Dim sHinv = Path.Combine(sDir, "site", "inboxes", "clifiles.src", "hinv")
+                Directory.CreateDirectory(sHinv)
+                File.WriteAllText(Path.Combine(sHinv, "Configuration.mof"), "// site configuration" & vbCrLf)
+                ' The wizard names it in both cases, one file on the site server's file system.
+                Process.Start("ln", "-s Configuration.mof """ & Path.Combine(sHinv, "configuration.mof") & """").WaitForExit()
                 Directory.CreateDirectory(Path.Combine(sDir, "bin", "ER"))
                 For Each sExe In {"ER-Computer", "ER-User"}
                     File.WriteAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"), "<add key=""LicenseKey"" value="""" />" & vbCrLf & "<add key=""CompanyName"" value="""" />")
@@ -53,21 +70,31 @@ Public Class RunSetupTests
                 MakePackage(sDir, "Reports/XML/Volumes.xml", "<EWR><Category>Volumes</Category><Reports>" & String.Format(sReport, "Volumes Summary", "rpt_Volumes") & "</Reports>" &
                             "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Volume0</ViewName><MOF_Edit>Class ESP_Volume {};</MOF_Edit></Mof1></smsdefMof></EWR>",
                             "Reports/XML/CD.xml", "<EWR><Category>Computer Details</Category><Reports>" & String.Format(sReport, "Computer Details", "rpt_CD") & "</Reports></EWR>",
-                            "Reports/Volumes/CM12/Volumes Summary.rdl", sRdl, "Reports/Computer Details/CM12/Computer Details.rdl", sRdl)
+                            "Reports/Volumes/CM07/Volumes Summary.rdl", sRdl, "Reports/Computer Details/CM07/Computer Details.rdl", sRdl)
                 Global.MidaTia.My.MySettings.Default("MidaTia_com_ralratodownloads_Tracker_Service") = "http://127.0.0.1:" & oServer.Port & "/Tracker_Service.svc"
                 gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gsComputerName = Environment.MachineName
 
                 GetType(LicenseKeyModule).GetMethod("AssignVariables", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
-                gbTrack = True
-                gbEditMof = True : gsSMSDefMof = sDir & "\hinv\configuration.mof" : gbConfigMOFExists = True
-                gbCreatePkg = True : gbCreateReports = True : gsSRSReaderAccount = "SITE\Report Readers"
-                ReadNewXMLFileFormat()
-                gsSRSConnect = {gsReportServerURI(1) & "/ReportService2010.asmx"}
-                gsSRSFolder = "ConfigMgr_ABC" : gsParentFolder = "MidaTia"
-                gsReports.AddRange({"Volumes-Volumes Summary", "Computer Details-Computer Details"})
+                Dim oForm = Global.MidaTia.My.MyProject.Forms.frmMain
+                oForm.Show()
 
-                RunSetup()
+                Click(oForm, "cmdNext1_Click")
+                Assert.True(oForm.pnl1a.Visible)
+                Assert.Equal({Color.Green, Color.Green, Color.Green}, {oForm.pnlSite.BackColor, oForm.pnlCM.BackColor, oForm.pnlMIF.BackColor})
+                Click(oForm, "cmdNext1a_Click")
+                Assert.True(oForm.pnl2.Visible)
+                oForm.txtSrsReader.Text = "SITE\Report Readers"
+                Click(oForm, "cmdNext2_Click")
+                Assert.True(oForm.pnl3.Visible)
+                Assert.Equal("ConfigMgr_ABC/MidaTia", oForm.txtSrsFolder.Text)
+                Click(oForm, "cmdNext3_Click")
+                Assert.True(oForm.pnl4.Visible)
+                Assert.Equal({"Computer Details", "Volumes"}, oForm.tvReports.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+                Click(oForm, "cmdNext4_Click")
+                Assert.True(oForm.pnl6.Visible)
+                oForm.Close()
 
+                Assert.Equal("K-123", Registry.LocalMachine.OpenSubKey(msKeys(3)).GetValue("LicenseKey"))
                 Assert.Equal(1, Count("root\sms\site_ABC", "select * from __MethodCall where Method = 'ImportInventoryReport'"))
                 Assert.Equal(2, Count("root\ccm", "select * from __MethodCall where Method = 'TriggerSchedule'"))
                 Assert.Equal(2, Count("root\sms\site_ABC", "select * from SMS_Package"))
@@ -88,7 +115,9 @@ Public Class RunSetupTests
                 Assert.Contains("Setup complete.", Log())
                 Assert.Empty(DisplayFixture.Boxes)
             Finally
-                If bOwnDisplayKey Then Registry.LocalMachine.DeleteSubKeyTree(DisplayKey, False)
+                For i = 0 To msKeys.Length - 1
+                    If bOwnKeys(i) Then Registry.LocalMachine.DeleteSubKeyTree(msKeys(i), False)
+                Next
             End Try
         End Using
     End Sub
