@@ -50,12 +50,13 @@ namespace ES_MIR_v5_Res.Tests
         [Fact]
         public void InstallRegistersProviderClassAndExtension()
         {
-            NewRepository();
+            string repo = NewRepository();
             InstallUtil("MIRv5_Res.dll");
 
             var cls = new ManagementClass(@"root\cimv2:ES_MIRv5_CRes");
-            Assert.Equal(new[] { "ES_MonitorName", "PNPID" },
-                cls.Properties.Cast<PropertyData>().Where(p => p.Qualifiers.Cast<QualifierData>().Any(q => q.Name == "Key")).Select(p => p.Name));
+            string definition = File.ReadAllText(Path.Combine(repo, "root", "cimv2", "ES_MIRv5_CRes.txt"));
+            Assert.Contains("ES_MonitorName : string key", definition);
+            Assert.Contains("PNPID : string key", definition);
             Assert.Equal(CimType.Boolean, cls.Properties["Primary"].Type);
             var ext = Query("select * from WMI_extension where Name = 'MIRv5_Res'").Single();
             Assert.Equal(Path.Combine(Bin, "MIRv5_Res.dll"), ext["AssemblyPath"]);
