@@ -59,8 +59,15 @@ namespace QuaviVel
             configIO.ReadStringArrayFromConfig("SecurityGroups", ref secGroups);
             List<string> secGroupSIDs = new List<string>();
             foreach (string group in secGroups)
-                if (group.Trim() != string.Empty)
-                    secGroupSIDs.Add(WmiOps.GetSIDFromUser(group.Trim()));
+            {
+                if (group.Trim() == string.Empty) continue;
+                // Where names cannot be looked up (no account management assembly), the entry is
+                // used as given, as GetSIDFromUser does with a name it cannot resolve.
+                string sid = group.Trim();
+                try { sid = WmiOps.GetSIDFromUser(sid); }
+                catch (Exception ex) { Logger.AddLine("GetSIDFromUser: " + ex.Message, 3); }
+                secGroupSIDs.Add(sid);
+            }
             string[] secGroupSIDArray = secGroupSIDs.ToArray();
 
             EWR_Plus.Run(ref licenseKeyValue, ref companyNameValue, ref modulesConfigCheck, ref secGroupSIDArray);

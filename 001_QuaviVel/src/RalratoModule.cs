@@ -1890,12 +1890,13 @@ namespace QuaviVel {
             try {
                 foreach (string nReg in names) {
                     // Only these three subkeys are component lists. Any other subkey under
-                    // Instance Names is ignored.
-                    if (nReg == "OLAP") {
+                    // Instance Names is ignored. Key names compare in any case, as the registry
+                    // does (Mono's returns them lower-cased).
+                    if (nReg.ToUpper() == "OLAP") {
                         componentType = "Analysis Services";
-                    } else if (nReg == "RS") {
+                    } else if (nReg.ToUpper() == "RS") {
                         componentType = "Reporting Services";
-                    } else if (nReg == "SQL") {
+                    } else if (nReg.ToUpper() == "SQL") {
                         componentType = "SQL Server";
                     } else {
                         continue;
@@ -2242,7 +2243,7 @@ namespace QuaviVel {
                     Logger.AddVLine("............Found: " + name, 1);
                     // Only database engine instances are returned. OLAP and RS are left out
                     // because they have no sysdatabases to read.
-                    if (name == "SQL") {
+                    if (name.ToUpper() == "SQL") {
                         string innerPath = mPath + "\\" + name;
                         param[1] = innerPath;
                         string[] innerNames = null;
