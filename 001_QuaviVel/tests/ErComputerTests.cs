@@ -222,14 +222,30 @@ namespace QuaviVel.Tests
         }
 
         [Fact]
-        public void DatabaseModuleWritesTheDatabasesOfTheSqlServerProvider()
+        public void DatabaseModuleWritesTheDatabasesOfTheSqlProviderAndOfEachSqlService()
         {
             Registry.LocalMachine.DeleteSubKeyTree(@"Software\Microsoft\Microsoft SQL Server", false);
             SetValues(Registry.LocalMachine, @"Software\Microsoft\Microsoft SQL Server\Instance Names");
             SetValues(Registry.LocalMachine, @"Software\Wow6432Node\Microsoft\Microsoft SQL Server\Instance Names");
-            Repository(("root/MicrosoftSQLServer", Cls("MSSQL_Database", "SQLServerName key,Name key,CompatibilityLevel:uint32", M + "|master|150", M + "|Sales|130")));
-            Collect(RalratoModuleType.ESP_Database);
-            Assert.Equal(new[] { M + "|master|150", M + "|Sales|130" }, Rows("ESP_Database", "SQLServerName", "DatabaseName", "CompatibilityLevel"));
+            string repo = Repository(("root/MicrosoftSQLServer", Cls("MSSQL_Database", "SQLServerName key,Name key,CompatibilityLevel:uint32", M + "|master|150", M + "|Sales|130")),
+                ("root/Microsoft/SqlServer/ComputerManagement15", Cls("SqlServiceAdvancedProperty", "ServiceName key,PropertyName key,PropertyStrValue", "MSSQLSERVER|SKUNAME|Developer Edition")));
+            // The SQL stand-in answers the default instance ("." on port 1433) from its catalog.
+            Directory.CreateDirectory(repo + "-sql");
+            File.WriteAllText(Path.Combine(repo + "-sql", "catalog.txt"), "database\tmaster\t150\ndatabase\tInventory\t140\n");
+            File.WriteAllText(Path.Combine(repo + "-sql", "ntlm.txt"), "WORKGROUP:reporter:secret\n");
+            Environment.SetEnvironmentVariable("NTLM_USER_FILE", Path.Combine(repo + "-sql", "ntlm.txt"));
+            var start = new ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/sqlserver/bin/Debug/SqlServerStandIn.exe")
+                + "\" 1433 \"" + repo + "-sql\"") { UseShellExecute = false, RedirectStandardOutput = true };
+            using (Process sql = Process.Start(start))
+            {
+                try
+                {
+                    sql.StandardOutput.ReadLine();
+                    Collect(RalratoModuleType.ESP_Database);
+                }
+                finally { sql.Kill(); }
+            }
+            Assert.Equal(new[] { ".|Inventory|140", ".|master|150", M + "|master|150", M + "|Sales|130" }, Rows("ESP_Database", "SQLServerName", "DatabaseName", "CompatibilityLevel"));
             Assert.Equal("Success", Status("ESP_Database"));
         }
 
