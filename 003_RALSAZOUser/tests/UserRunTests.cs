@@ -103,6 +103,7 @@ namespace RALSAZO_User.Tests
                 string.Concat(Enum.GetNames(typeof(RalratoModuleType)).Select(m => "<add key=\"" + m + "\" value=\"true\"/>")) + "</appSettings></configuration>");
             ProcessStartInfo start = new ProcessStartInfo("xvfb-run", "-a mono \"" + Path.Combine(run, "ER-User.exe") + "\" -a") { UseShellExecute = false };
             start.EnvironmentVariables["WMI_REPOSITORY"] = Repository;
+            start.EnvironmentVariables["TMPDIR"] = run;
             using (Process p = Process.Start(start))
             {
                 p.WaitForExit();
