@@ -250,12 +250,12 @@ namespace QuaviVel.Tests
         }
 
         [Fact]
-        public void ShareModuleWritesSharesWithTheirTypeNames()
+        public void ShareModuleWritesSharesWithTheirTypeNamesAndCountsAnUnknownTypeOnTheStatusRow()
         {
-            Repository(("root/cimv2", Cls("Win32_Share", "Name key,Caption,Path,Type:uint32", "Data|Data files|D:\\Data|0", "C$|Default share|C:\\|2147483648")));
+            Repository(("root/cimv2", Cls("Win32_Share", "Name key,Caption,Path,Type:uint32", "Data|Data files|D:\\Data|0", "C$|Default share|C:\\|2147483648", "Odd|Odd|D:\\Odd|7")));
             Collect(RalratoModuleType.ESP_Share);
-            Assert.Equal(new[] { "C$|C:\\|Disk Drive Admin", "Data|D:\\Data|Disk Drive" }, Rows("ESP_Share", "Name", "Path", "Type"));
-            Assert.Equal("Success", Status("ESP_Share"));
+            Assert.Equal(new[] { "C$|C:\\|Disk Drive Admin", "Data|D:\\Data|Disk Drive", "Odd|D:\\Odd|[Not Available]" }, Rows("ESP_Share", "Name", "Path", "Type"));
+            Assert.StartsWith("Error 1 of 1: ESP_ShareDetails: ", Status("ESP_Share"));
         }
 
         [Fact]
