@@ -13,7 +13,7 @@ Public Class DisplayFixture
     Public Shared ReadOnly Boxes As New List(Of String)
 
     Public Sub New()
-        moXvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        moXvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -nolisten tcp -noreset") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
         Environment.SetEnvironmentVariable("DISPLAY", ":" & moXvfb.StandardOutput.ReadLine())
         Dim t As New Thread(AddressOf AnswerBoxes) With {.IsBackground = True}
         t.Start()
