@@ -14,6 +14,7 @@ Public Class DisplayFixture
 
     Public Sub New()
         moXvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -nolisten tcp -noreset") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        moXvfb.BeginErrorReadLine()
         Environment.SetEnvironmentVariable("DISPLAY", ":" & moXvfb.StandardOutput.ReadLine())
         Dim t As New Thread(AddressOf AnswerBoxes) With {.IsBackground = True}
         t.Start()
