@@ -72,7 +72,6 @@ Module InterfaceModule
         Dim oScope As ManagementScope
         Dim oSearcher As ManagementObjectSearcher
         Dim i As Integer
-        Dim iFirst As Integer = giMonCount + 1
 
         Try
             AddLine("Reading ES_MIRv5 on: " & gsClient, 1)
@@ -130,7 +129,7 @@ Module InterfaceModule
         Try
             oSearcher = New ManagementObjectSearcher(oScope, New ObjectQuery("SELECT * FROM ES_MIRv5_CRes"))
             For Each oRes As ManagementObject In oSearcher.Get()
-                For i = iFirst To giMonCount
+                For i = 0 To giMonCount
                     If goMon(i).ES_MonitorName = WMIValue(oRes, "ES_MonitorName") And goMon(i).PNPID = WMIValue(oRes, "PNPID") Then
                         With goMon(i)
                             .CurResX = WMIValue(oRes, "Current_HorizRes")
