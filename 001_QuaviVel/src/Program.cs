@@ -12,31 +12,20 @@ namespace QuaviVel
         static int Main(string[] args)
         {
             Logger.Initialize(false);
-            Logger.AddLine("================", 1);
-            Logger.AddLine("Reading config file.", 1);
             ConfigIO configIO = new ConfigIO();
 
             bool verboseValue = false;
             configIO.ReadBoolFromConfig("Verbose", ref verboseValue);
+            // The command line can only turn Verbose on, never off.
             foreach (string arg in args)
-            {
-                // The command line can only turn Verbose on, never off.
                 if (arg.ToLower() == "-v" || arg.ToLower() == "/v" || arg.ToLower() == "-verbose" || arg.ToLower() == "/verbose")
-                {
                     verboseValue = true;
-                    Logger.AddLine("Command-line override: Verbose", 1);
-                }
-            }
             Logger.Verbose = verboseValue;
 
-            foreach (string arg in args)
+            if (Array.Exists(args, arg => arg.ToLower() == "/uninstall"))
             {
-                if (arg.ToLower() == "/uninstall" || arg.ToLower() == "-uninstall")
-                {
-                    WmiOps.UninstallNamespace();
-                    Logger.AddLogOutro();
-                    return Environment.ExitCode;
-                }
+                WmiOps.UninstallNamespace();
+                return Environment.ExitCode;
             }
 
             string licenseKeyValue = string.Empty;
@@ -60,10 +49,10 @@ namespace QuaviVel
             List<string> secGroupSIDs = new List<string>();
             foreach (string group in secGroups)
             {
-                if (group.Trim() == string.Empty) continue;
+                string sid = group.Trim();
+                if (sid == string.Empty) continue;
                 // Where names cannot be looked up (no account management assembly), the entry is
                 // used as given, as GetSIDFromUser does with a name it cannot resolve.
-                string sid = group.Trim();
                 try { sid = WmiOps.GetSIDFromUser(sid); }
                 catch (Exception ex) { Logger.AddLine("GetSIDFromUser: " + ex.Message, 3); }
                 secGroupSIDs.Add(sid);

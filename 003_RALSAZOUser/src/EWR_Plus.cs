@@ -224,7 +224,6 @@ namespace RALSAZO_User
 
         private static void DeleteCurrentUserInstances(ManagementClass mc)
         {
-            Logger.AddLine("Deleting '" + Logger.CurrentUser + "' instances of '" + (mc == null ? "" : mc.Path.ToString()) + "'.", 1);
             WmiOps.DeleteWmiInstancesWithMatchingProperties(mc, new string[] { "UserDomain", "UserName" }, new object[] { Logger.CurrentUserDomain, Logger.CurrentUserName });
         }
 
@@ -246,9 +245,6 @@ namespace RALSAZO_User
                     break;
                 case RalratoModuleType.ESP_UserDrive:
                     data = RalratoModule.ESP_UserDriveDetails(ref UserDriveInstances);
-                    break;
-                default:
-                    Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": Invalid WMI module '" + m.ToString() + "'.", 2);
                     break;
             }
 

@@ -21,8 +21,7 @@ namespace RALSAZO_User
             {
                 ListViewItem item = new ListViewItem(moduleType.ToString());
                 ManagementObject status = null;
-                if (EWR_Plus.EWR5Objects != null)
-                    EWR_Plus.EWR5Objects.TryGetValue(moduleType.ToString(), out status);
+                EWR_Plus.EWR5Objects.TryGetValue(moduleType.ToString(), out status);
                 foreach (string property in new string[] { "Enabled", "License", "Error" })
                 {
                     object value = null;
