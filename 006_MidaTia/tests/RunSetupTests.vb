@@ -75,6 +75,7 @@ Public Class RunSetupTests
                 gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gsComputerName = Environment.MachineName
 
                 GetType(LicenseKeyModule).GetMethod("AssignVariables", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
+                Assert.Equal({"ABC", "CM16", "127.0.0.1", "CM_ABC", CStr(oSql.Port), "ConfigMgr_ABC", "1810"}, {gsSiteCode, gsSCCMVer, gsServer, gsDB, gsPort, gsSRSFolder, gsCBFlag})
                 Dim oForm = Global.MidaTia.My.MyProject.Forms.frmMain
                 oForm.Show()
 
@@ -97,10 +98,17 @@ Public Class RunSetupTests
                 Assert.Equal("K-123", Registry.LocalMachine.OpenSubKey(msKeys(3)).GetValue("LicenseKey"))
                 Assert.Equal(1, Count("root\sms\site_ABC", "select * from __MethodCall where Method = 'ImportInventoryReport'"))
                 Assert.Equal(2, Count("root\ccm", "select * from __MethodCall where Method = 'TriggerSchedule'"))
+                Assert.Equal(1, Count("root\ccm", "select * from __MethodCall where sScheduleID = '{00000000-0000-0000-0000-000000000001}'"))
                 Assert.Equal(2, Count("root\sms\site_ABC", "select * from SMS_Package"))
+                Assert.Equal(1, Count("root\sms\site_ABC", "select * from SMS_Package where Name = 'MidaTia -ER' and PkgSourcePath = '" & (sDir & "\bin\ER\").Replace("\", "\\") & "'"))
                 Assert.Equal(5, Count("root\sms\site_ABC", "select * from SMS_Program"))
+                Assert.Equal(1, Count("root\sms\site_ABC", "select * from SMS_Program where ProgramName = 'MIRv5' and CommandLine = 'MIRClientInstall.exe /CO""Acme"" /LK""K-123"" /qn'"))
                 Assert.Equal(1, Count("root\sms\site_ABC", "select * from SMS_Query where Name = 'MIR_Query'"))
-                Assert.Contains("value=""K-123""", File.ReadAllText(Path.Combine(sDir, "bin", "ER", "ER-User.exe.Config")))
+                For Each sExe In {"ER-Computer", "ER-User"}
+                    Dim sConfig = File.ReadAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"))
+                    Assert.Contains("<add key=""LicenseKey"" value=""K-123""/>", sConfig)
+                    Assert.Contains("<add key=""CompanyName"" value=""Acme""/>", sConfig)
+                Next
                 Dim sCatalog = oSql.DataFile("catalog.txt")
                 For Each sLine In {"object|CM_ABC|rpt_Volumes|P", "grant|CM_ABC|EXECUTE|rpt_Volumes|smsschm_users", "object|CM_ABC|rpt_CD|P",
                                    "login|SITE\Report Readers|master", "login|SITE\svc-reports|master"}

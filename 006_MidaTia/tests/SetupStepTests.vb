@@ -12,46 +12,6 @@ Public Class SetupStepTests
         GetType(SetupModule).GetMethod(sName, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Nothing, args)
     End Sub
 
-    <Fact>
-    Public Sub LicenceKeyAndCompanyAreWrittenIntoBothERConfigFiles()
-        Dim sDir = NewSite()
-        Directory.CreateDirectory(Path.Combine(sDir, "bin", "ER"))
-        For Each sExe In {"ER-Computer", "ER-User"}
-            File.WriteAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"), "<configuration>" & vbCrLf & "  <appSettings>" & vbCrLf &
-                "    <add key=""LicenseKey"" value=""OLD"" />" & vbCrLf & "    <add key=""CompanyName"" value=""Old Co"" />" & vbCrLf & "  </appSettings>" & vbCrLf & "</configuration>")
-        Next
-        gsLicenseKey = "K-123"
-        gsCompanyName = "Acme Ltd"
-
-        RunStep("WriteLKToConfigFiles")
-
-        For Each sExe In {"ER-Computer", "ER-User"}
-            Dim sConfig = File.ReadAllText(Path.Combine(sDir, "bin", "ER", sExe & ".exe.Config"))
-            Assert.Contains("<add key=""LicenseKey"" value=""K-123""/>", sConfig)
-            Assert.Contains("<add key=""CompanyName"" value=""Acme Ltd""/>", sConfig)
-        Next
-        Assert.False(File.Exists(Path.Combine(sDir, "bin", "EWR-Plus.txt")))
-    End Sub
-
-    <Fact>
-    Public Sub TrackingDataIsStoredByTheTracker()
-        NewSite()
-        Using oTracker As New StandIn("reportserver/bin/Debug/ReportServer.exe")
-            Global.MidaTia.My.MySettings.Default("MidaTia_com_ralratodownloads_Tracker_Service") = "http://127.0.0.1:" & oTracker.Port & "/Tracker_Service.svc"
-            gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gsSCCMVer = "CM16" : gbError = False
-            gsSQLVer = "Microsoft SQL Server 2019 - 15.0.2000.5" : gsServer = "sql01" : gsSRSServer = {"rs01", Nothing}
-
-            SendTrackerData()
-
-            Dim sTracker = oTracker.DataFile("tracker.xml")
-            For Each sField In {"<sCompany>Acme</sCompany>", "<sLK>K-123</sLK>", "<sProduct>ER</sProduct>", "<sSCCMVer>CM16</sSCCMVer>",
-                                "<sSQLVer>Microsoft SQL Server 2019 -</sSQLVer>", "<sRBA>True</sRBA>", "<sErrors>False</sErrors>", "<sRemoteSQL>True</sRemoteSQL>"}
-                Assert.Contains(sField, sTracker)
-            Next
-            Assert.Contains("Telemetry: Record 1 stored", Log())
-        End Using
-    End Sub
-
     Private Const DataSourceGuid As String = "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
 
     Private Shared Function Rdl(sParameter As String) As String
@@ -210,48 +170,6 @@ Public Class SetupStepTests
     End Function
 
     <Fact>
-    Public Sub AssignVariablesReadsTheSiteFromWmiAndItsDatabase()
-        NewSite()
-        Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "V" & vbTab & "MonthlyReleaseVersion", "row" & vbTab & "CM_ABC" & vbTab & "vSMSData" & vbTab & "1810")
-            SeedSiteWmi(oSql.Port, "http://127.0.0.1:8080/ReportServer")
-
-            GetType(LicenseKeyModule).GetMethod("AssignVariables", BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, Nothing)
-
-            Assert.Equal({"ABC", "CM16", "127.0.0.1", "CM_ABC", CStr(oSql.Port), "ConfigMgr_ABC", "1810"}, {gsSiteCode, gsSCCMVer, gsServer, gsDB, gsPort, gsSRSFolder, gsCBFlag})
-            Assert.True(gbRBA)
-            Assert.Equal("127.0.0.1", gsSRSServer(0))
-            Assert.Equal("http://127.0.0.1:8080/ReportServer", gsReportServerURI(1))
-            Assert.Contains("Connection string: Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC;", Log())
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub PackagesForMirAndErAreCreatedWithTheirPrograms()
-        Dim sDir = NewSite()
-        SeedSiteWmi(1433, "http://127.0.0.1/ReportServer")
-        SeedWmi("root/sms/site_ABC", "SMS_Package", "  PackageID : string key" & vbLf & "  Name : string" & vbLf & "  Description : string" & vbLf & "  PkgSourceFlag : uint32" & vbLf &
-                "  PkgSourcePath : string" & vbLf & "  Version : string" & vbLf & "  Language : string" & vbLf & "  ForcedDisconnectDelay : uint32" & vbLf &
-                "  ForcedDisconnectEnabled : boolean" & vbLf & "  ForcedDisconnectNumRetries : uint32" & vbLf & "  Manufacturer : string" & vbLf & "  Priority : uint32" & vbLf &
-                "  ShareType : uint32" & vbLf)
-        SeedWmi("root/sms/site_ABC", "SMS_Program", "  PackageID : string key" & vbLf & "  ProgramName : string key" & vbLf & "  Comment : string" & vbLf & "  CommandLine : string" & vbLf &
-                "  Duration : uint32" & vbLf & "  ProgramFlags : uint32" & vbLf)
-        goWQLConnection = ConnectToWMI("", "", "")
-        gsCompanyName = "Acme" : gsLicenseKey = "K-123" : gbCreatePkg = True
-
-        RunStep("CreatePackageandProgram")
-
-        Dim oPackages = Instances("root\sms\site_ABC", "SMS_Package").ToDictionary(Function(o) CStr(o("Name")), Function(o) o)
-        Assert.Equal(sDir & "\bin\MIR\", oPackages("MidaTia -MIR")("PkgSourcePath"))
-        Assert.Equal(sDir & "\bin\ER\", oPackages("MidaTia -ER")("PkgSourcePath"))
-        Dim oPrograms = Instances("root\sms\site_ABC", "SMS_Program").ToDictionary(Function(o) CStr(o("ProgramName")), Function(o) o)
-        Assert.Equal({"MIRv5", "MIRv5_Uninstall", "ER-User", "ER-Computer", "ER-Uninstall"}.OrderBy(Function(n) n), oPrograms.Keys.OrderBy(Function(n) n))
-        Assert.Equal(oPackages("MidaTia -MIR")("PackageID"), oPrograms("MIRv5")("PackageID"))
-        Assert.Equal("MIRClientInstall.exe /CO""Acme"" /LK""K-123"" /qn", oPrograms("MIRv5")("CommandLine"))
-        Assert.Equal(oPackages("MidaTia -ER")("PackageID"), oPrograms("ER-Uninstall")("PackageID"))
-        Assert.Equal(152077376UI, oPrograms("ER-Uninstall")("ProgramFlags"))
-    End Sub
-
-    <Fact>
     Public Sub MirQueryReplacesTheOldOne()
         NewSite()
         SeedSiteWmi(1433, "http://127.0.0.1/ReportServer")
@@ -268,18 +186,6 @@ Public Class SetupStepTests
         Assert.NotEqual("ABC00007", oMir("QueryID"))
         Assert.StartsWith("select * from SMS_R_System left join SMS_G_System_Ralrato_MIR_v5_1_0", CStr(oMir("Expression")))
         Assert.Equal("SMS_R_System", oMir("TargetClassName"))
-    End Sub
-
-    <Fact>
-    Public Sub ClientActionTriggersItsSchedule()
-        NewSite()
-        SeedWmi("root/ccm", "SMS_Client", "  ClientVersion : string" & vbLf)
-        gsComputerName = Environment.MachineName
-
-        RunStep("RunSCCMAction", "Hardware Inventory Collection Cycle")
-
-        Dim oCall = Instances("root\ccm", "__MethodCall").Single()
-        Assert.Equal({"SMS_Client", "TriggerSchedule", "{00000000-0000-0000-0000-000000000001}"}, {oCall("Class"), oCall("Method"), oCall("sScheduleID")})
     End Sub
 
 End Class

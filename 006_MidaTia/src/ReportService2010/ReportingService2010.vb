@@ -15,8 +15,7 @@ Namespace ReportService2010
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1055.0"),  _
      System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.ComponentModel.DesignerCategoryAttribute("code"),  _
-     System.Web.Services.WebServiceBindingAttribute(Name:="ReportingService2010Soap", [Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer"),  _
-     System.Xml.Serialization.XmlIncludeAttribute(GetType(DataSourceDefinitionOrReference))>  _
+     System.Web.Services.WebServiceBindingAttribute(Name:="ReportingService2010Soap", [Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class ReportingService2010
         Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
 
@@ -77,22 +76,13 @@ Namespace ReportService2010
         End Sub
     End Class
 
-    '''<remarks/>
+    ''' <summary>
+    ''' The item a call returns; the callers read none of its fields.
+    ''' </summary>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.7.3394.0"),  _
      System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class CatalogItem
-        Public ID As String
-        Public Name As String
-        Public Path As String
-        Public TypeName As String
-        Public Description As String
-        Public Hidden As Boolean
-        <System.Xml.Serialization.XmlIgnoreAttribute()> Public HiddenSpecified As Boolean
-        Public CreationDate As Date
-        <System.Xml.Serialization.XmlIgnoreAttribute()> Public CreationDateSpecified As Boolean
-        Public ModifiedDate As Date
-        <System.Xml.Serialization.XmlIgnoreAttribute()> Public ModifiedDateSpecified As Boolean
     End Class
 
     '''<remarks/>
@@ -109,47 +99,18 @@ Namespace ReportService2010
      System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class Warning
-        Public Code As String
-        Public Severity As String
-        Public ObjectName As String
-        Public ObjectType As String
         Public Message As String
     End Class
 
     ''' <summary>
-    ''' A report's data source: its Item is an embedded definition, a reference to a shared data
-    ''' source, or (when the reference points nowhere) an invalid reference.
+    ''' A report's data source as the callers set it: a reference to a shared data source.
     ''' </summary>
     <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.7.3394.0"),  _
      System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class DataSource
         Public Name As String
-        <System.Xml.Serialization.XmlElementAttribute("DataSourceDefinition", GetType(DataSourceDefinition)),  _
-         System.Xml.Serialization.XmlElementAttribute("DataSourceReference", GetType(DataSourceReference)),  _
-         System.Xml.Serialization.XmlElementAttribute("InvalidDataSourceReference", GetType(InvalidDataSourceReference))>  _
-        Public Item As DataSourceDefinitionOrReference
-    End Class
-
-    '''<remarks/>
-    <System.Xml.Serialization.XmlIncludeAttribute(GetType(InvalidDataSourceReference)),  _
-     System.Xml.Serialization.XmlIncludeAttribute(GetType(DataSourceReference)),  _
-     System.Xml.Serialization.XmlIncludeAttribute(GetType(DataSourceDefinition)),  _
-     System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.7.3394.0"),  _
-     System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
-    Public Class DataSourceDefinitionOrReference
-    End Class
-
-    '''<remarks/>
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.7.3394.0"),  _
-     System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
-    Public Class DataSourceDefinition
-        Inherits DataSourceDefinitionOrReference
-        Public Extension As String
-        Public ConnectString As String
-        Public CredentialRetrieval As CredentialRetrievalEnum
+        <System.Xml.Serialization.XmlElementAttribute("DataSourceReference")> Public Item As DataSourceReference
     End Class
 
     '''<remarks/>
@@ -157,16 +118,7 @@ Namespace ReportService2010
      System.SerializableAttribute(),  _
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class DataSourceReference
-        Inherits DataSourceDefinitionOrReference
         Public Reference As String
-    End Class
-
-    '''<remarks/>
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.7.3394.0"),  _
-     System.SerializableAttribute(),  _
-     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
-    Public Class InvalidDataSourceReference
-        Inherits DataSourceDefinitionOrReference
     End Class
 
     ''' <summary>
@@ -178,162 +130,49 @@ Namespace ReportService2010
      System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://schemas.microsoft.com/sqlserver/reporting/2010/03/01/ReportServer")>  _
     Public Class ItemParameter
         Public Name As String
-        Public ParameterTypeName As String
         Public Prompt As String
         Public PromptUser As Boolean
         <System.Xml.Serialization.XmlArrayItemAttribute("Value")> Public DefaultValues() As String
     End Class
 
-    ' Completion data for the asynchronous calls whose handlers Reference.vb declares.
-    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.6.1055.0"),  _
-     System.Diagnostics.DebuggerStepThroughAttribute(),  _
-     System.ComponentModel.DesignerCategoryAttribute("code")>  _
-    Public Class CreateCatalogItemCompletedEventArgs
-        Inherits System.ComponentModel.AsyncCompletedEventArgs
-
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(exception, cancelled, userState)
-            Me.results = results
-        End Sub
-
-        Public ReadOnly Property Result() As CatalogItem
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),CatalogItem)
-            End Get
-        End Property
-
-        Public ReadOnly Property Warnings() As Warning()
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(1),Warning())
-            End Get
-        End Property
-    End Class
-
-    '''<remarks/>
-    Public Class CreateFolderCompletedEventArgs
-        Inherits System.ComponentModel.AsyncCompletedEventArgs
-
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(exception, cancelled, userState)
-            Me.results = results
-        End Sub
-
-        Public ReadOnly Property Result() As CatalogItem
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),CatalogItem)
-            End Get
-        End Property
-    End Class
-
-    '''<remarks/>
-    Public Class CreateDataSourceCompletedEventArgs
-        Inherits CreateFolderCompletedEventArgs
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Completion data of the calls that return a String (an ID) and possibly warnings.
-    ''' </summary>
-    Public Class StringResultCompletedEventArgs
-        Inherits System.ComponentModel.AsyncCompletedEventArgs
-
-        Private results() As Object
-
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(exception, cancelled, userState)
-            Me.results = results
-        End Sub
-
-        Public ReadOnly Property Result() As String
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),String)
-            End Get
-        End Property
-
-        Public ReadOnly Property Warnings() As Warning()
-            Get
-                Me.RaiseExceptionIfNecessary
-                If Me.results.Length < 2 Then Return Nothing
-                Return CType(Me.results(1),Warning())
-            End Get
-        End Property
-    End Class
-
-    '''<remarks/>
+    ' Completion data of the asynchronous calls whose handlers Reference.vb declares; this proxy makes no such calls.
     Public Class CreateReportEditSessionCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
+        Inherits System.EventArgs
     End Class
 
-    '''<remarks/>
     Public Class CreateCacheRefreshPlanCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
+        Inherits System.EventArgs
     End Class
 
-    '''<remarks/>
-    Public Class CreateDataDrivenSubscriptionCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
+    Public Class CreateCatalogItemCompletedEventArgs
+        Inherits System.EventArgs
     End Class
 
-    '''<remarks/>
-    Public Class CreateItemHistorySnapshotCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
-    End Class
-
-    '''<remarks/>
-    Public Class CreateScheduleCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
-    End Class
-
-    '''<remarks/>
-    Public Class CreateSubscriptionCompletedEventArgs
-        Inherits StringResultCompletedEventArgs
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(results, exception, cancelled, userState)
-        End Sub
-    End Class
-
-    '''<remarks/>
     Public Class CancelJobCompletedEventArgs
-        Inherits System.ComponentModel.AsyncCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
 
-        Private results() As Object
+    Public Class CreateDataDrivenSubscriptionCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
 
-        Friend Sub New(ByVal results() As Object, ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
-            MyBase.New(exception, cancelled, userState)
-            Me.results = results
-        End Sub
+    Public Class CreateDataSourceCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
 
-        Public ReadOnly Property Result() As Boolean
-            Get
-                Me.RaiseExceptionIfNecessary
-                Return CType(Me.results(0),Boolean)
-            End Get
-        End Property
+    Public Class CreateFolderCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
+
+    Public Class CreateItemHistorySnapshotCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
+
+    Public Class CreateScheduleCompletedEventArgs
+        Inherits System.EventArgs
+    End Class
+
+    Public Class CreateSubscriptionCompletedEventArgs
+        Inherits System.EventArgs
     End Class
 End Namespace
