@@ -30,13 +30,6 @@ namespace ReportServerStandIn
         static readonly XNamespace T = "http://tempuri.org/";
         static readonly XNamespace Xsi = "http://www.w3.org/2001/XMLSchema-instance";
 
-        // The system-level operations granted when catalog.xml names none (<SystemPermission> elements).
-        static readonly string[] AllSystemOperations = {
-            "Create Roles", "Delete Roles", "Read Role Properties", "Update Role Properties",
-            "Read System Properties", "Update System Properties", "Read System Security Policies",
-            "Update System Security Policies", "Create Schedules", "Delete Schedules", "Read Schedules",
-            "Update Schedules", "List Jobs", "Cancel Jobs", "Execute Report Definitions", "Generate Events" };
-
         static string dataDir;
 
         static int Main(string[] args)
@@ -47,7 +40,6 @@ namespace ReportServerStandIn
                 return 2;
             }
             dataDir = System.IO.Path.GetFullPath(args[1]);
-            Directory.CreateDirectory(System.IO.Path.Combine(dataDir, "definitions"));
             var listener = new HttpListener();
             listener.Prefixes.Add("http://127.0.0.1:" + args[0] + "/");
             listener.Start();
@@ -105,11 +97,10 @@ namespace ReportServerStandIn
             switch (op.Name.LocalName)
             {
                 case "GetSystemPermissions":
-                    var granted = catalog.Root.Elements("SystemPermission").Select(p => p.Value).ToArray();
                     return Response(op, new XElement(R + "Permissions",
-                        (granted.Length > 0 ? granted : AllSystemOperations).Select(p => new XElement(R + "Operation", p))));
+                        catalog.Root.Elements("SystemPermission").Select(p => new XElement(R + "Operation", p.Value))));
                 case "ListChildren":
-                    var folder = GetFolder(catalog, path);
+                    GetFolder(catalog, path);
                     bool recursive = (bool)op.Element(R + "Recursive");
                     return Response(op, new XElement(R + "CatalogItems", catalog.Root.Elements("Item")
                         .Where(i => recursive ? IsBelow(Path(i), path) : Same(ParentOf(Path(i)), path))
@@ -117,18 +108,13 @@ namespace ReportServerStandIn
                 case "CreateFolder":
                 {
                     var item = NewItem(catalog, (string)op.Element(R + "Parent"), (string)op.Element(R + "Folder"), "Folder");
-                    SetProperties(item, op.Element(R + "Properties"));
                     Save(catalog);
                     return Response(op, CatalogItem("ItemInfo", item));
                 }
                 case "DeleteItem":
                 {
                     var item = Get(catalog, path);
-                    foreach (var gone in catalog.Root.Elements("Item").Where(i => i == item || IsBelow(Path(i), path)).ToList())
-                    {
-                        File.Delete(DefinitionFile(gone));
-                        gone.Remove();
-                    }
+                    catalog.Root.Elements("Item").Where(i => i == item || IsBelow(Path(i), path)).Remove();
                     Save(catalog);
                     return Response(op);
                 }
@@ -136,7 +122,9 @@ namespace ReportServerStandIn
                     return CreateCatalogItem(catalog, op);
                 case "GetItemDataSources":
                     return Response(op, new XElement(R + "DataSources",
-                        Get(catalog, path).Elements("DataSource").Select(d => DataSource(catalog, d))));
+                        Get(catalog, path).Elements("DataSource").Select(d => new XElement(R + "DataSource",
+                            new XElement(R + "Name", (string)d.Attribute("Name")), d.Attribute("Reference") == null ? null
+                                : new XElement(R + "DataSourceReference", new XElement(R + "Reference", (string)d.Attribute("Reference")))))));
                 case "SetItemDataSources":
                 {
                     var item = Get(catalog, path);
@@ -145,17 +133,8 @@ namespace ReportServerStandIn
                         var name = (string)given.Element(R + "Name");
                         var stored = item.Elements("DataSource").FirstOrDefault(d => Same((string)d.Attribute("Name"), name))
                             ?? throw new SoapFault("rsDataSourceNotFound", "The data source '" + name + "' cannot be found.");
-                        var reference = given.Element(R + "DataSourceReference");
-                        var definition = given.Element(R + "DataSourceDefinition");
-                        if (reference == null && definition == null) continue;
-                        stored.ReplaceAttributes(new XAttribute("Name", (string)stored.Attribute("Name")));
-                        if (reference != null)
-                            stored.SetAttributeValue("Reference", Normalize((string)reference.Element(R + "Reference")));
-                        else
-                            foreach (var field in new[] { "Extension", "ConnectString", "CredentialRetrieval" })
-                                stored.SetAttributeValue(field, (string)definition.Element(R + field));
+                        stored.SetAttributeValue("Reference", Normalize((string)given.Element(R + "DataSourceReference")?.Element(R + "Reference")));
                     }
-                    Touch(item);
                     Save(catalog);
                     return Response(op);
                 }
@@ -163,7 +142,6 @@ namespace ReportServerStandIn
                 {
                     var item = Get(catalog, path);
                     SetProperties(item, op.Element(R + "Properties"));
-                    Touch(item);
                     Save(catalog);
                     return Response(op);
                 }
@@ -183,7 +161,6 @@ namespace ReportServerStandIn
                             stored.Add(given.Element(R + "DefaultValues").Elements(R + "Value").Select(v => new XElement("Value", v.Value)));
                         }
                     }
-                    Touch(item);
                     Save(catalog);
                     return Response(op);
                 }
@@ -195,7 +172,7 @@ namespace ReportServerStandIn
         {
             string type = (string)op.Element(R + "ItemType"), name = (string)op.Element(R + "Name");
             string parent = Normalize((string)op.Element(R + "Parent")), path = Join(parent, name);
-            var definition = Convert.FromBase64String((string)op.Element(R + "Definition") ?? "");
+            var definition = Convert.FromBase64String((string)op.Element(R + "Definition"));
             var item = Find(catalog, path);
             if (item != null && !(bool)op.Element(R + "Overwrite"))
                 throw new SoapFault("rsItemAlreadyExists", "The item '" + path + "' already exists.");
@@ -203,42 +180,24 @@ namespace ReportServerStandIn
             var warnings = new List<XElement>();
             if (type == "Report")
             {
-                XDocument rdl;
-                try { rdl = XDocument.Load(new MemoryStream(definition)); }
-                catch (XmlException e) { throw new SoapFault("rsInvalidReportDefinition", "The definition of the report '" + path + "' is invalid. " + e.Message); }
+                var rdl = XDocument.Load(new MemoryStream(definition));
                 item.Elements("DataSource").Remove();
                 item.Elements("Parameter").Remove();
                 foreach (var ds in rdl.Descendants().Where(e => e.Name.LocalName == "DataSource" && e.Parent.Name.LocalName == "DataSources"))
                 {
                     var dsName = (string)ds.Attribute("Name");
                     var reference = Child(ds, "DataSourceReference");
-                    var connection = ds.Elements().FirstOrDefault(e => e.Name.LocalName == "ConnectionProperties");
-                    if (reference != null)
-                    {
-                        var target = reference.StartsWith("/") ? Normalize(reference) : Join(parent, reference);
-                        item.Add(new XElement("DataSource", new XAttribute("Name", dsName), new XAttribute("Reference", target)));
-                        if (Find(catalog, target) == null)
-                            warnings.Add(new XElement(R + "Warning", new XElement(R + "Code", "rsDataSourceReferenceNotPublished"),
-                                new XElement(R + "Severity", "Warning"), new XElement(R + "ObjectName", name), new XElement(R + "ObjectType", "Report"),
-                                new XElement(R + "Message", "The report '" + path + "' refers to the shared data source '" + reference +
-                                    "', which is not published on the report server.")));
-                    }
-                    else
-                        item.Add(new XElement("DataSource", new XAttribute("Name", dsName),
-                            new XAttribute("Extension", Child(connection, "DataProvider") ?? ""),
-                            new XAttribute("ConnectString", Child(connection, "ConnectString") ?? ""),
-                            new XAttribute("CredentialRetrieval", Child(connection, "IntegratedSecurity") == "true" ? "Integrated" : "None")));
+                    var target = reference == null ? null : reference.StartsWith("/") ? Normalize(reference) : Join(parent, reference);
+                    item.Add(new XElement("DataSource", new XAttribute("Name", dsName), target == null ? null : new XAttribute("Reference", target)));
+                    if (target != null && Find(catalog, target) == null)
+                        warnings.Add(new XElement(R + "Warning", new XElement(R + "Code", "rsDataSourceReferenceNotPublished"),
+                            new XElement(R + "Message", "The report '" + path + "' refers to the shared data source '" + reference +
+                                "', which is not published on the report server.")));
                 }
                 foreach (var p in rdl.Descendants().Where(e => e.Name.LocalName == "ReportParameter"))
                     item.Add(new XElement("Parameter", new XAttribute("Name", (string)p.Attribute("Name")),
-                        new XAttribute("Type", Child(p, "DataType") ?? "String"), new XAttribute("Prompt", Child(p, "Prompt") ?? ""),
-                        new XAttribute("PromptUser", "true"),
-                        p.Elements().Where(e => e.Name.LocalName == "DefaultValue").Descendants().Where(e => e.Name.LocalName == "Value")
-                            .Select(v => new XElement("Value", v.Value))));
+                        new XAttribute("Prompt", Child(p, "Prompt") ?? ""), new XAttribute("PromptUser", "true")));
             }
-            SetProperties(item, op.Element(R + "Properties"));
-            Touch(item);
-            File.WriteAllBytes(DefinitionFile(item), definition);
             Save(catalog);
             return Response(op, CatalogItem("ItemInfo", item), warnings.Count == 0 ? null : new XElement(R + "Warnings", warnings));
         }
@@ -249,32 +208,11 @@ namespace ReportServerStandIn
             op.Element(R + name)?.Elements(R + itemName) ?? Enumerable.Empty<XElement>();
 
         static string Child(XElement e, string localName) =>
-            e?.Elements().FirstOrDefault(c => c.Name.LocalName == localName)?.Value;
+            e.Elements().FirstOrDefault(c => c.Name.LocalName == localName)?.Value;
 
-        static XElement CatalogItem(string elementName, XElement item)
-        {
-            var description = Property(item, "Description");
-            return new XElement(R + elementName,
-                new XElement(R + "ID", (string)item.Attribute("ID")), new XElement(R + "Name", NameOf(Path(item))),
-                new XElement(R + "Path", Path(item)), new XElement(R + "TypeName", (string)item.Attribute("Type")),
-                description == null ? null : new XElement(R + "Description", description),
-                new XElement(R + "Hidden", string.Equals(Property(item, "Hidden"), "true", StringComparison.OrdinalIgnoreCase) ? "true" : "false"),
-                new XElement(R + "CreationDate", (string)item.Attribute("Created")), new XElement(R + "ModifiedDate", (string)item.Attribute("Modified")));
-        }
-
-        // A reference to an item that is not in the catalog comes back as an invalid reference.
-        static XElement DataSource(XDocument catalog, XElement stored)
-        {
-            var reference = (string)stored.Attribute("Reference");
-            return new XElement(R + "DataSource", new XElement(R + "Name", (string)stored.Attribute("Name")),
-                reference == null
-                    ? new XElement(R + "DataSourceDefinition", new XElement(R + "Extension", (string)stored.Attribute("Extension")),
-                        new XElement(R + "ConnectString", (string)stored.Attribute("ConnectString")),
-                        new XElement(R + "CredentialRetrieval", (string)stored.Attribute("CredentialRetrieval") ?? "None"))
-                    : Find(catalog, reference) != null
-                        ? new XElement(R + "DataSourceReference", new XElement(R + "Reference", reference))
-                        : new XElement(R + "InvalidDataSourceReference"));
-        }
+        static XElement CatalogItem(string elementName, XElement item) =>
+            new XElement(R + elementName, new XElement(R + "Name", NameOf(Path(item))), new XElement(R + "Path", Path(item)),
+                new XElement(R + "TypeName", (string)item.Attribute("Type")));
 
         static void SetProperties(XElement item, XElement properties)
         {
@@ -287,9 +225,6 @@ namespace ReportServerStandIn
             }
         }
 
-        static string Property(XElement item, string name) =>
-            (string)item.Elements("Property").FirstOrDefault(e => Same((string)e.Attribute("Name"), name))?.Attribute("Value");
-
         // ---- catalog files ----
 
         static XDocument LoadCatalog()
@@ -299,24 +234,12 @@ namespace ReportServerStandIn
             foreach (var item in catalog.Root.Elements("Item"))
             {
                 item.SetAttributeValue("Path", Normalize(Path(item)));
-                if (item.Attribute("ID") == null) item.SetAttributeValue("ID", Guid.NewGuid().ToString());
                 if (item.Attribute("Type") == null) item.SetAttributeValue("Type", "Folder");
-                if (item.Attribute("Created") == null) Touch(item);
             }
             return catalog;
         }
 
         static void Save(XDocument catalog) => catalog.Save(System.IO.Path.Combine(dataDir, "catalog.xml"));
-
-        static string DefinitionFile(XElement item) =>
-            System.IO.Path.Combine(dataDir, "definitions", (string)item.Attribute("ID") + "." + (string)item.Attribute("Type"));
-
-        static void Touch(XElement item)
-        {
-            var now = DateTime.Now.ToString("o");
-            if (item.Attribute("Created") == null) item.SetAttributeValue("Created", now);
-            item.SetAttributeValue("Modified", now);
-        }
 
         static XElement Find(XDocument catalog, string path) =>
             path == "/" ? new XElement("Item", new XAttribute("Path", "/"), new XAttribute("Type", "Folder"))
@@ -339,8 +262,7 @@ namespace ReportServerStandIn
             GetFolder(catalog, Normalize(parent));
             if (Find(catalog, path) != null)
                 throw new SoapFault("rsItemAlreadyExists", "The item '" + path + "' already exists.");
-            var item = new XElement("Item", new XAttribute("Path", path), new XAttribute("Type", type), new XAttribute("ID", Guid.NewGuid().ToString()));
-            Touch(item);
+            var item = new XElement("Item", new XAttribute("Path", path), new XAttribute("Type", type));
             catalog.Root.Add(item);
             return item;
         }
@@ -356,22 +278,20 @@ namespace ReportServerStandIn
 
         // ---- download tracker ----
 
-        // Each call is appended to tracker.xml with the values it carried; AddSetupData answers with the record's number.
+        // Each AddSetupData call is appended to tracker.xml with the values it carried and answered with the record's number.
         static object Tracker(XElement op)
         {
-            var name = op.Name.LocalName;
-            if (op.Name.Namespace != T || !new[] { "AddSetupData", "Test", "TestAgain" }.Contains(name))
+            if (op.Name != T + "AddSetupData")
                 throw new SoapFault(null, "The message with Action '" + op.Name + "' cannot be processed at the receiver.");
             var file = System.IO.Path.Combine(dataDir, "tracker.xml");
             var log = File.Exists(file) ? XDocument.Load(file) : new XDocument(new XElement("Tracker"));
-            var record = new XElement(name, new XAttribute("Received", DateTime.Now.ToString("o")));
+            var record = new XElement("AddSetupData", new XAttribute("Received", DateTime.Now.ToString("o")));
             foreach (var argument in op.Elements())
                 foreach (var value in argument.HasElements ? argument.Elements() : new[] { argument })
                     record.Add(new XElement(value.Name.LocalName, (bool?)value.Attribute(Xsi + "nil") == true ? new XAttribute("nil", "true") : (object)value.Value));
             log.Root.Add(record);
             log.Save(file);
-            var result = name == "Test" ? (string)op.Element(T + "sMessage") : "Record " + log.Root.Elements().Count() + " stored";
-            return new XElement(T + (name + "Response"), new XElement(T + (name + "Result"), result));
+            return new XElement(T + "AddSetupDataResponse", new XElement(T + "AddSetupDataResult", "Record " + log.Root.Elements().Count() + " stored"));
         }
     }
 }

@@ -1,5 +1,5 @@
 // Stands in for SQL Server: parses a batch into its statements and carries them out on the catalog:
-// USE, IF [NOT] EXISTS (SELECT ...) ... [ELSE ...], BEGIN ... END, SELECT (@@VERSION, sysdatabases, sysobjects,
+// USE, IF [NOT] EXISTS (SELECT ...) ..., BEGIN ... END, SELECT (@@VERSION, sysdatabases, sysobjects,
 // syslogins, sys.database_principals, views), CREATE/DROP PROCEDURE/FUNCTION, GRANT, CREATE LOGIN, CREATE USER,
 // ALTER ROLE ... ADD MEMBER, EXEC sp_addrolemember / sp_dropserver / sp_addlinkedserver / sp_addlinkedsrvlogin.
 // Errors carry SQL Server's numbers and messages.
@@ -69,27 +69,25 @@ namespace SqlServerStandIn
         SqlError Syntax(Token t) { return new SqlError(102, 15, "Incorrect syntax near '" + (t == null ? "" : t.Value) + "'.", true); }
         void Expect(string word) { Token t = Next(); if (!t.Is(word) && !(t.Kind == TokenKind.Symbol && t.Value == word)) throw Syntax(t); }
 
-        /// <summary>A one- to three-part name ([db].[schema].[object], master..sysdatabases): its parts.</summary>
+        /// <summary>A one- to three-part name ([db].[schema].[object]): its parts.</summary>
         string[] Name()
         {
             var parts = new List<string>();
             while (true)
             {
                 Token t = Peek();
-                if (t != null && (t.Kind == TokenKind.Name || (t.Kind == TokenKind.Word && !Reserved.Contains(t.Value)))) { parts.Add(t.Value); pos++; }
-                else if (parts.Count == 0 || !(t != null && t.Value == ".")) throw Syntax(t);
-                else parts.Add("");
+                if (t == null || !(t.Kind == TokenKind.Name || (t.Kind == TokenKind.Word && !Reserved.Contains(t.Value)))) throw Syntax(t);
+                parts.Add(t.Value); pos++;
                 if (!Skip(".")) return parts.ToArray();
             }
         }
 
         static string Last(string[] name) { return name[name.Length - 1]; }
-        string DatabaseOf(string[] name) { return name.Length >= 3 && name[0] != "" ? name[0] : connection.Database; }
+        string DatabaseOf(string[] name) { return name.Length >= 3 ? name[0] : connection.Database; }
 
         Action Statement()
         {
             Token t = Peek();
-            bool first = pos == 0;
             if (Accept("USE")) { string[] db = Name(); return () => Use(Last(db)); }
             if (Accept("IF"))
             {
@@ -97,8 +95,8 @@ namespace SqlServerStandIn
                 Expect("EXISTS"); Expect("(");
                 Func<List<object[]>> query = Select().Rows;
                 Expect(")");
-                Action then = Statement(), otherwise = Accept("ELSE") ? Statement() : null;
-                return () => { if ((query().Count > 0) != not) then(); else otherwise?.Invoke(); };
+                Action then = Statement();
+                return () => { if ((query().Count > 0) != not) then(); };
             }
             if (Accept("BEGIN"))
             {
@@ -111,7 +109,7 @@ namespace SqlServerStandIn
             if (Accept("DROP")) return Drop();
             if (Accept("CREATE"))
             {
-                if (PeekIs("PROCEDURE") || PeekIs("PROC") || PeekIs("FUNCTION")) return CreateModule(first);
+                if (PeekIs("PROCEDURE") || PeekIs("FUNCTION")) return CreateModule();
                 if (Accept("LOGIN")) return CreateLogin();
                 if (Accept("USER")) return CreateUser();
             }
@@ -142,22 +140,19 @@ namespace SqlServerStandIn
             string[] table = null;
             var where = new List<KeyValuePair<string, string>>();
             string order = null;
-            bool descending = false;
             if (Accept("FROM"))
             {
                 table = Name();
                 if (Accept("AS")) Name();
-                else if (Peek() != null && Peek().Kind != TokenKind.Symbol && !Reserved.Contains(Peek().Value)) Name();
             }
             if (Accept("WHERE"))
                 do
                 {
                     string column = Last(Name());
                     Expect("=");
-                    Token value = Next();
-                    where.Add(new KeyValuePair<string, string>(column, value.Is("NULL") ? null : value.Value));
+                    where.Add(new KeyValuePair<string, string>(column, Next().Value));
                 } while (Accept("AND"));
-            if (Accept("ORDER")) { Expect("BY"); order = Last(Name()); descending = Accept("DESC"); if (!descending) Accept("ASC"); }
+            if (Accept("ORDER")) { Expect("BY"); order = Last(Name()); }
             if (Accept("OPTION")) { Expect("("); int depth = 1; while (depth > 0) { Token t = Next(); if (t.Value == "(" && t.Kind == TokenKind.Symbol) depth++; if (t.Value == ")" && t.Kind == TokenKind.Symbol) depth--; } }
 
             // The columns are known when the statement runs (the catalog may change in the batch before it).
@@ -175,13 +170,12 @@ namespace SqlServerStandIn
                 foreach (var w in where)
                 {
                     int i = index(w.Key);
-                    rows = rows.Where(r => w.Value == null ? r[i] == null : string.Equals(Convert.ToString(r[i], CultureInfo.InvariantCulture)?.TrimEnd(), w.Value.TrimEnd(), StringComparison.OrdinalIgnoreCase)).ToList();
+                    rows = rows.Where(r => string.Equals(Convert.ToString(r[i], CultureInfo.InvariantCulture)?.TrimEnd(), w.Value.TrimEnd(), StringComparison.OrdinalIgnoreCase)).ToList();
                 }
                 if (order != null)
                 {
                     int i = index(order);
-                    rows.Sort((a, b) => (descending ? -1 : 1) * (source[i].TinyInt ? Convert.ToInt32(a[i]).CompareTo(Convert.ToInt32(b[i]))
-                        : string.Compare(Convert.ToString(a[i]), Convert.ToString(b[i]), StringComparison.OrdinalIgnoreCase)));
+                    rows.Sort((a, b) => string.Compare(Convert.ToString(a[i]), Convert.ToString(b[i]), StringComparison.OrdinalIgnoreCase));
                 }
                 q.Columns = new List<Column>();
                 var picks = new List<int>();
@@ -217,22 +211,22 @@ namespace SqlServerStandIn
                         rows.Add(new object[] { d[1], byte.Parse(catalog.Field(d, 2).Length > 0 ? d[2] : "110", CultureInfo.InvariantCulture) });
                     return;
                 case "sysobjects":
-                    columns = new List<Column> { new Column("name"), new Column("type"), new Column("xtype") };
-                    foreach (string[] o in catalog.Where("object", db)) rows.Add(new object[] { o[2], o[3], o[3] });
+                    columns = new List<Column> { new Column("name"), new Column("type") };
+                    foreach (string[] o in catalog.Where("object", db)) rows.Add(new object[] { o[2], o[3] });
                     return;
                 case "syslogins":
-                    columns = new List<Column> { new Column("name"), new Column("loginname"), new Column("dbname") };
-                    foreach (string[] l in catalog.Where("login")) rows.Add(new object[] { l[1], l[1], catalog.Field(l, 2) });
+                    columns = new List<Column> { new Column("name"), new Column("loginname") };
+                    foreach (string[] l in catalog.Where("login")) rows.Add(new object[] { l[1], l[1] });
                     return;
                 case "database_principals":
-                    columns = new List<Column> { new Column("name"), new Column("type") };
-                    foreach (string role in Catalog.FixedRoles) rows.Add(new object[] { role, "R" });
-                    foreach (string[] u in catalog.Where("user", db)) rows.Add(new object[] { u[2], "U" });
-                    foreach (string[] r in catalog.Where("role", db)) rows.Add(new object[] { r[2], "R" });
+                    columns = new List<Column> { new Column("name") };
+                    foreach (string role in Catalog.FixedRoles) rows.Add(new object[] { role });
+                    foreach (string[] u in catalog.Where("user", db)) rows.Add(new object[] { u[2] });
+                    foreach (string[] r in catalog.Where("role", db)) rows.Add(new object[] { r[2] });
                     return;
             }
             string[] view = catalog.FindObject(db, Last(name));
-            if (catalog.FindDatabase(db) == null || view == null || !(view[3] == "V" || view[3] == "U"))
+            if (catalog.FindDatabase(db) == null || view == null || view[3] != "V")
                 throw new SqlError(208, 16, "Invalid object name '" + string.Join(".", name) + "'.", true);
             columns = catalog.ViewColumns(view).Select(c => new Column(c)).ToList();
             int width = columns.Count;
@@ -255,31 +249,26 @@ namespace SqlServerStandIn
         Action Drop()
         {
             Token kind = Next();
-            string noun = kind.Is("FUNCTION") ? "function" : kind.Is("PROCEDURE") || kind.Is("PROC") ? "procedure" : null;
+            string noun = kind.Is("FUNCTION") ? "function" : kind.Is("PROCEDURE") ? "procedure" : null;
             if (noun == null) throw Syntax(kind);
-            var names = new List<string[]>();
-            do names.Add(Name()); while (Skip(","));
+            string[] name = Name();
             return () =>
             {
-                foreach (string[] name in names)
-                {
-                    string db = DatabaseOf(name);
-                    string[] o = catalog.FindObject(db, Last(name));
-                    bool fits = o != null && (noun == "procedure" ? o[3] == "P" : o[3] == "FN" || o[3] == "TF" || o[3] == "IF");
-                    if (!fits) throw new SqlError(3701, 11, "Cannot drop the " + noun + " '" + string.Join(".", name.Where(p => p != "")) + "', because it does not exist or you do not have permission.");
-                    catalog.Remove("object", db, o[2]);
-                    catalog.Remove("grant", db, null, o[2]);
-                }
+                string db = DatabaseOf(name);
+                string[] o = catalog.FindObject(db, Last(name));
+                bool fits = o != null && (noun == "procedure" ? o[3] == "P" : o[3] == "FN" || o[3] == "TF");
+                if (!fits) throw new SqlError(3701, 11, "Cannot drop the " + noun + " '" + string.Join(".", name) + "', because it does not exist or you do not have permission.");
+                catalog.Remove("object", db, o[2]);
+                catalog.Remove("grant", db, null, o[2]);
                 output.Done(More, 0, 0);
             };
         }
 
         /// <summary>CREATE PROCEDURE/FUNCTION name ... [WITH options] AS body: the rest of the batch is the body.
-        /// The catalog keeps the name, the type (P, FN, TF or IF) and the ENCRYPTION option.</summary>
-        Action CreateModule(bool firstInBatch)
+        /// The catalog keeps the name, the type (P, FN or TF) and the ENCRYPTION option.</summary>
+        Action CreateModule()
         {
             bool function = Next().Is("FUNCTION");
-            if (!firstInBatch) throw new SqlError(111, 15, "'CREATE " + (function ? "FUNCTION" : "PROCEDURE") + "' must be the first statement in a query batch.", true);
             string[] name = Name();
             string type = function ? "FN" : "P";
             bool encrypted = false, options = false;
@@ -289,11 +278,7 @@ namespace SqlServerStandIn
                 Token t = Next();
                 if (t.Kind == TokenKind.Symbol) { depth += t.Value == "(" ? 1 : t.Value == ")" ? -1 : 0; continue; }
                 if (depth > 0) continue;
-                if (function && t.Is("RETURNS"))
-                {
-                    if (PeekIs("TABLE")) type = "IF";
-                    else if (Peek() != null && Peek().Value.StartsWith("@") && Peek(1) != null && Peek(1).Is("TABLE")) type = "TF";
-                }
+                if (function && t.Is("RETURNS") && Peek() != null && Peek().Value.StartsWith("@") && Peek(1) != null && Peek(1).Is("TABLE")) type = "TF";
                 else if (t.Is("WITH")) options = true;
                 else if (options && t.Is("ENCRYPTION")) encrypted = true;
                 else if (t.Is("AS")) break;
@@ -314,12 +299,10 @@ namespace SqlServerStandIn
             var permissions = new List<string>();
             do permissions.Add(Next().Value.ToUpperInvariant()); while (Skip(","));
             Expect("ON");
-            if (PeekIs("OBJECT") && Peek(1) != null && Peek(1).Value == ":") { pos += 3; }
             string[] target = Name();
             Expect("TO");
             var principals = new List<string>();
             do principals.Add(Last(Name())); while (Skip(","));
-            if (Accept("WITH")) { Expect("GRANT"); Expect("OPTION"); }
             return () =>
             {
                 string db = DatabaseOf(target);
@@ -338,16 +321,8 @@ namespace SqlServerStandIn
         Action CreateLogin()
         {
             string name = Last(Name());
-            Expect("FROM"); Expect("WINDOWS");
-            string defaultDb = "master";
-            if (Accept("WITH"))
-                do
-                {
-                    string option = Next().Value;
-                    Expect("=");
-                    string value = Last(Name());
-                    if (option.Equals("DEFAULT_DATABASE", StringComparison.OrdinalIgnoreCase)) defaultDb = value;
-                } while (Skip(","));
+            Expect("FROM"); Expect("WINDOWS"); Expect("WITH"); Expect("DEFAULT_DATABASE"); Expect("=");
+            string defaultDb = Last(Name());
             return () =>
             {
                 if (catalog.Find("login", name) != null) throw new SqlError(15025, 16, "The server principal '" + name + "' already exists.");
@@ -358,9 +333,9 @@ namespace SqlServerStandIn
 
         Action CreateUser()
         {
-            string name = Last(Name()), login = name;
-            if (Accept("FOR") || Accept("FROM")) { Expect("LOGIN"); login = Last(Name()); }
-            if (Accept("WITH")) { Expect("DEFAULT_SCHEMA"); Expect("="); Name(); }
+            string name = Last(Name());
+            Expect("FOR"); Expect("LOGIN");
+            string login = Last(Name());
             return () =>
             {
                 string db = connection.Database;
@@ -402,13 +377,13 @@ namespace SqlServerStandIn
             string[] procedure = Name();
             var args = new List<KeyValuePair<string, string>>();
             Token t = Peek();
-            if (t != null && (t.Kind == TokenKind.Text || t.Kind == TokenKind.Number || t.Kind == TokenKind.Name || t.Value.StartsWith("@") || t.Is("NULL") || t.Is("DEFAULT")))
+            if (t != null && (t.Kind == TokenKind.Text || t.Kind == TokenKind.Name || t.Value.StartsWith("@")))
                 do
                 {
                     string name = null;
                     if (Peek() != null && Peek().Value.StartsWith("@") && Peek(1) != null && Peek(1).Value == "=") { name = Next().Value.TrimStart('@'); pos++; }
                     Token v = Next();
-                    args.Add(new KeyValuePair<string, string>(name, v.Is("NULL") || v.Is("DEFAULT") ? null : v.Value));
+                    args.Add(new KeyValuePair<string, string>(name, v.Is("NULL") ? null : v.Value));
                 } while (Skip(","));
             Func<int, string, string> arg = (index, name) =>
             {
@@ -440,7 +415,7 @@ namespace SqlServerStandIn
                     {
                         string server = arg(0, "server");
                         if (catalog.Find("linkedserver", server) != null) throw new SqlError(15028, 16, "The server '" + server + "' already exists.");
-                        catalog.Add("linkedserver", server, arg(1, "srvproduct") ?? "", arg(2, "provider") ?? "", arg(3, "datasrc") ?? "", arg(5, "provstr") ?? "", arg(6, "catalog") ?? "");
+                        catalog.Add("linkedserver", server, arg(1, "srvproduct"), arg(2, "provider"), arg(5, "provstr"));
                         break;
                     }
                     case "sp_addlinkedsrvlogin":
@@ -448,13 +423,11 @@ namespace SqlServerStandIn
                         string server = arg(0, "rmtsrvname"), local = arg(2, "locallogin") ?? "";
                         if (catalog.Find("linkedserver", server) == null) throw new SqlError(15015, 16, "The server '" + server + "' does not exist. Use sp_helpserver to show available servers.");
                         catalog.Remove("linkedlogin", server, local);
-                        catalog.Add("linkedlogin", server, local, arg(1, "useself") ?? "True", arg(3, "rmtuser") ?? "");
+                        catalog.Add("linkedlogin", server, local, arg(1, "useself"));
                         break;
                     }
                     default:
-                        if (catalog.FindObject(DatabaseOf(procedure), Last(procedure)) != null)
-                            throw new SqlError(50000, 16, "Procedure '" + Last(procedure) + "' exists, but its body is not kept and cannot be run.");
-                        throw new SqlError(2812, 16, "Could not find stored procedure '" + string.Join(".", procedure.Where(p => p != "")) + "'.");
+                        throw new SqlError(2812, 16, "Could not find stored procedure '" + string.Join(".", procedure) + "'.");
                 }
                 output.Done(More, 0, 0);
             };

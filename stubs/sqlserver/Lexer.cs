@@ -77,15 +77,5 @@ namespace SqlServerStandIn
                 sb.Append(sql[i++]);
             }
         }
-
-        /// <summary>The text with each use of the variable replaced by the literal (sp_executesql parameters).</summary>
-        public static string ReplaceVariable(string sql, string variable, string literal)
-        {
-            List<Token> tokens = Split(sql);
-            for (int i = tokens.Count - 1; i >= 0; i--)
-                if (tokens[i].Is(variable))
-                    sql = sql.Substring(0, tokens[i].Start) + literal + sql.Substring(tokens[i].End);
-            return sql;
-        }
     }
 }

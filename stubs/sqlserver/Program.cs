@@ -1,5 +1,5 @@
 // Stands in for SQL Server: a plain TDS server on 127.0.0.1 (PRELOGIN, LOGIN7 with SSPI, SQL_BATCH,
-// RPC sp_executesql, attention) that carries out each batch on the catalog of its data folder.
+// attention) that carries out each batch on the catalog of its data folder.
 // Start: mono SqlServerStandIn.exe [port] [data folder]   (port 1433, data folder "." by default)
 using System;
 using System.Collections.Generic;
@@ -35,7 +35,7 @@ namespace SqlServerStandIn
     /// <summary>One client connection: TDS messages in, token streams out.</summary>
     class ClientConnection
     {
-        const byte SqlBatch = 0x01, Rpc = 0x03, Reply = 0x04, Attention = 0x06, Login7 = 0x10, Sspi = 0x11, PreLogin = 0x12;
+        const byte SqlBatch = 0x01, Reply = 0x04, Attention = 0x06, Login7 = 0x10, Sspi = 0x11, PreLogin = 0x12;
         readonly TcpClient client;
         readonly NetworkStream stream;
         readonly CatalogStore store;
@@ -67,7 +67,6 @@ namespace SqlServerStandIn
                         case Login7: if (!DoLogin(message)) return; break;
                         case Sspi: break; // the rest of the NTLM exchange: accepted as it comes
                         case SqlBatch: RunBatch(Encoding.Unicode.GetString(message, SkipHeaders(message), message.Length - SkipHeaders(message))); break;
-                        case Rpc: RunRpc(message); break;
                         case Attention: var w = new TokenWriter(); w.Done(0x0020, 0, 0); Send(w); break;
                         default:
                             var e = new TokenWriter(); e.Error(new SqlError(40000, 16, "The TDS message type " + type + " is not supported.")); e.Done(0x0002, 0, 0); Send(e); break;
@@ -206,41 +205,6 @@ namespace SqlServerStandIn
                 if (catalog.Changed) store.Save(catalog);
             }
             Send(w);
-        }
-
-        /// <summary>RPC: sp_executesql N'stmt', N'@p type, ...', @p = value, ... runs the statement with the
-        /// values put in as literals; any other procedure answers SQL Server's error 2812.</summary>
-        void RunRpc(byte[] m)
-        {
-            try { RunRpcCall(m); }
-            catch (Exception ex) when (ex is SqlError || ex is EndOfStreamException)
-            {
-                var e = new TokenWriter();
-                e.Error(ex as SqlError ?? new SqlError(8009, 16, "The incoming tabular data stream (TDS) remote procedure call (RPC) protocol stream is incorrect."));
-                e.Done(0x0002, 0, 0);
-                Send(e);
-            }
-        }
-
-        void RunRpcCall(byte[] m)
-        {
-            var r = new BinaryReader(new MemoryStream(m, SkipHeaders(m), m.Length - SkipHeaders(m)), Encoding.Unicode);
-            int nameLength = r.ReadUInt16();
-            string procedure = nameLength == 0xFFFF ? (r.ReadUInt16() == 10 ? "sp_executesql" : "?") : new string(r.ReadChars(nameLength));
-            r.ReadUInt16(); // option flags
-            var values = new List<KeyValuePair<string, string>>();
-            while (r.BaseStream.Position < r.BaseStream.Length)
-            {
-                string name = new string(r.ReadChars(r.ReadByte()));
-                r.ReadByte(); // status flags
-                values.Add(new KeyValuePair<string, string>(name, RpcValue.Read(r)));
-            }
-            if (!procedure.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) || values.Count == 0)
-                throw new SqlError(2812, 16, "Could not find stored procedure '" + procedure + "'.");
-            string sql = values[0].Value.StartsWith("N'") ? values[0].Value.Substring(2, values[0].Value.Length - 3).Replace("''", "'") : values[0].Value;
-            for (int i = values.Count - 1; i >= 2; i--)
-                sql = Lexer.ReplaceVariable(sql, values[i].Key, values[i].Value);
-            RunBatch(sql);
         }
     }
 }

@@ -1,5 +1,4 @@
-// Stands in for SQL Server: the TDS 7.4 tokens the stand-in answers with (MS-TDS 2.2.7), and the RPC
-// parameter values it reads (MS-TDS 2.2.5.5).
+// Stands in for SQL Server: the TDS 7.4 tokens the stand-in answers with (MS-TDS 2.2.7).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -109,65 +108,6 @@ namespace SqlServerStandIn
                     UInt16(b.Length); Bytes(b);
                 }
             }
-        }
-    }
-
-    /// <summary>One RPC parameter value, read from its TYPE_INFO and written back as a T-SQL literal.</summary>
-    static class RpcValue
-    {
-        public static string Read(BinaryReader r)
-        {
-            byte type = r.ReadByte();
-            switch (type)
-            {
-                case 0xE7: case 0xA7: case 0xEF: case 0xAF: // nvarchar, varchar, nchar, char
-                {
-                    int max = r.ReadUInt16();
-                    r.ReadBytes(5);
-                    byte[] raw = max == 0xFFFF ? ReadPlp(r) : ReadShortLength(r);
-                    if (raw == null) return "NULL";
-                    string s = type == 0xE7 || type == 0xEF ? Encoding.Unicode.GetString(raw) : Encoding.Default.GetString(raw);
-                    return "N'" + s.Replace("'", "''") + "'";
-                }
-                case 0x63: case 0x23: // ntext, text
-                {
-                    r.ReadInt32();
-                    r.ReadBytes(5);
-                    int length = r.ReadInt32();
-                    if (length == -1) return "NULL";
-                    byte[] raw = r.ReadBytes(length);
-                    return "N'" + (type == 0x63 ? Encoding.Unicode.GetString(raw) : Encoding.Default.GetString(raw)).Replace("'", "''") + "'";
-                }
-                case 0x26: case 0x68: // intN, bitN
-                {
-                    r.ReadByte();
-                    int length = r.ReadByte();
-                    if (length == 0) return "NULL";
-                    byte[] b = r.ReadBytes(length);
-                    long v = 0;
-                    for (int i = length - 1; i >= 0; i--) v = (v << 8) | b[i];
-                    if (length == 4) v = (int)v; else if (length == 2) v = (short)v;
-                    return v.ToString(CultureInfo.InvariantCulture);
-                }
-                default:
-                    throw new SqlError(8016, 16, "The incoming tabular data stream (TDS) remote procedure call (RPC) protocol stream is incorrect. Type 0x" + type.ToString("X2") + " is not supported.");
-            }
-        }
-
-        static byte[] ReadShortLength(BinaryReader r)
-        {
-            int length = r.ReadUInt16();
-            return length == 0xFFFF ? null : r.ReadBytes(length);
-        }
-
-        static byte[] ReadPlp(BinaryReader r)
-        {
-            ulong total = r.ReadUInt64();
-            if (total == ulong.MaxValue) return null;
-            var all = new MemoryStream();
-            for (uint chunk = r.ReadUInt32(); chunk != 0; chunk = r.ReadUInt32())
-                all.Write(r.ReadBytes((int)chunk), 0, (int)chunk);
-            return all.ToArray();
         }
     }
 }

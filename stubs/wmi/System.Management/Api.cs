@@ -18,19 +18,14 @@ namespace System.Management
     {
         NoError = 0, Failed = unchecked((int)0x80041001), NotFound = unchecked((int)0x80041002), TypeMismatch = unchecked((int)0x80041005),
         InvalidParameter = unchecked((int)0x80041008), NotSupported = unchecked((int)0x8004100C), InvalidNamespace = unchecked((int)0x8004100E),
-        InvalidClass = unchecked((int)0x80041010), InvalidQuery = unchecked((int)0x80041017), InvalidMethod = unchecked((int)0x8004102E),
+        InvalidClass = unchecked((int)0x80041010), InvalidQuery = unchecked((int)0x80041017),
         InvalidObjectPath = unchecked((int)0x8004103A),
     }
 
-    [Serializable]
     public class ManagementException : SystemException
     {
-        [NonSerialized] readonly ManagementBaseObject info;
+        readonly ManagementBaseObject info;
         readonly ManagementStatus code;
-
-        public ManagementException() : this("Generic failure", ManagementStatus.Failed, null) { }
-        public ManagementException(string message) : this(message, ManagementStatus.Failed, null) { }
-        public ManagementException(string message, Exception innerException) : base(message, innerException) { code = ManagementStatus.Failed; }
 
         internal ManagementException(string message, ManagementStatus code, string ns) : base(message)
         {
@@ -63,7 +58,7 @@ namespace System.Management
         public ManagementPath() { path = ""; }
         public ManagementPath(string path) { this.path = path ?? ""; }
 
-        public string Path { get => path; set => path = value ?? ""; }
+        public string Path => path;
         internal ObjPath Parsed(string defaultNs = null) => ObjPath.Parse(path, defaultNs);
         public string NamespacePath
         {
@@ -110,18 +105,16 @@ namespace System.Management
 
         public virtual void Add(string qualifierName, object qualifierValue)
         {
-            prop.Qualifiers[qualifierName] = qualifierValue;
             if (string.Equals(qualifierName, "Key", StringComparison.OrdinalIgnoreCase)) prop.Key = Convert.ToBoolean(qualifierValue, CultureInfo.InvariantCulture);
         }
     }
 
     public class PropertyData
     {
-        readonly ManagementBaseObject owner; readonly WmiProp prop;
-        internal PropertyData(ManagementBaseObject owner, WmiProp prop) { this.owner = owner; this.prop = prop; }
+        readonly WmiProp prop;
+        internal PropertyData(WmiProp prop) { this.prop = prop; }
         public string Name => prop.Name;
         public CimType Type => prop.Type;
-        public bool IsArray => prop.IsArray;
         public object Value { get => Cim.Out(prop.Value); set => prop.Value = Cim.Convert(value, prop.Type, prop.IsArray); }
         public QualifierDataCollection Qualifiers => new QualifierDataCollection(prop);
     }
@@ -131,9 +124,9 @@ namespace System.Management
         readonly ManagementBaseObject owner;
         internal PropertyDataCollection(ManagementBaseObject owner) { this.owner = owner; }
 
-        List<PropertyData> All() => owner.Data.Props.Select(p => new PropertyData(owner, p)).ToList();
+        List<PropertyData> All() => owner.Data.Props.Select(p => new PropertyData(p)).ToList();
         public int Count => owner.Data.Props.Count;
-        public virtual PropertyData this[string propertyName] => new PropertyData(owner, owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace));
+        public virtual PropertyData this[string propertyName] => new PropertyData(owner.Data.Find(propertyName) ?? throw Err.NotFound(owner.Data.Namespace));
 
         public void Add(string propertyName, CimType propertyType, bool isArray) => owner.Data.Add(propertyName, propertyType, isArray, null);
         public void Add(string propertyName, object propertyValue, CimType propertyType)
@@ -205,12 +198,8 @@ namespace System.Management
         internal bool bound;
 
         public ManagementObject() : base(new WmiObj { Namespace = ObjPath.DefaultNs }) { ns = ObjPath.DefaultNs; bound = true; pathText = ""; }
-        public ManagementObject(string path) : this(null, new ManagementPath(path), null) { }
+        public ManagementObject(string path) : this(null, new ManagementPath(path)) { }
 
-        public ManagementObject(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(null)
-        {
-            Bind(scope, path, false);
-        }
 
         internal ManagementObject(WmiObj stored, string ns) : base(stored)
         {
@@ -219,7 +208,7 @@ namespace System.Management
         }
 
         /// <summary>Names a class or an instance without reading it yet (read on first use).</summary>
-        internal void Bind(ManagementScope scope, ManagementPath path, bool isClass)
+        internal ManagementObject(ManagementScope scope, ManagementPath path) : base(null)
         {
             string scopeNs = scope?.Ns ?? ObjPath.DefaultNs;
             var text = path?.Path ?? "";
@@ -248,11 +237,7 @@ namespace System.Management
             pathText = data.FullPath;
         }
 
-        public virtual ManagementPath Path
-        {
-            get => new ManagementPath(pathText ?? "");
-            set => Bind(null, value, IsClassObject);
-        }
+        public virtual ManagementPath Path => new ManagementPath(pathText ?? "");
 
         public ManagementPath Put()
         {
@@ -322,19 +307,15 @@ namespace System.Management
             return outp.Get(m.ReturnName);
         }
 
-        public override ManagementPath ClassPath => new ManagementPath(@"\\" + Environment.MachineName + @"\" + ns + ":" + MethodClass());
-
         public override string ToString() => Path.ToString();
     }
 
     public class ManagementClass : ManagementObject
     {
-        public ManagementClass(string path) : base(null, new ManagementPath(path), null) { }
-        public ManagementClass(string scope, string path, ObjectGetOptions options) : base(new ManagementScope(scope), new ManagementPath(path), options) { }
-        public ManagementClass(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(scope, path, options) { }
+        public ManagementClass(string path) : base(null, new ManagementPath(path)) { }
+        public ManagementClass(string scope, string path, ObjectGetOptions options) : base(new ManagementScope(scope), new ManagementPath(path)) { }
+        public ManagementClass(ManagementScope scope, ManagementPath path, ObjectGetOptions options) : base(scope, path) { }
         internal ManagementClass(WmiObj def, string ns) : base(def, ns) { }
-
-        public override ManagementPath Path { get => base.Path; set => base.Path = value; }
 
         public ManagementObjectCollection GetInstances() => GetInstances(null);
 
@@ -381,12 +362,11 @@ namespace System.Management
         public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query) : this(scope, query, null) { }
         public ManagementObjectSearcher(ManagementScope scope, ObjectQuery query, EnumerationOptions options)
         {
-            Scope = scope ?? new ManagementScope(); Query = query ?? new ObjectQuery(); Options = options ?? new EnumerationOptions();
+            Scope = scope; Query = query;
         }
 
-        public ManagementScope Scope { get; set; }
-        public ObjectQuery Query { get; set; }
-        public EnumerationOptions Options { get; set; }
+        public ManagementScope Scope { get; }
+        public ObjectQuery Query { get; }
 
         public ManagementObjectCollection Get()
         {

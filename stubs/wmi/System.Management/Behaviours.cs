@@ -115,9 +115,7 @@ namespace System.Management
                 .Method("GetSD", c => { c["SD"] = Encoding.UTF8.GetBytes(GetSddl(c.Ns) + "\0"); return 0; }, Out("SD", CimType.UInt8, true))
                 .Method("SetSD", c =>
                 {
-                    var sd = c["SD"] as byte[];
-                    if (sd == null) return 0x80041008;   // WBEM_E_INVALID_PARAMETER
-                    lock (Repo.Lock) File.WriteAllText(Path.Combine(Repo.RequireNs(c.Ns), SddlFile), Encoding.UTF8.GetString(sd).TrimEnd('\0'));
+                    lock (Repo.Lock) File.WriteAllText(Path.Combine(Repo.RequireNs(c.Ns), SddlFile), Encoding.UTF8.GetString((byte[])c["SD"]).TrimEnd('\0'));
                     return 0;
                 }, In("SD", CimType.UInt8, true));
 
@@ -155,7 +153,7 @@ namespace System.Management
                 {
                     if (c.Target == null) throw Err.NotFound(c.Ns);
                     var d = new WmiObj { ClassName = "Win32_SecurityDescriptor" };
-                    foreach (var n in new[] { "ControlFlags", "DACL", "SACL", "Owner", "Group" })
+                    foreach (var n in new[] { "ControlFlags", "DACL" })
                     {
                         var p = c.Target.Find(n);
                         if (p != null) d.Props.Add(p.Clone());
@@ -201,12 +199,9 @@ namespace System.Management
             RegistryKey hive;
             switch (Convert.ToUInt32(c["hDefKey"] ?? 0x80000002u))
             {
-                case 0x80000000: hive = Registry.ClassesRoot; break;
                 case 0x80000001: hive = Registry.CurrentUser; break;
                 case 0x80000002: hive = Registry.LocalMachine; break;
-                case 0x80000003: hive = Registry.Users; break;
-                case 0x80000005: hive = Registry.CurrentConfig; break;
-                default: return 0x80041008;
+                default: return 0x80041008;   // WBEM_E_INVALID_PARAMETER
             }
             var path = (string)c["sSubKeyName"] ?? "";
             using (var k = path.Length == 0 ? hive : hive.OpenSubKey(path, false))

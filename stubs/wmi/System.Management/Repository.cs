@@ -15,13 +15,11 @@ namespace System.Management
         public bool IsArray;
         public bool Key;
         public object Value;   // CLR value of Type (arrays typed; embedded objects as WmiObj / WmiObj[])
-        public Dictionary<string, object> Qualifiers = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
 
         public WmiProp Clone()
         {
             var p = (WmiProp)MemberwiseClone();
             p.Value = Cim.CloneValue(Value);
-            p.Qualifiers = new Dictionary<string, object>(Qualifiers, StringComparer.OrdinalIgnoreCase);
             return p;
         }
     }
@@ -108,7 +106,6 @@ namespace System.Management
         public static ManagementException InvalidNamespace(string ns = null) => Make(ManagementStatus.InvalidNamespace, "Invalid namespace", ns);
         public static ManagementException InvalidClass(string ns = null) => Make(ManagementStatus.InvalidClass, "Invalid class", ns);
         public static ManagementException InvalidQuery(string ns = null) => Make(ManagementStatus.InvalidQuery, "Invalid query", ns);
-        public static ManagementException InvalidMethod(string ns = null) => Make(ManagementStatus.InvalidMethod, "Invalid method", ns);
         public static ManagementException InvalidPath(string ns = null) => Make(ManagementStatus.InvalidObjectPath, "Invalid object path", ns);
     }
 
@@ -322,7 +319,6 @@ namespace System.Management
                 if (p == null) { p = new WmiProp { Name = name }; target.Props.Add(p); }
                 p.Type = t; p.IsArray = arr || append; p.Value = null;
                 p.Key = words.Skip(1).Any(w => w.Equals("key", StringComparison.OrdinalIgnoreCase));
-                if (p.Key) p.Qualifiers["Key"] = true;
             }
             else if (p == null)
             {
@@ -629,7 +625,7 @@ namespace System.Management
                 var def = LoadStored(ns, inst.ClassName, out var insts) ?? throw Err.InvalidClass(ns);
                 var n = inst.Clone();
                 n.Namespace = ns; n.IsClass = false; n.ClassName = def.ClassName;
-                foreach (var dp in def.Props) { var p = n.Find(dp.Name); if (p != null) { p.Key = dp.Key; if (dp.Key) p.Qualifiers["Key"] = true; } }
+                foreach (var dp in def.Props) { var p = n.Find(dp.Name); if (p != null) p.Key = dp.Key; }
                 b?.BeforePut?.Invoke(ns, n, insts);
                 var keys = n.KeyValues();
                 int at = insts.FindIndex(i => i.MatchesKeys(keys));

@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using System.Text;
-using System.Text.RegularExpressions;
 
 namespace System.Management
 {
@@ -135,22 +134,12 @@ namespace System.Management
         }
     }
 
-    /// <summary>SELECT * | p1, p2 FROM Class [WHERE expr] with AND/OR/NOT, comparisons, LIKE, IS [NOT] NULL.</summary>
+    /// <summary>SELECT * | p1, p2 FROM Class [WHERE p = literal [AND ...]].</summary>
     internal sealed class Wql
     {
         public List<string> Select;   // null: *
         public string From;
-        Node where;
-
-        abstract class Node { public abstract bool Eval(WmiObj o); }
-        sealed class And : Node { public Node A, B; public override bool Eval(WmiObj o) => A.Eval(o) && B.Eval(o); }
-        sealed class Or : Node { public Node A, B; public override bool Eval(WmiObj o) => A.Eval(o) || B.Eval(o); }
-        sealed class Not : Node { public Node A; public override bool Eval(WmiObj o) => !A.Eval(o); }
-        sealed class Cmp : Node
-        {
-            public string Prop, Op; public object Lit;
-            public override bool Eval(WmiObj o) => Compare(Value(o, Prop), Op, Lit);
-        }
+        readonly List<KeyValuePair<string, object>> where = new List<KeyValuePair<string, object>>();
 
         List<string> toks; int at;
 
@@ -168,7 +157,18 @@ namespace System.Management
                 }
                 w.Expect("FROM");
                 w.From = w.Ident();
-                if (w.at < w.toks.Count) { w.Expect("WHERE"); w.where = w.OrExpr(); }
+                if (w.at < w.toks.Count)
+                {
+                    w.Expect("WHERE");
+                    while (true)
+                    {
+                        var prop = w.Ident();
+                        w.Expect("=");
+                        w.where.Add(new KeyValuePair<string, object>(prop, Literal(w.toks[w.at++])));
+                        if (!w.IsWord("AND")) break;
+                        w.at++;
+                    }
+                }
                 if (w.at < w.toks.Count) throw Err.InvalidQuery();
             }
             catch (ArgumentOutOfRangeException) { throw Err.InvalidQuery(); }
@@ -194,14 +194,9 @@ namespace System.Management
                     t.Add(sb.ToString());
                     continue;
                 }
-                if ("<>!".IndexOf(c) >= 0)
-                {
-                    int n = i + 1 < q.Length && (q[i + 1] == '=' || (c == '<' && q[i + 1] == '>')) ? 2 : 1;
-                    t.Add(q.Substring(i, n)); i += n; continue;
-                }
-                if ("=,()*".IndexOf(c) >= 0) { t.Add(c.ToString()); i++; continue; }
+                if ("=,*".IndexOf(c) >= 0) { t.Add(c.ToString()); i++; continue; }
                 int s = i;
-                while (i < q.Length && !char.IsWhiteSpace(q[i]) && "'\"<>!=,()*".IndexOf(q[i]) < 0) i++;
+                while (i < q.Length && !char.IsWhiteSpace(q[i]) && "'\"=,*".IndexOf(q[i]) < 0) i++;
                 t.Add(q.Substring(s, i - s));
             }
             return t;
@@ -217,118 +212,39 @@ namespace System.Management
             return t;
         }
 
-        Node OrExpr()
-        {
-            var a = AndExpr();
-            while (IsWord("OR")) { at++; a = new Or { A = a, B = AndExpr() }; }
-            return a;
-        }
-
-        Node AndExpr()
-        {
-            var a = Unary();
-            while (IsWord("AND")) { at++; a = new And { A = a, B = Unary() }; }
-            return a;
-        }
-
-        Node Unary()
-        {
-            if (IsWord("NOT")) { at++; return new Not { A = Unary() }; }
-            if (Peek() == "(") { at++; var e = OrExpr(); if (Peek() != ")") throw Err.InvalidQuery(); at++; return e; }
-            var prop = Ident();
-            if (IsWord("IS"))
-            {
-                at++;
-                bool not = IsWord("NOT");
-                if (not) at++;
-                Expect("NULL");
-                return new Cmp { Prop = prop, Op = not ? "<>" : "=", Lit = null };
-            }
-            var op = toks[at++].ToUpperInvariant();
-            if (op == "!=") op = "<>";
-            if (!new[] { "=", "<>", "<", ">", "<=", ">=", "LIKE" }.Contains(op)) throw Err.InvalidQuery();
-            return new Cmp { Prop = prop, Op = op, Lit = Literal(toks[at++]) };
-        }
-
         static object Literal(string t)
         {
             if (t.StartsWith("'")) return t.Substring(1);
             if (t.Equals("TRUE", StringComparison.OrdinalIgnoreCase)) return true;
             if (t.Equals("FALSE", StringComparison.OrdinalIgnoreCase)) return false;
-            if (t.Equals("NULL", StringComparison.OrdinalIgnoreCase)) return null;
             if (double.TryParse(t, NumberStyles.Float, CultureInfo.InvariantCulture, out double d)) return d;
             throw Err.InvalidQuery();
         }
 
-        /// <summary>A property or system property (__CLASS, __PATH, __RELPATH, ...) of an object.</summary>
+        /// <summary>A property or the system property __CLASS of an object.</summary>
         internal static object Value(WmiObj o, string name)
         {
-            if (name.StartsWith("__"))
-            {
-                switch (name.ToUpperInvariant())
-                {
-                    case "__CLASS": return o.ClassName;
-                    case "__DYNASTY": return o.ClassName;
-                    case "__SUPERCLASS": return null;
-                    case "__PATH": return o.FullPath;
-                    case "__RELPATH": return o.RelPath;
-                    case "__NAMESPACE": return o.Namespace;
-                    case "__SERVER": return Environment.MachineName;
-                    case "__GENUS": return o.IsClass ? 1 : 2;
-                    case "__PROPERTY_COUNT": return o.Props.Count;
-                }
-            }
+            if (string.Equals(name, "__CLASS", StringComparison.OrdinalIgnoreCase)) return o.ClassName;
             var p = o.Find(name);
             if (p == null) throw Err.NotFound(o.Namespace);
             return p.Value;
         }
 
-        static bool Compare(object v, string op, object lit)
+        /// <summary>Equality as WQL has it: text in any case (an object path also matches the same object's
+        /// other path form), booleans and numbers by value.</summary>
+        static bool Equal(object v, object lit)
         {
-            if (lit == null || v == null) return op == "=" ? v == lit : op == "<>" && (v == null) != (lit == null);
-            if (v is Array || v is WmiObj) return false;
-            int c;
-            if (v is bool vb) c = vb.CompareTo(lit is bool lb ? lb : lit is double ld ? ld != 0 : Cim.Convert(lit, CimType.Boolean, false) is bool cb && cb);
-            else if (v is string vs)
+            if (v == null || v is Array || v is WmiObj) return false;
+            if (v is bool vb) return vb == (lit is bool lb ? lb : lit is double ld ? ld != 0 : Cim.Convert(lit, CimType.Boolean, false) is bool cb && cb);
+            if (v is string vs)
             {
                 var ls = Cim.ToText(lit);
-                if (op == "LIKE") return Like(vs, ls);
-                c = string.Compare(vs, ls, StringComparison.OrdinalIgnoreCase);
-                if (c != 0 && (op == "=" || op == "<>") && ObjPath.SameObject(vs, ls)) c = 0;
+                return string.Equals(vs, ls, StringComparison.OrdinalIgnoreCase) || ObjPath.SameObject(vs, ls);
             }
-            else
-            {
-                double dv = Convert.ToDouble(v is char ch ? (int)ch : v, CultureInfo.InvariantCulture);
-                double dl;
-                if (lit is double d) dl = d;
-                else if (lit is bool b) dl = b ? 1 : 0;
-                else if (!double.TryParse(Cim.ToText(lit), NumberStyles.Float, CultureInfo.InvariantCulture, out dl)) return op == "<>";
-                c = dv.CompareTo(dl);
-            }
-            switch (op)
-            {
-                case "=": return c == 0;
-                case "<>": return c != 0;
-                case "<": return c < 0;
-                case ">": return c > 0;
-                case "<=": return c <= 0;
-                case ">=": return c >= 0;
-                default: return false;
-            }
-        }
-
-        static bool Like(string v, string pattern)
-        {
-            var rx = new StringBuilder("^");
-            for (int i = 0; i < pattern.Length; i++)
-            {
-                char c = pattern[i];
-                if (c == '%') rx.Append(".*");
-                else if (c == '_') rx.Append('.');
-                else if (c == '[') { int e = pattern.IndexOf(']', i); if (e < 0) e = pattern.Length - 1; rx.Append(pattern, i, e - i + 1); i = e; }
-                else rx.Append(Regex.Escape(c.ToString()));
-            }
-            return Regex.IsMatch(v, rx.Append('$').ToString(), RegexOptions.IgnoreCase | RegexOptions.Singleline);
+            double dv = Convert.ToDouble(v is char ch ? (int)ch : v, CultureInfo.InvariantCulture);
+            if (lit is double d) return dv == d;
+            if (lit is bool b) return dv == (b ? 1 : 0);
+            return double.TryParse(Cim.ToText(lit), NumberStyles.Float, CultureInfo.InvariantCulture, out double dl) && dv == dl;
         }
 
         /// <summary>Runs a query in a namespace: instances, or class definitions for meta_class.</summary>
@@ -351,7 +267,7 @@ namespace System.Management
             var res = new List<WmiObj>();
             foreach (var o in all)
             {
-                try { if (q.where != null && !q.where.Eval(o)) continue; }
+                try { if (!q.where.All(w => Equal(Value(o, w.Key), w.Value))) continue; }
                 catch (ManagementException) { throw Err.InvalidQuery(ns); }
                 if (q.Select == null || o.IsClass) { res.Add(o); continue; }
                 var r = o.Clone();

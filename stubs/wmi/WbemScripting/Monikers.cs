@@ -9,15 +9,11 @@ using WbemScripting;
 [StandardModule]
 public static class WbemMonikers
 {
-    /// <summary>winmgmts:[{security}!]\\HOST\namespace or winmgmts://HOST/namespace[:Class...] - a connection (or the object named).</summary>
-    public static object GetObject(string PathName = null, string Class = null)
+    /// <summary>winmgmts:\\HOST\namespace or winmgmts://HOST/namespace - a connection to the namespace.</summary>
+    public static object GetObject(string PathName)
     {
         const string prefix = "winmgmts:";
-        if (PathName == null || !PathName.StartsWith(prefix, StringComparison.OrdinalIgnoreCase)) return Interaction.GetObject(PathName, Class);
-        var path = PathName.Substring(prefix.Length);
-        if (path.StartsWith("{")) path = path.Substring(path.IndexOf('}') + 1).TrimStart('!');
-        var p = System.Management.ObjPath.Parse(path, null);
-        var services = new SWbemServices(p.Namespace);
-        return p.ClassName == null ? (object)services : services.Get(path);
+        if (PathName == null || !PathName.StartsWith(prefix, StringComparison.OrdinalIgnoreCase)) return Interaction.GetObject(PathName);
+        return new SWbemServices(PathName.Substring(prefix.Length));
     }
 }

@@ -19,15 +19,13 @@ namespace WbemScripting
         public SWbemSecurity Security_ { get; } = new SWbemSecurity();
 
         /// <summary>Every server is this machine's repository; user and password are not checked.</summary>
-        public SWbemServices ConnectServer(string strServer = ".", string strNamespace = "", string strUser = "", string strPassword = "",
-            string strLocale = "", string strAuthority = "", int iSecurityFlags = 0, object objWbemNamedValueSet = null)
-            => new SWbemServices(string.IsNullOrEmpty(strNamespace) ? ObjPath.DefaultNs : strNamespace);
+        public SWbemServices ConnectServer(string strServer, string strNamespace, string strUser, string strPassword)
+            => new SWbemServices(strNamespace);
     }
 
     public class SWbemSecurity
     {
         public int AuthenticationLevel { get; set; }
-        public int ImpersonationLevel { get; set; } = 3;
     }
 
     [ComVisible(true), ProgId("WScript.Network")]
@@ -47,37 +45,32 @@ namespace WbemScripting
             if (!Repo.NamespaceExists(this.ns)) throw Err.InvalidNamespace(this.ns);
         }
 
-        public SWbemObjectSet ExecQuery(string strQuery, string strQueryLanguage = "WQL", int iFlags = 16, object objWbemNamedValueSet = null)
+        public SWbemObjectSet ExecQuery(string strQuery, string strQueryLanguage = "WQL", int iFlags = 16)
             => new SWbemObjectSet(Wql.Run(ns, strQuery));
 
-        public SWbemObjectSet InstancesOf(string strClass, int iFlags = 16, object objWbemNamedValueSet = null)
+        public SWbemObjectSet InstancesOf(string strClass)
             => new SWbemObjectSet(Repo.Instances(ns, strClass));
 
         /// <summary>The classes of the namespace (the repository keeps no class hierarchy).</summary>
-        public SWbemObjectSet SubclassesOf(string strSuperclass = "", int iFlags = 16, object objWbemNamedValueSet = null)
+        public SWbemObjectSet SubclassesOf()
             => new SWbemObjectSet(Repo.ClassNames(ns).Select(n => Repo.GetClass(ns, n)).Where(c => c != null));
 
         /// <summary>A class ("Class") or an instance ("Class.Key='v'").</summary>
-        public SWbemObject Get(string strObjectPath = "", int iFlags = 0, object objWbemNamedValueSet = null)
+        public SWbemObject Get(string strObjectPath)
         {
-            if (string.IsNullOrEmpty(strObjectPath)) return new SWbemObject(new WmiObj { Namespace = ns, IsClass = true });
             var p = ObjPath.Parse(strObjectPath, ns);
             return new SWbemObject(p.IsInstance ? Repo.GetInstance(p.Namespace, p.ClassName, p.Keys).Clone() : Repo.RequireClass(p.Namespace, p.ClassName));
         }
 
-        public SWbemObject ExecMethod(string strObjectPath, string strMethodName, object objWbemInParams = null, int iFlags = 0, object objWbemNamedValueSet = null)
-        {
-            var p = ObjPath.Parse(strObjectPath, ns);
-            var target = p.IsInstance ? Repo.GetInstance(p.Namespace, p.ClassName, p.Keys) : null;
-            return new SWbemObject(Behaviours.Invoke(p.Namespace, p.ClassName, strMethodName, target, (objWbemInParams as SWbemObject)?.Obj));
-        }
+        /// <summary>A static method of a class ("Class").</summary>
+        public SWbemObject ExecMethod(string strObjectPath, string strMethodName, object objWbemInParams)
+            => new SWbemObject(Behaviours.Invoke(ns, strObjectPath, strMethodName, null, ((SWbemObject)objWbemInParams).Obj));
     }
 
     public class SWbemObjectSet : IEnumerable
     {
         readonly List<SWbemObject> items;
         internal SWbemObjectSet(IEnumerable<WmiObj> objs) { items = objs.Select(o => new SWbemObject(o)).ToList(); }
-        public int Count => items.Count;
         public IEnumerator GetEnumerator() => items.GetEnumerator();
     }
 
@@ -86,11 +79,6 @@ namespace WbemScripting
         readonly WmiObj obj;
         internal SWbemObjectPath(WmiObj obj) { this.obj = obj; }
         public string Path => obj.FullPath;
-        public string RelPath => obj.RelPath;
-        public string Class => obj.ClassName;
-        public string Namespace => obj.Namespace;
-        public string Server => Environment.MachineName;
-        public override string ToString() => Path;
     }
 
     public class SWbemMethodSet
@@ -104,12 +92,10 @@ namespace WbemScripting
     {
         internal SWbemMethod(WmiObj obj, string name)
         {
-            Name = name;
             var p = Behaviours.InParams(obj.Namespace, obj.ClassName, name);
             p.IsClass = true;
             InParameters = new SWbemObject(p);
         }
-        public string Name { get; }
         public SWbemObject InParameters { get; }
     }
 
@@ -127,30 +113,23 @@ namespace WbemScripting
             return v;
         }
 
-        static object In(object v)
-        {
-            if (v is SWbemObject o) return o.Obj;
-            if (v is object[] oa && oa.Length > 0 && oa.All(x => x is SWbemObject)) return oa.Select(x => ((SWbemObject)x).Obj).ToArray();
-            return v;
-        }
-
         public SWbemObjectPath Path_ => new SWbemObjectPath(Obj);
         public SWbemMethodSet Methods_ => new SWbemMethodSet(Obj);
 
-        public SWbemObjectPath Put_(int iFlags = 0, object objWbemNamedValueSet = null)
+        public SWbemObjectPath Put_()
         {
             if (Obj.IsClass) Repo.PutClass(Obj);
             else Obj = Repo.PutInstance(Obj).Clone();
             return Path_;
         }
 
-        public void Delete_(int iFlags = 0, object objWbemNamedValueSet = null)
+        public void Delete_()
         {
             if (Obj.IsClass) Repo.DeleteClass(Obj.Namespace, Obj.ClassName);
             else Repo.DeleteInstance(Obj.Namespace, Obj.ClassName, Obj.KeyValues());
         }
 
-        public SWbemObject SpawnInstance_(int iFlags = 0)
+        public SWbemObject SpawnInstance_()
         {
             var o = Obj.Spawn();
             o.Namespace = Obj.Namespace;
@@ -172,7 +151,7 @@ namespace WbemScripting
 
         public override bool TrySetMember(SetMemberBinder binder, object value)
         {
-            Obj.Set(binder.Name, In(value));
+            Obj.Set(binder.Name, value);
             return true;
         }
 
@@ -186,9 +165,7 @@ namespace WbemScripting
             if (m == null) { result = null; return false; }
             if (m == "Methods_" && args.Length == 1) { result = Methods_[Convert.ToString(args[0])]; return true; }
             var mi = GetType().GetMethod(m) ?? GetType().GetProperty(m).GetGetMethod();
-            var ps = mi.GetParameters();
-            var call = ps.Select((p, i) => i < args.Length && args[i] != Missing.Value && args[i] != null ? args[i] : p.DefaultValue).ToArray();
-            try { result = mi.Invoke(this, call); }
+            try { result = mi.Invoke(this, null); }
             catch (TargetInvocationException e) { throw e.InnerException; }
             return true;
         }
@@ -198,7 +175,5 @@ namespace WbemScripting
             public Getter(string name) : base(name, true) { }
             public override DynamicMetaObject FallbackGetMember(DynamicMetaObject target, DynamicMetaObject errorSuggestion) => throw new NotSupportedException();
         }
-
-        public override IEnumerable<string> GetDynamicMemberNames() => Obj.Props.Select(p => p.Name).Concat(Members);
     }
 }
