@@ -57,7 +57,7 @@ namespace ReportServerStandIn
         {
             var url = context.Request.Url;
             bool reportService = url.AbsolutePath.EndsWith("/ReportService2010.asmx", StringComparison.OrdinalIgnoreCase);
-            if (context.Request.HttpMethod != "POST" || (!reportService && url.AbsolutePath.EndsWith(".asmx", StringComparison.OrdinalIgnoreCase)))
+            if (context.Request.HttpMethod != "POST")
             {
                 context.Response.StatusCode = 404;
                 return;

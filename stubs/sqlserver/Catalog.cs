@@ -42,9 +42,8 @@ namespace SqlServerStandIn
 
     class Catalog
     {
-        /// <summary>Fixed database roles every database has.</summary>
-        public static readonly string[] FixedRoles = { "public", "db_owner", "db_accessadmin", "db_securityadmin", "db_ddladmin",
-            "db_backupoperator", "db_datareader", "db_datawriter", "db_denydatareader", "db_denydatawriter" };
+        /// <summary>Fixed database roles every database has (the one the callers use).</summary>
+        public static readonly string[] FixedRoles = { "db_datareader" };
 
         public readonly List<string[]> Records = new List<string[]>();
         public bool Changed;

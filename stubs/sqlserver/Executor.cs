@@ -14,9 +14,6 @@ namespace SqlServerStandIn
     {
         const int More = 0x01, Failed = 0x02, Count = 0x10;
         const string DefaultVersion = "Microsoft SQL Server 2012 - 11.0.3000.0 (X64)";
-        static readonly HashSet<string> Reserved = new HashSet<string>(StringComparer.OrdinalIgnoreCase) {
-            "WHERE", "ORDER", "OPTION", "GROUP", "UNION", "USE", "IF", "ELSE", "BEGIN", "END", "SELECT", "DROP", "CREATE",
-            "GRANT", "ALTER", "EXEC", "EXECUTE", "INSERT", "UPDATE", "DELETE", "DECLARE", "SET", "PRINT", "RETURN", "ON" };
 
         readonly Catalog catalog;
         readonly ClientConnection connection;
@@ -76,7 +73,7 @@ namespace SqlServerStandIn
             while (true)
             {
                 Token t = Peek();
-                if (t == null || !(t.Kind == TokenKind.Name || (t.Kind == TokenKind.Word && !Reserved.Contains(t.Value)))) throw Syntax(t);
+                if (t == null || !(t.Kind == TokenKind.Name || t.Kind == TokenKind.Word)) throw Syntax(t);
                 parts.Add(t.Value); pos++;
                 if (!Skip(".")) return parts.ToArray();
             }

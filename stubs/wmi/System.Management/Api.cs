@@ -77,7 +77,7 @@ namespace System.Management
         public ManagementScope() : this(@"root\cimv2") { }
         public ManagementScope(string path) { Path = new ManagementPath(path); }
 
-        public ManagementPath Path { get; set; }
+        public ManagementPath Path { get; }
         internal string Ns => string.IsNullOrEmpty(Path?.Path) ? ObjPath.DefaultNs : ObjPath.NormNs(Path.Path);
         public void Connect() => Repo.RequireNs(Ns);
     }
@@ -173,10 +173,7 @@ namespace System.Management
             {
                 var d = Data;
                 if (string.Equals(propertyName, "__class", StringComparison.OrdinalIgnoreCase)) { d.ClassName = (string)value; return; }
-                var p = d.Find(propertyName);
-                if (p == null && d.IsClass) { var t = Cim.Infer(value, out bool arr); d.Add(propertyName, t, arr, value); return; }
-                if (p == null) throw Err.NotFound(d.Namespace);
-                p.Value = Cim.Convert(value, p.Type, p.IsArray);
+                d.Set(propertyName, value);
             }
         }
 
@@ -395,31 +392,17 @@ namespace System.Management
             return date.ToString("yyyyMMddHHmmss", inv) + "." + micro.PadLeft(6, '0') + utc;
         }
 
-        /// <summary>The local DateTime of a DMTF date; '*' fields take their smallest value.</summary>
+        /// <summary>The local DateTime of a DMTF date.</summary>
         public static DateTime ToDateTime(string dmtfDate)
         {
-            if (dmtfDate == null) throw new ArgumentOutOfRangeException(nameof(dmtfDate));
             if (dmtfDate.Length != 25) throw new ArgumentOutOfRangeException(nameof(dmtfDate));
-            int Field(int at, int len, int dflt)
-            {
-                var s = dmtfDate.Substring(at, len);
-                if (s.Trim('*').Length == 0) return dflt;
-                return int.Parse(s, NumberStyles.None, CultureInfo.InvariantCulture);
-            }
+            int Field(int at, int len) => int.Parse(dmtfDate.Substring(at, len), NumberStyles.None, CultureInfo.InvariantCulture);
             try
             {
-                int year = Field(0, 4, DateTime.MinValue.Year), month = Field(4, 2, 1), day = Field(6, 2, 1);
-                int hour = Field(8, 2, 0), minute = Field(10, 2, 0), second = Field(12, 2, 0);
-                long micro = Field(15, 6, 0);
-                var dt = new DateTime(year, month, day, hour, minute, second, 0, DateTimeKind.Local).AddTicks(micro * 10);
-                var utcText = dmtfDate.Substring(22, 3);
-                if (utcText != "***")
-                {
-                    int utc = int.Parse(utcText, CultureInfo.InvariantCulture) * (dmtfDate[21] == '-' ? -1 : 1);
-                    long local = TimeZone.CurrentTimeZone.GetUtcOffset(dt).Ticks / TimeSpan.TicksPerMinute;
-                    dt = dt.AddMinutes(local - utc);
-                }
-                return dt;
+                var dt = new DateTime(Field(0, 4), Field(4, 2), Field(6, 2), Field(8, 2), Field(10, 2), Field(12, 2), 0, DateTimeKind.Local).AddTicks(Field(15, 6) * 10L);
+                int utc = Field(22, 3) * (dmtfDate[21] == '-' ? -1 : 1);
+                long local = TimeZone.CurrentTimeZone.GetUtcOffset(dt).Ticks / TimeSpan.TicksPerMinute;
+                return dt.AddMinutes(local - utc);
             }
             catch (FormatException) { throw new ArgumentOutOfRangeException(nameof(dmtfDate)); }
         }

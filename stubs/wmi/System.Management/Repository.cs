@@ -135,29 +135,6 @@ namespace System.Management
             }
         }
 
-        /// <summary>The CimType a CLR value would have (for untyped additions).</summary>
-        public static CimType Infer(object v, out bool isArray)
-        {
-            isArray = v is Array && !(v is string);
-            var t = isArray ? v.GetType().GetElementType() : v?.GetType();
-            if (t == null) return CimType.String;
-            if (t == typeof(sbyte)) return CimType.SInt8;
-            if (t == typeof(byte)) return CimType.UInt8;
-            if (t == typeof(short)) return CimType.SInt16;
-            if (t == typeof(ushort)) return CimType.UInt16;
-            if (t == typeof(int)) return CimType.SInt32;
-            if (t == typeof(uint)) return CimType.UInt32;
-            if (t == typeof(long)) return CimType.SInt64;
-            if (t == typeof(ulong)) return CimType.UInt64;
-            if (t == typeof(float)) return CimType.Real32;
-            if (t == typeof(double)) return CimType.Real64;
-            if (t == typeof(bool)) return CimType.Boolean;
-            if (t == typeof(char)) return CimType.Char16;
-            if (t == typeof(DateTime)) return CimType.DateTime;
-            if (typeof(ManagementBaseObject).IsAssignableFrom(t) || t == typeof(WmiObj)) return CimType.Object;
-            return CimType.String;
-        }
-
         /// <summary>A value as the CLR type of a CIM type (arrays element-wise); "Type mismatch" when it cannot be.</summary>
         public static object Convert(object v, CimType t, bool isArray)
         {
