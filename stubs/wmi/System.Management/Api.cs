@@ -16,8 +16,8 @@ namespace System.Management
 
     public enum ManagementStatus
     {
-        NoError = 0, Failed = unchecked((int)0x80041001), NotFound = unchecked((int)0x80041002), TypeMismatch = unchecked((int)0x80041005),
-        InvalidParameter = unchecked((int)0x80041008), NotSupported = unchecked((int)0x8004100C), InvalidNamespace = unchecked((int)0x8004100E),
+        Failed = unchecked((int)0x80041001), NotFound = unchecked((int)0x80041002), TypeMismatch = unchecked((int)0x80041005),
+        InvalidNamespace = unchecked((int)0x8004100E),
         InvalidClass = unchecked((int)0x80041010), InvalidQuery = unchecked((int)0x80041017),
         InvalidObjectPath = unchecked((int)0x8004103A),
     }
@@ -30,10 +30,7 @@ namespace System.Management
         internal ManagementException(string message, ManagementStatus code, string ns) : base(message)
         {
             this.code = code;
-            var o = new WmiObj { ClassName = "__ExtendedStatus", Namespace = ObjPath.NormNs(ns) ?? ObjPath.DefaultNs };
-            o.Add("Description", CimType.String, false, message);
-            o.Add("StatusCode", CimType.UInt32, false, unchecked((uint)code));
-            info = new ManagementBaseObject(o);
+            info = new ManagementBaseObject(new WmiObj { ClassName = "__ExtendedStatus", Namespace = ObjPath.NormNs(ns) ?? ObjPath.DefaultNs });
         }
 
         public ManagementStatus ErrorCode => code;

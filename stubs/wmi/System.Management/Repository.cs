@@ -494,7 +494,6 @@ namespace System.Management
             lock (Lock)
             {
                 var dir = RequireNs(parent);
-                if (string.IsNullOrEmpty(name) || name.IndexOfAny(new[] { '\\', '/', ':' }) >= 0) throw Err.Make(ManagementStatus.InvalidParameter, "Invalid parameter");
                 if (Entry(dir, name, true) == null) Directory.CreateDirectory(Path.Combine(dir, name));
             }
         }
@@ -550,7 +549,6 @@ namespace System.Management
         {
             lock (Lock)
             {
-                if (string.IsNullOrEmpty(def.ClassName)) throw Err.Make(ManagementStatus.InvalidParameter, "Invalid parameter");
                 var dir = RequireNs(def.Namespace);
                 var old = LoadStored(def.Namespace, def.ClassName, out var insts);
                 var f = ClassFilePath(dir, def.ClassName) ?? Path.Combine(dir, def.ClassName + Ext);
