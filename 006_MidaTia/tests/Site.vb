@@ -92,7 +92,7 @@ Friend Module Site
         Dim sUsers = Path.Combine(gsDIR, "ntlm-users")
         File.WriteAllText(sUsers, "SITE:setup:secret" & vbLf)
         Environment.SetEnvironmentVariable("NTLM_USER_FILE", sUsers)
-        Dim oSql As New StandIn("sqlserver/bin/Debug/SqlServerStandIn.exe", {"database" & vbTab & "master" & vbTab & "130", "database" & vbTab & "CM_ABC" & vbTab & "130",
+        Dim oSql As New StandIn("sqlserver/bin/Debug/SqlServerStandIn.exe", {"version" & vbTab & "Microsoft SQL Server 2016 (SP2) - 13.0.5026.0 (X64)", "database" & vbTab & "master" & vbTab & "130", "database" & vbTab & "CM_ABC" & vbTab & "130",
                                 "role" & vbTab & "CM_ABC" & vbTab & "smsschm_users"}.Concat(lines).ToArray())
         SetupField("msSQLConnectionString", "Server=127.0.0.1," & oSql.Port & ";Database=CM_ABC; Trusted_Connection=True;")
         Return oSql

@@ -13,7 +13,6 @@ namespace SqlServerStandIn
     class Executor
     {
         const int More = 0x01, Failed = 0x02, Count = 0x10;
-        const string DefaultVersion = "Microsoft SQL Server 2012 - 11.0.3000.0 (X64)";
 
         readonly Catalog catalog;
         readonly ClientConnection connection;
@@ -196,7 +195,7 @@ namespace SqlServerStandIn
             {
                 string version = catalog.Field(catalog.Find("version"), 1);
                 columns = new List<Column> { new Column("@@VERSION") };
-                rows.Add(new object[] { version.Length > 0 ? version : DefaultVersion });
+                rows.Add(new object[] { version.Length > 0 ? version : (object)DBNull.Value });
                 return;
             }
             string table = Last(name).ToLowerInvariant(), db = DatabaseOf(name);
