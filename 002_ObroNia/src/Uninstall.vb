@@ -323,7 +323,7 @@ Module Uninstall
                 ' Reports are removed only from a reporting point that answered. The uploaded RDL
                 ' cleanup below runs either way.
                 If gbConnectedToRP Then
-                    'This will delete the folder ralrato reporting and all sub folders and reports 
+                    'This will delete the folder MidaTia and all sub folders and reports 
                     If Not gbSilent Then
                         frmMain.prgUninstall.Increment(1)
                     End If
@@ -331,7 +331,7 @@ Module Uninstall
                     AddLine("Deleteing reports", L_INFO)
                     ' Deleting this one folder item removes the add-on's whole folder tree on that
                     ' report server.
-                    sItem = "/" & gsSRSFolder & "/Ralrato Reporting"
+                    sItem = "/" & gsSRSFolder & "/MidaTia"
                     Try
                         oRS2010.DeleteItem(sItem)
                     Catch ex As Exception
@@ -378,11 +378,10 @@ Module Uninstall
     Private Sub DeleteDestinationFolder()
         Try
             ' msDestinationFolder must end in a backslash, because "Reports" is appended to it
-            ' directly. Directory.Delete without the recursive flag throws if the folder still
-            ' holds anything, and that error is only logged.
-            If System.IO.Directory.Exists(msDestinationFolder & "Reports\Ralrato Reporting") Then
-                System.IO.Directory.Delete(msDestinationFolder & "Reports\Ralrato Reporting")
-                AddLine("Ralrato Reporting directory successfully deleted.", L_INFO)
+            ' directly. The folder is deleted with its category sub-folders and reports.
+            If System.IO.Directory.Exists(msDestinationFolder & "Reports\MidaTia") Then
+                System.IO.Directory.Delete(msDestinationFolder & "Reports\MidaTia", True)
+                AddLine("MidaTia directory successfully deleted.", L_INFO)
             End If
 
         Catch ex As Exception

@@ -51,6 +51,7 @@ Public Class UninstallTests
         SetRegistry("Software\Microsoft\SMS\Client\Configuration\Client Properties", "Local SMS Path", msDir & "/")
         SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Type", iType)
         SetRegistry("SOFTWARE\Ralrato\MidaTia", "Path", msInst)
+        SetRegistry("SOFTWARE\Microsoft\SMS\SRSRP", "InstallDIR", msDir & "/srsrp/")
         WriteFile(Path.Combine(msInst, "Reports", "XML", "ER.xml"), "<EWR><Reports>" &
             "<Report><Name>R1</Name><NumSQL>2</NumSQL><SQLName1>rpt_A</SQLName1><SQLType1>P</SQLType1><SQLName2>rpt_B</SQLName2><SQLType2>P</SQLType2></Report>" &
             "<Report><Name>R2</Name><NumSQL>0</NumSQL></Report>" &
@@ -59,19 +60,24 @@ Public Class UninstallTests
         WriteFile(Path.Combine(msInst, "Reports", "ER.zip"), "zip")
         WriteFile(Path.Combine(msInst, "MOF", "ERConfig1.mof"), "mof")
         WriteFile(Path.Combine(msInst, "MOF", "notes.txt"), "kept")
+        ' the RDLs the setup copies to the local reporting point, beside a folder of another product
+        WriteFile(Path.Combine(msDir, "srsrp", "Reports", "MidaTia", "Computer Details", "Summary.rdl"), "<Report/>")
+        WriteFile(Path.Combine(msDir, "srsrp", "Reports", "Other", "Keep.rdl"), "<Report/>")
 
-        ' SQL Server (port other than 1433) and two reporting points, each with the add-on's folder
+        ' SQL Server (port other than 1433), two reporting points, each with the add-on's folder, and this
+        ' machine's own reporting point, which does not answer
         WriteFile(Path.Combine(msDir, "sql", "catalog.txt"), "database" & vbTab & "master" & vbLf & "database" & vbTab & "CM_T01" & vbLf &
             String.Concat({"rpt_A", "rpt_B", "rpt_C", "rpt_Keep"}.Select(Function(n) "object" & vbTab & "CM_T01" & vbTab & n & vbTab & "P" & vbLf)))
         WriteFile(Path.Combine(msDir, "ntlm"), "DOMAIN:user:password")
         Dim iSQL = StartServer("sqlserver/bin/Debug/SqlServerStandIn.exe", Path.Combine(msDir, "sql"))
         Dim sRSProps = ""
         For i = 1 To 2
-            WriteFile(Path.Combine(msDir, "rs" & i, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_T01""/><Item Path=""/ConfigMgr_T01/Ralrato Reporting""/>" &
-                "<Item Path=""/ConfigMgr_T01/Ralrato Reporting/R1"" Type=""Report""/></Catalog>")
+            WriteFile(Path.Combine(msDir, "rs" & i, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_T01""/><Item Path=""/ConfigMgr_T01/MidaTia""/>" &
+                "<Item Path=""/ConfigMgr_T01/MidaTia/Computer Details""/><Item Path=""/ConfigMgr_T01/MidaTia/Computer Details/R1"" Type=""Report""/></Catalog>")
             Dim iRS = StartServer("reportserver/bin/Debug/ReportServer.exe", Path.Combine(msDir, "rs" & i))
             sRSProps &= "  Props[] = {" & vbLf & "    PropertyName = ReportServerUri" & vbLf & "    Value2 = http://127.0.0.1:" & iRS & "/ReportServer" & vbLf & "  }" & vbLf
         Next
+        sRSProps &= "  Props[] = {" & vbLf & "    PropertyName = ReportServerUri" & vbLf & "    Value2 = http://" & Environment.MachineName & "/ReportServer" & vbLf & "  }" & vbLf
 
         WriteFile(Path.Combine(msDir, "wmi", "root", "sms", "SMS_ProviderLocation.txt"), "class SMS_ProviderLocation" & vbLf & "  Machine : string key" & vbLf &
             "  SiteCode : string" & vbLf & "  ProviderForLocalSite : boolean" & vbLf & "instance" & vbLf & "  Machine = " & Environment.MachineName & vbLf & "  SiteCode = T01" & vbLf & "  ProviderForLocalSite = True" & vbLf)
@@ -123,9 +129,11 @@ Public Class UninstallTests
         ' report folder gone from both reporting points, the site's own folder kept
         For i = 1 To 2
             Dim sCatalog = File.ReadAllText(Path.Combine(msDir, "rs" & i, "catalog.xml"))
-            Assert.DoesNotContain("Ralrato Reporting", sCatalog)
+            Assert.DoesNotContain("MidaTia", sCatalog)
             Assert.Contains("/ConfigMgr_T01", sCatalog)
         Next
+        ' the local reporting point's RDL tree gone, the other folder kept
+        Assert.Equal({"Other"}, Directory.GetDirectories(Path.Combine(msDir, "srsrp", "Reports")).Select(AddressOf Path.GetFileName))
         ' the 20 inventory classes deleted, another kept; MOF files deleted
         Dim sInventory = SiteText("SMS_InventoryClass")
         Assert.DoesNotContain("Ralrato|", sInventory)
@@ -153,7 +161,7 @@ Public Class UninstallTests
         Dim sLog = RunUninstall("ObroNia.exe", "/SILENT")
         Assert.Contains("Not a SMS site Server", sLog)
         Assert.DoesNotContain("Uninstalling", sLog)
-        Assert.Contains("Ralrato Reporting", File.ReadAllText(Path.Combine(msDir, "rs1", "catalog.xml")))
+        Assert.Contains("MidaTia", File.ReadAllText(Path.Combine(msDir, "rs1", "catalog.xml")))
         Assert.Contains("rpt_A", File.ReadAllText(Path.Combine(msDir, "sql", "catalog.txt")))
         Assert.Contains("Ralrato|ES_TLS|1.0", SiteText("SMS_InventoryClass"))
         Assert.True(File.Exists(Path.Combine(msInst, "MOF", "ERConfig1.mof")))
