@@ -581,7 +581,7 @@ namespace RALSAZO_User
                 subKeys = (string[])oInArgs[2];
                 foreach (string subkey in subKeys)
                 {
-                    if (subkey == "Wow6432Node")
+                    if (subkey.ToUpper() == "WOW6432NODE")
                     {
                         IsWoW64 = true;
                         break;
@@ -1467,7 +1467,7 @@ namespace RALSAZO_User
                 string[] netshares = Registry.CurrentUser.OpenSubKey("Network")?.GetSubKeyNames() ?? new string[0];
                 foreach (string drive in netshares)
                 {
-                    DeviceID = drive + ":";
+                    DeviceID = drive.ToUpper() + ":";
 
                     replace = false;
 

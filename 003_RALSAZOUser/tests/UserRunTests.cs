@@ -37,7 +37,7 @@ namespace RALSAZO_User.Tests
             return Rows(RalratoUtils.RalratoScope, RalratoUtils.strRALSAZO).Single(r => (string)r["Module"] == module);
         }
 
-        /// <summary>Defines the class (from the values' types) when absent, then adds one instance.</summary>
+        /// <summary>Defines the class (from the values' types, keyed by the first) when absent, then adds one instance.</summary>
         static void Seed(string scope, string cls, params object[] nameValues)
         {
             ManagementScope ms = new ManagementScope(scope);
@@ -52,6 +52,7 @@ namespace RALSAZO_User.Tests
                     object v = nameValues[i + 1];
                     CimType t = v is bool ? CimType.Boolean : v is uint ? CimType.UInt32 : v is ulong ? CimType.UInt64 : CimType.String;
                     mc.Properties.Add((string)nameValues[i], t, false);
+                    if (i == 0) mc.Properties[(string)nameValues[i]].Qualifiers.Add("Key", true);
                 }
                 mc.Put();
                 mc = new ManagementClass(ms, new ManagementPath(cls), null);
@@ -139,13 +140,15 @@ namespace RALSAZO_User.Tests
         [Fact]
         public void UserARPWritesOneRowPerUninstallKey()
         {
-            string product = "{" + Guid.NewGuid().ToString() + "}";
+            string product = "{" + Guid.NewGuid().ToString() + "}", product32 = "{" + Guid.NewGuid().ToString() + "}";
             using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\Microsoft\Windows\CurrentVersion\Uninstall\" + product))
             {
                 key.SetValue("DisplayName", "Tool");
                 key.SetValue("Publisher", "Maker");
                 key.SetValue("DisplayVersion", "2.1");
             }
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Software\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall\" + product32))
+                key.SetValue("DisplayName", "Tool32");
             RunPastLicence(RalratoModuleType.ESP_UserARP, "ProductId", "gone");
             List<ManagementObject> rows = CurrentUserRows(RalratoModuleType.ESP_UserARP);
             Assert.DoesNotContain(rows, r => (string)r["ProductId"] == "gone");
@@ -154,6 +157,8 @@ namespace RALSAZO_User.Tests
             Assert.Equal("Maker", row["Publisher"]);
             Assert.Equal("2.1", row["Version"]);
             Assert.Equal("[Not Available]", row["InstallDate"]);
+            Assert.Equal("x64", row["Architecture"]);
+            Assert.Equal("x86", Assert.Single(rows, r => (string)r["ProductId"] == product32)["Architecture"]);
             AssertOtherUserRowStays(RalratoModuleType.ESP_UserARP);
         }
 
@@ -179,12 +184,18 @@ namespace RALSAZO_User.Tests
             Registry.CurrentUser.DeleteSubKeyTree("Network", false);
             Seed(RalratoUtils.cimv2Scope, "Win32_LogicalDisk", "DeviceID", "C:", "Compressed", false, "Description", "Local Fixed Disk", "DriveType", 3u,
                 "FileSystem", "NTFS", "FreeSpace", 10ul, "MediaType", 12u, "Name", "C:", "ProviderName", "", "Size", 20ul, "VolumeName", "OS", "VolumeSerialNumber", "AB12");
+            Seed(RalratoUtils.cimv2Scope, "Win32_LogicalDisk", "DeviceID", "M:", "Compressed", false, "Description", "Network Connection", "DriveType", 4u,
+                "FileSystem", "NTFS", "FreeSpace", 1ul, "MediaType", 0u, "Name", "M:", "ProviderName", @"\\srv\home", "Size", 2ul, "VolumeName", "Home", "VolumeSerialNumber", "EF56");
             Seed(RalratoUtils.cimv2Scope, "Win32_NetworkConnection", "LocalName", "C:");
+            Seed(RalratoUtils.cimv2Scope, "Win32_NetworkConnection", "LocalName", "M:");
             Seed(RalratoUtils.cimv2Scope, "Win32_MappedLogicalDisk", "DeviceID", "Y:", "Compressed", false, "FileSystem", "NTFS", "ProviderName", @"\\srv\data",
                 "VolumeName", "Data", "FreeSpace", 5ul, "VolumeSerialNumber", "CD34", "Size", 8ul);
+            Seed(RalratoUtils.cimv2Scope, "Win32_MappedLogicalDisk", "DeviceID", "M:");
+            using (RegistryKey key = Registry.CurrentUser.CreateSubKey(@"Network\M"))
+                key.SetValue("RemotePath", @"\\srv\home");
             RunPastLicence(RalratoModuleType.ESP_UserDrive, "DeviceID", "Q:");
             List<ManagementObject> rows = CurrentUserRows(RalratoModuleType.ESP_UserDrive);
-            Assert.Equal(new[] { "C:", "Y:" }, rows.Select(r => (string)r["DeviceID"]).OrderBy(d => d));
+            Assert.Equal(new[] { "C:", "M:", "Y:" }, rows.Select(r => (string)r["DeviceID"]).OrderBy(d => d));
             ManagementObject local = rows.Single(r => (string)r["DeviceID"] == "C:");
             Assert.Equal("Local Disk", local["DriveType"]);
             Assert.Equal("FixedMedia", local["MediaType"]);
@@ -193,8 +204,12 @@ namespace RALSAZO_User.Tests
             Assert.Equal("Share", mapped["DriveType"]);
             Assert.Equal("Data", mapped["VolumeName"]);
             Assert.Equal(@"\\srv\data", mapped["ProviderName"]);
+            // a drive in every source, HKCU\Network too, is the logical disk's row
+            ManagementObject network = rows.Single(r => (string)r["DeviceID"] == "M:");
+            Assert.Equal(15, network["DetectionMethod"]);
+            Assert.Equal("Network Drive", network["DriveType"]);
+            Assert.Equal("Home", network["VolumeName"]);
             AssertOtherUserRowStays(RalratoModuleType.ESP_UserDrive);
-            // No HKCU\Network key is no error.
             Assert.Equal("Success", Status("ESP_UserDrive")["Error"]);
         }
     }
