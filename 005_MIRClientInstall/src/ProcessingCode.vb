@@ -806,13 +806,13 @@ Module ProcessingCode
             sSearch = ""
 
             ' GetTempFileName creates an empty file and returns its path. The loop walks back
-            ' to the last backslash, and iCtr counts the characters to cut off. For example,
+            ' to the last backslash or slash, and iCtr counts the characters to cut off. For example,
             ' "C:\T\tmp1.tmp" becomes "C:\T\MIRClientInstall.log".
             sShortDir = My.Computer.FileSystem.GetTempFileName
             sString = sShortDir
             iLengthString = sString.Length
-            While sSearch <> "\" And iLengthString <> 1
-                'Loop while not found last \ or end of the string name (in error)
+            While sSearch <> "\" And sSearch <> "/" And iLengthString <> 1
+                'Loop while not found last \ or / or end of the string name (in error)
                 iLengthString = iLengthString - 1
                 sSearch = sString.Substring(iLengthString, 1)
                 iCtr += 1

@@ -9,13 +9,18 @@ Public Class CommandLineTests
 
     ''' <summary>Runs a copy of MIRClientInstall.exe in its own folder with the given config values and command line,
     ''' msiexec.exe answered by the stand-in in stubs/msiexec unless bMsiexec is False. The log goes to the SMS client's
-    ''' log folder, seeded here in the registry of the run (MONO_REGISTRY_PATH).</summary>
-    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String, Optional bMsiexec As Boolean = True) As Integer
+    ''' log folder, seeded here in the registry of the run (MONO_REGISTRY_PATH), or without bSmsClient to the temp
+    ''' folder, which is sDir.</summary>
+    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String, Optional bMsiexec As Boolean = True, Optional bSmsClient As Boolean = True) As Integer
         Directory.CreateDirectory(Path.Combine(sDir, "logs"))
-        Using oKey = Registry.LocalMachine.CreateSubKey("Software\Microsoft\SMS\Client\Configuration\Client Properties")
-            oKey.SetValue("Local SMS Path", sDir & "/")
-            oKey.Flush()
-        End Using
+        If bSmsClient Then
+            Using oKey = Registry.LocalMachine.CreateSubKey("Software\Microsoft\SMS\Client\Configuration\Client Properties")
+                oKey.SetValue("Local SMS Path", sDir & "/")
+                oKey.Flush()
+            End Using
+        Else
+            Registry.LocalMachine.DeleteSubKeyTree("Software\Microsoft\SMS\Client\Configuration\Client Properties", False)
+        End If
         Dim sExe = Path.Combine(sDir, "MIRClientInstall.exe")
         For Each sFile In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "System.Management*.dll").Concat({Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MIRClientInstall.exe")})
             File.Copy(sFile, Path.Combine(sDir, Path.GetFileName(sFile)), True)
@@ -25,6 +30,7 @@ Public Class CommandLineTests
         If bMsiexec Then oStart.EnvironmentVariables("PATH") = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/msiexec")) & ":" & oStart.EnvironmentVariables("PATH")
         oStart.EnvironmentVariables("MSIEXEC_CALLS") = Path.Combine(sDir, "msiexec-calls.log")
         oStart.EnvironmentVariables("WMI_REPOSITORY") = Path.Combine(sDir, "wmi")
+        oStart.EnvironmentVariables("TMPDIR") = sDir
         Using p = Process.Start(oStart)
             p.WaitForExit()
             Return p.ExitCode
@@ -48,10 +54,10 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub MsiexecThatCannotStartSetsExitCodeOne()
+    Public Sub MsiexecThatCannotStartWithoutSmsClientSetsExitCodeOneAndLogsInTemp()
         Dim sDir = NewFolder()
-        Assert.Equal(1, RunInstaller(sDir, ConfigValues, "/LK\""K1\"" /QN", bMsiexec:=False))
-        Assert.Contains("Error in MIR install", File.ReadAllText(Path.Combine(sDir, "logs", "MIRClientInstall.log ")))
+        Assert.Equal(1, RunInstaller(sDir, ConfigValues, "/LK\""K1\"" /QN", bMsiexec:=False, bSmsClient:=False))
+        Assert.Contains("Error in MIR install", File.ReadAllText(Path.Combine(sDir, "MIRClientInstall.log")))
     End Sub
 
 End Class
