@@ -285,10 +285,10 @@ Partial Module SetupModule
         Try
             sTemp = Application.StartupPath
             AddLine("sTemp: " & sTemp, 1)
-            ' The startup path must contain "\bin\Setup", and gsDIR is what precedes its last
-            ' occurrence. For example, "C:\Tool\bin\Setup" gives "C:\Tool". Without it, Substring
-            ' throws and gsDIR is left unchanged.
-            iPos = sTemp.LastIndexOf("\bin\Setup")
+            ' The startup path must contain "\bin\Setup" (with either separator), and gsDIR is what
+            ' precedes its last occurrence. For example, "C:\Tool\bin\Setup" gives "C:\Tool". Without it,
+            ' Substring throws and gsDIR is left unchanged.
+            iPos = sTemp.Replace("/", "\").LastIndexOf("\bin\Setup")
             gsDIR = sTemp.Substring(0, iPos)
             AddLine("gsdir: " & gsDIR, 1)
         Catch ex As Exception
