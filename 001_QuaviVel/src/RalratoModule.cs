@@ -2610,9 +2610,8 @@ namespace QuaviVel {
                     }
                     Logger.AddLine("........Share: " + shareName, 1);
                     // Default shares, ADMIN$ and IPC$ are skipped. If Description could not be
-                    // read, shareDescription is null and this throws into the outer catch, which
-                    // ends the share loop.
-                    if ((shareDescription.ToLower() == "default share") || (shareName.ToLower() == "admin$") || (shareName.ToLower() == "ipc$")) {
+                    // read, shareDescription is null and the share is not taken as a default one.
+                    if ((shareDescription?.ToLower() == "default share") || (shareName.ToLower() == "admin$") || (shareName.ToLower() == "ipc$")) {
                         Logger.AddLine("............Skipping.", 1);
                     } else {
                         // The share name is put into the object path as it is. A name containing a
@@ -2758,7 +2757,7 @@ namespace QuaviVel {
                                         }
                                         Logger.AddVLine("....................Value: " + sharePerms.Allowed , 1);
                                         #endregion
-                                        string acs = "FULL";
+                                        string acs = RalratoUtils.strNotAvailable;
                                         #region "Access"
                                         Logger.AddLine("................Get Access", 1);
                                         try {

@@ -293,6 +293,15 @@ Domain = CORP
         }
 
         [Fact]
+        public void SharePermModuleGoesOnPastAShareWithoutDescription()
+        {
+            Repository(("root/cimv2", Cls("Win32_Share", "Name key,Description", "Plain|", "Data|Data files")),
+                ("root/cimv2", Cls("Win32_LogicalShareSecuritySetting", "Name key,ControlFlags:uint32", "Plain|0", "Data|0")));
+            Collect(RalratoModuleType.ESP_SharePerm);
+            Assert.Equal(new[] { "Data|No DACL", "Plain|No DACL" }, Rows("ESP_SharePerm", "ShareName", "TrusteeName"));
+        }
+
+        [Fact]
         public void IIS6ModuleWritesVirtualDirectoriesWithTheirSiteName()
         {
             Repository(("root/MicrosoftIISv2", Cls("IIsWebVirtualDirSetting", "Name key,AppFriendlyName,AppPoolId,Path", "W3SVC/1/ROOT/App|App|AppPool1|C:\\inetpub\\app")),
