@@ -252,6 +252,9 @@ namespace QuaviVel
                         ConvertStringSDtoSD(newStringSD, out newStringSDPtr, out newSDLength); // convert back to byte array
                         byte[] newByteSD = new byte[newSDLength];
                         Marshal.Copy(newStringSDPtr, newByteSD, 0, newSDLength);
+                        // Each pass makes a new descriptor, so this one is released here.
+                        Marshal.FreeHGlobal(newStringSDPtr);
+                        newStringSDPtr = IntPtr.Zero;
 
                         //get the input parameters for the method
                         ManagementBaseObject inParams = sysSec.GetMethodParameters("SetSD");
@@ -639,9 +642,11 @@ namespace QuaviVel
                     try
                     {
                         // The WinNT provider path uses forward slashes, hence the Replace.
-                        DirectoryEntry gpe = new DirectoryEntry("WinNT://" + user.Replace('\\', '/'));
-                        SecurityIdentifier sid = new SecurityIdentifier((byte[])gpe.Properties["objectSid"][0], 0);
-                        return sid.Value;
+                        using (DirectoryEntry gpe = new DirectoryEntry("WinNT://" + user.Replace('\\', '/')))
+                        {
+                            SecurityIdentifier sid = new SecurityIdentifier((byte[])gpe.Properties["objectSid"][0], 0);
+                            return sid.Value;
+                        }
                     }
                     catch (Exception ex)
                     {
@@ -655,13 +660,23 @@ namespace QuaviVel
                 {
                     UserPrincipal up;
                     // The domain is tried before the local machine, so a name present in both
-                    // resolves to the domain account.
-                    up = UserPrincipal.FindByIdentity(new PrincipalContext(ContextType.Domain), user);
-                    if (up != null)
-                        return up.Sid.ToString();
-                    up = UserPrincipal.FindByIdentity(new PrincipalContext(ContextType.Machine), user);
-                    if (up != null)
-                        return up.Sid.ToString();
+                    // resolves to the domain account. Outside a domain the domain context throws,
+                    // and the local machine is still tried.
+                    try
+                    {
+                        using (PrincipalContext domain = new PrincipalContext(ContextType.Domain))
+                        using (up = UserPrincipal.FindByIdentity(domain, user))
+                            if (up != null)
+                                return up.Sid.ToString();
+                    }
+                    catch (Exception ex)
+                    {
+                        Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": " + ex.Message, 3);
+                    }
+                    using (PrincipalContext machine = new PrincipalContext(ContextType.Machine))
+                    using (up = UserPrincipal.FindByIdentity(machine, user))
+                        if (up != null)
+                            return up.Sid.ToString();
                 }
 
             }
