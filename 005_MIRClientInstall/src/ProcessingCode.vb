@@ -27,8 +27,8 @@ Module ProcessingCode
     ''' </summary>
     Dim gsInstances() As String
     ''' <summary>
-    ''' Set to 1 only when the install step throws; non-zero msiexec return codes are logged but
-    ''' do not change it.
+    ''' The msiexec return code of the install, or 1 when the install step throws; uninstall
+    ''' return codes are only logged.
     ''' </summary>
     Dim giExitCode As Integer = 0
     'Retrieve the location of the config file
@@ -185,9 +185,9 @@ Module ProcessingCode
                 'Must be version 5 of MIR as this does not support new cmd values: LK, CF and CO
                 gsMSIName = "Monitor_Information_Reportingv5.msi"
             End If
-            ' gsLogPath is set only in the registry branch of GetLogFilePath. With the
-            ' temp-folder log, the MSI log name is relative and resolves against the current
-            ' directory.
+            ' gsLogPath is set only in the registry branch of GetLogFilePath and cleared when the
+            ' log falls back to the temp folder. With the temp-folder log, the MSI log name is
+            ' relative and resolves against the current directory.
             sLogname = gsLogPath & "MIRClientMSI.log"
 
             p.StartInfo.FileName = "msiexec.exe"
@@ -205,6 +205,7 @@ Module ProcessingCode
             p.Start()
             p.WaitForExit()
             AddLine("MSI return code for install: " & p.ExitCode.ToString, 1)
+            giExitCode = p.ExitCode
             If p.ExitCode.ToString = "0" Then
                 AddLine("MIR Installed succesfully", 1)
             End If
@@ -437,7 +438,7 @@ Module ProcessingCode
                 AddLine("MIRv5 exists in the GAC", 1)
 
                 'Search for files and delete if found
-                For Each item As String In My.Computer.FileSystem.GetFiles(sDir)
+                For Each item As String In My.Computer.FileSystem.GetFiles(sDir, FileIO.SearchOption.SearchAllSubDirectories)
                     My.Computer.FileSystem.DeleteFile(item)
                     AddLine("Deleted file: " & item, 1)
                 Next item
@@ -454,7 +455,7 @@ Module ProcessingCode
                 AddLine("MIRv5_Res exists in the GAC", 1)
 
                 'Search for files and delete if found
-                For Each item As String In My.Computer.FileSystem.GetFiles(sDir)
+                For Each item As String In My.Computer.FileSystem.GetFiles(sDir, FileIO.SearchOption.SearchAllSubDirectories)
                     My.Computer.FileSystem.DeleteFile(item)
                     AddLine("Deleted file: " & item, 1)
                 Next item
@@ -703,9 +704,9 @@ Module ProcessingCode
             File = AppDomain.CurrentDomain.BaseDirectory
             LogSize = 2000000
             ' The line is in the management-agent log layout. Hours, minutes and seconds are
-            ' zero-padded ("9" gives "09"), milliseconds are always 000, and the +240 offset
-            ' is fixed whatever the local zone is.
-            logWriter.WriteLine("<![LOG[" & Line & "]LOG]!><" & "time=""" & Right("0" & CStr(Hour(Now)), 2) & ":" & Right("0" & CStr(Minute(Now)), 2) & ":" & Right("0" & CStr(Second(Now)), 2) & ".000+240" & """ date=""" & LogDate(CStr(Today)) & """ component=""" & ComponentName & """ context="""" type=""" & Type & """ thread=""" & Thread & """ file=""" & File & """>")
+            ' zero-padded ("9" gives "09"), milliseconds are always 000, and the offset is the
+            ' local zone's minutes behind UTC ("+240" for UTC-4).
+            logWriter.WriteLine("<![LOG[" & Line & "]LOG]!><" & "time=""" & Right("0" & CStr(Hour(Now)), 2) & ":" & Right("0" & CStr(Minute(Now)), 2) & ":" & Right("0" & CStr(Second(Now)), 2) & ".000" & Format(-TimeZoneInfo.Local.GetUtcOffset(Now).TotalMinutes, "+000;-000") & """ date=""" & LogDate(CStr(Today)) & """ component=""" & ComponentName & """ context="""" type=""" & Type & """ thread=""" & Thread & """ file=""" & File & """>")
             'Writes the log Date
             logWriter.Close()
             ' Runs after Close, because the file must be closed before it can be moved.
@@ -805,7 +806,7 @@ Module ProcessingCode
         Try
             sSearch = ""
 
-            ' GetTempFileName creates an empty file and returns its path. The loop walks back
+            ' GetTempFileName creates an empty file, deleted below, and returns its path. The loop walks back
             ' to the last backslash or slash, and iCtr counts the characters to cut off. For example,
             ' "C:\T\tmp1.tmp" becomes "C:\T\MIRClientInstall.log".
             sShortDir = My.Computer.FileSystem.GetTempFileName
@@ -818,6 +819,8 @@ Module ProcessingCode
                 iCtr += 1
             End While
             gsLogFileName = sShortDir.Remove(iLengthString, iCtr) & "\MIRClientInstall.log"
+            gsLogPath = ""
+            File.Delete(sShortDir)
 
         Catch ex As Exception
             gsLogFileName = "C:\MIRClientInstall.log"

@@ -10,8 +10,8 @@ Public Class CommandLineTests
     ''' <summary>Runs a copy of MIRClientInstall.exe in its own folder with the given config values and command line,
     ''' msiexec.exe answered by the stand-in in stubs/msiexec unless bMsiexec is False. The log goes to the SMS client's
     ''' log folder, seeded here in the registry of the run (MONO_REGISTRY_PATH), or without bSmsClient to the temp
-    ''' folder, which is sDir.</summary>
-    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String, Optional bMsiexec As Boolean = True, Optional bSmsClient As Boolean = True) As Integer
+    ''' folder, which is sDir. sMsiexecDir names another folder whose msiexec.exe answers instead of the stand-in.</summary>
+    Friend Shared Function RunInstaller(sDir As String, sConfig As String, sArgs As String, Optional bMsiexec As Boolean = True, Optional bSmsClient As Boolean = True, Optional sMsiexecDir As String = Nothing) As Integer
         Directory.CreateDirectory(Path.Combine(sDir, "logs"))
         If bSmsClient Then
             Using oKey = Registry.LocalMachine.CreateSubKey("Software\Microsoft\SMS\Client\Configuration\Client Properties")
@@ -27,7 +27,7 @@ Public Class CommandLineTests
         Next
         File.WriteAllText(sExe & ".config", "<?xml version=""1.0"" encoding=""utf-8""?><configuration><appSettings>" & sConfig & "</appSettings></configuration>")
         Dim oStart As New ProcessStartInfo("mono", """" & sExe & """ " & sArgs) With {.UseShellExecute = False}
-        If bMsiexec Then oStart.EnvironmentVariables("PATH") = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/msiexec")) & ":" & oStart.EnvironmentVariables("PATH")
+        If bMsiexec Then oStart.EnvironmentVariables("PATH") = If(sMsiexecDir, Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/msiexec"))) & ":" & oStart.EnvironmentVariables("PATH")
         oStart.EnvironmentVariables("MSIEXEC_CALLS") = Path.Combine(sDir, "msiexec-calls.log")
         oStart.EnvironmentVariables("WMI_REPOSITORY") = Path.Combine(sDir, "wmi")
         oStart.EnvironmentVariables("TMPDIR") = sDir
@@ -58,6 +58,16 @@ Public Class CommandLineTests
         Dim sDir = NewFolder()
         Assert.Equal(1, RunInstaller(sDir, ConfigValues, "/LK\""K1\"" /QN", bMsiexec:=False, bSmsClient:=False))
         Assert.Contains("Error in MIR install", File.ReadAllText(Path.Combine(sDir, "MIRClientInstall.log")))
+    End Sub
+
+    <Fact>
+    Public Sub FailedInstallGivesMsiexecReturnCodeAsExitCode()
+        Dim sDir = NewFolder()
+        Dim sMsiexec = Path.Combine(sDir, "bin", "msiexec.exe")
+        Directory.CreateDirectory(Path.GetDirectoryName(sMsiexec))
+        File.WriteAllText(sMsiexec, "#!/bin/sh" & vbLf & "exit 87" & vbLf)
+        Process.Start("chmod", "+x """ & sMsiexec & """").WaitForExit()
+        Assert.Equal(87, RunInstaller(sDir, ConfigValues, "/QN", sMsiexecDir:=Path.GetDirectoryName(sMsiexec)))
     End Sub
 
 End Class
