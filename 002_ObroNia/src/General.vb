@@ -61,6 +61,8 @@ Module General
             iStartOfFileName = iStartOfFileName + 1
         End While
         gsLogFileName = sTempFile.Remove(iLen, iStartOfFileName) & "\ER_Uninstall.log"
+        ' GetTempFileName created the file only to name the temp folder.
+        IO.File.Delete(sTempFile)
     End Sub
 
     Public Sub GetLogFilePath()
@@ -133,7 +135,7 @@ Module General
         LogFile.WriteLine("<![LOG[" + Line + "]LOG]!><time=""" + Right("0" & _
                      Hour(Now), 2) + ":" + Right("0" & _
                      Minute(Now), 2) + ":" + Right("0" & _
-                     Second(Now), 2) + ".000+240"" date=""" + LogDate(Today) + """ component=""" + component + _
+                     Second(Now), 2) + ".000" + Format(-TimeZoneInfo.Local.GetUtcOffset(Now).TotalMinutes, "+000;-000") + """ date=""" + LogDate(Today) + """ component=""" + component + _
        """ context="""" type=""" & [Type] & """ thread=""" + thread + """ file=""" + file + """>")
 
 

@@ -429,6 +429,8 @@ Module Uninstall
         Dim sFoldLoc As String
         Dim hklm As Microsoft.Win32.RegistryKey
 
+        ' Cleared first, so a server whose location is not found does not reuse an earlier server's folder.
+        msDestinationFolder = ""
         Try
             If msCurrServer.Trim.ToUpper = gsComputerName.Trim.ToUpper Then
                 hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
@@ -446,19 +448,19 @@ Module Uninstall
                 If Not hklm Is Nothing Then
                     sFoldLoc = hklm.GetValue("InstallDIR")
                     ' The remote folder is built as a UNC path by putting the server in front of
-                    ' InstallDIR as stored. For example, InstallDIR "X\" on RS01 gives
-                    ' "\\RS01\X\".
-                    sFoldLoc = "\\" & msCurrServer & "\" & sFoldLoc
+                    ' InstallDIR, its drive reached through the drive's administrative share. For
+                    ' example, InstallDIR "D:\X\" on RS01 gives "\\RS01\D$\X\".
+                    sFoldLoc = "\\" & msCurrServer & "\" & Replace(sFoldLoc, ":", "$")
                 Else
                     hklm = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, msCurrServer, Microsoft.Win32.RegistryView.Registry64)
                     hklm = hklm.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP")
                     sFoldLoc = hklm.GetValue("InstallDIR")
-                    sFoldLoc = "\\" & msCurrServer & "\" & sFoldLoc
+                    sFoldLoc = "\\" & msCurrServer & "\" & Replace(sFoldLoc, ":", "$")
                 End If
             End If
             AddLine("RDL Install DIR: HKLM\SOFTWARE\Microsoft\SMS\SRSRP", L_INFO)
             AddLine(".....Location: " & sFoldLoc, L_INFO)
-            ' msDestinationFolder is only overwritten when a location was found.
+            ' msDestinationFolder is only set when a location was found.
             If sFoldLoc <> "" Then
                 msDestinationFolder = sFoldLoc
             Else
