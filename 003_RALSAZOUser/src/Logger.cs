@@ -71,6 +71,8 @@ namespace RALSAZO_User
 
             //get temp filePath
             path = Path.GetTempFileName();
+            // Only its folder is used; the empty file it creates is deleted.
+            File.Delete(path);
 
             //Charecter count of path
             i = path.Length;
@@ -275,6 +277,7 @@ namespace RALSAZO_User
             }
             catch (Exception e)
             {
+                FindTempDirectory();
                 AddLine("Error in GetLogFilePath: " + e.Message, 3);
             }
         }

@@ -175,7 +175,8 @@ namespace RALSAZO_User
 
 
         /// <summary>
-        /// Always returns true. Failures only show up in the log.
+        /// Returns false when the descriptor cannot be read or a SID cannot be translated; a SID
+        /// whose new descriptor fails is only logged.
         /// </summary>
         public static bool SetWmiNamespaceSecurityPermissions(string scope, string[] groupSIDs)
         {
@@ -218,6 +219,8 @@ namespace RALSAZO_User
                         byte[] SecurityDescriptor = new byte[iBufferSize];
 
                         Marshal.Copy(pSecurity, SecurityDescriptor, 0, iBufferSize);
+                        Marshal.FreeHGlobal(pSecurity);
+                        pSecurity = IntPtr.Zero;
 
                         ManagementBaseObject objInParam = objPath.GetMethodParameters("SetSD");
 
@@ -242,6 +245,7 @@ namespace RALSAZO_User
             catch (Exception err)
             {
                 Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": " + err.Message, 3);
+                return false;
             }
             finally
             {

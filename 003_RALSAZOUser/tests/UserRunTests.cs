@@ -4,6 +4,8 @@ using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Management;
+using System.Threading;
+using System.Windows.Forms;
 using Microsoft.Win32;
 using Xunit;
 
@@ -117,6 +119,32 @@ namespace RALSAZO_User.Tests
             }
             Assert.Equal("Invalid", Status(RalratoUtils.strMain)["License"]);
             Assert.Equal("Exit Code: 12 - ERROR_INVALID_ACCESS", Status(RalratoUtils.strMain)["Error"]);
+        }
+
+        [Fact]
+        public void InteractiveRunClosesTheWaitWindowAndShowsTheStatusForm()
+        {
+            // Collection run once in this process ends before the process's first window is up.
+            Logger.Initialize(false);
+            Dictionary<RalratoModuleType, bool> modules = new Dictionary<RalratoModuleType, bool>();
+            string key = "", company = "";
+            EWR_Plus.Run(ref key, ref company, ref modules);
+            Exception error = null;
+            Thread main = new Thread(() => { try { typeof(Form1).Assembly.EntryPoint.Invoke(null, null); } catch (Exception e) { error = e; } });
+            main.SetApartmentState(ApartmentState.STA);
+            main.Start();
+            Form1 form = null;
+            for (int i = 0; i < 600 && form == null && main.IsAlive; i++)
+            {
+                Thread.Sleep(100);
+                form = Application.OpenForms.OfType<Form1>().FirstOrDefault();
+            }
+            Environment.ExitCode = 0;
+            Assert.Null(error);
+            Assert.NotNull(form);
+            Assert.DoesNotContain(Application.OpenForms.Cast<Form>(), f => f is LoadingForm);
+            form.Invoke(new MethodInvoker(form.Close));
+            Assert.True(main.Join(10000));
         }
 
         [Fact]
