@@ -267,12 +267,15 @@ namespace ES_MIR_v5_Res
             sTemp = "";
 
             sFile = Path.GetTempFileName();
+            // Only its folder is used; the empty file it creates is deleted.
+            File.Delete(sFile);
             iTemp = sFile.Length;
 
-            // The loop scans back from the end of the temporary file name to the last backslash.
-            // The name is then removed, leaving the directory, which gets "\MIR4.log" appended.
+            // The loop scans back from the end of the temporary file name to the last backslash
+            // (or slash, as in Mono's "/tmp/tmp1.tmp"). The name is then removed, leaving the
+            // directory, which gets "\MIR4.log" appended.
             // For example, "C:\T\tmp1.tmp" gives "C:\T\MIR4.log".
-            while (!(sTemp == @"\" | iTemp == 1))
+            while (!(sTemp == @"\" | sTemp == "/" | iTemp == 1))
             {
                 iTemp = iTemp - 1;
                 sTemp = sFile.Substring(iTemp, 1);
@@ -1151,7 +1154,8 @@ namespace ES_MIR_v5_Res
                 key = Registry.LocalMachine;
 
                 // find the sub key under Configuration key with the largest Timestamp
-                sConfig = key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration").GetSubKeyNames();
+                using (RegistryKey oKey = key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration"))
+                    sConfig = oKey.GetSubKeyNames();
                 foreach (string sKey in sConfig)
                 {
                     if (mbVerbose)
@@ -1159,7 +1163,8 @@ namespace ES_MIR_v5_Res
                         AddLine("Get Resolution key (Timestamp): " + sKey, 1);
                     }
                     j ++;
-                    lLatestStamp = Convert.ToInt64(key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration\" + sKey).GetValue("Timestamp"));
+                    using (RegistryKey oKey = key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration\" + sKey))
+                        lLatestStamp = Convert.ToInt64(oKey.GetValue("Timestamp"));
                     if (lLatestStamp > lTimeStamp)
                     {
                         lTimeStamp = lLatestStamp;
@@ -1184,7 +1189,8 @@ namespace ES_MIR_v5_Res
                     if (j == k)
                     {
                         string[] sSubConfig;
-                        sSubConfig = key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration\" + sKey).GetSubKeyNames();
+                        using (RegistryKey oKey = key.OpenSubKey(@"System\CurrentControlSet\Control\GraphicsDrivers\Configuration\" + sKey))
+                            sSubConfig = oKey.GetSubKeyNames();
 
                         sActive = sKey;
 
@@ -1293,11 +1299,12 @@ namespace ES_MIR_v5_Res
                         int iErrorLimit = 0;
                         // The configuration name lists its monitors separated by "*". Each pass
                         // handles the head of that list and then drops everything up to the next
-                        // "*". iErrorLimit caps the loop at 5 passes, so it ends even when a name
-                        // never matches and sActive never shrinks.
+                        // "*", also when it matches no monitor. iErrorLimit caps the loop at 5
+                        // passes.
                         do
                         {
                             iErrorLimit++;
+                            string sHead = sActive;
                             j = sActive.IndexOf("_");
                             string sName = sActive.Substring(0, 7);
                             String SN = sActive.Substring(7, j - 7);
@@ -1333,6 +1340,12 @@ namespace ES_MIR_v5_Res
                                     break;
                                 }
 
+                            }
+                            // A head that matched no monitor is dropped here.
+                            if (sActive == sHead)
+                            {
+                                j = sActive.IndexOf("*");
+                                sActive = (j > 0) ? sActive.Substring(j + 1) : "";
                             }
                         }
                         while (sActive.Length > 0 & iErrorLimit < 5);
@@ -2057,6 +2070,7 @@ namespace ES_MIR_v5_Res
                     }
 
                     AddLine("Defaults Found in Registry", 1);
+                    key.Close();
                 }
                 else
                 {

@@ -85,6 +85,25 @@ namespace ES_MIR_v5_Res.Tests
         }
 
         [Fact]
+        public void QueryWithoutClientSettingsLogsInTheTempFolderAndLeavesNoTempFile()
+        {
+            NewRepository();
+            InstallUtil("MIRv5_Res.dll");
+            Registry.LocalMachine.DeleteSubKeyTree(@"Software\Microsoft\SMS\Client\Configuration\Client Properties", false);
+            using (var k = Registry.LocalMachine.CreateSubKey(@"Software\Ralrato\MIR v5 Client"))
+            {
+                k.SetValue("CompanyName", "Example Co");
+                k.SetValue("LicenseKey", "XXXXX-XXXXX-XXXXX-XXXXX-XXXXX");
+            }
+            string[] before = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp");
+
+            Query("select * from ES_MIRv5_CRes");
+
+            Assert.Equal(Path.GetTempPath(), Path.GetDirectoryName(ResolutionDetails.msLogFileName.Replace('\\', '/')) + "/");
+            Assert.Empty(Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(before));
+        }
+
+        [Fact]
         public void UninstallRemovesRegistrationAndMonitorClass()
         {
             string repo = NewRepository();
