@@ -75,13 +75,15 @@ Partial Module SetupModule
 
         objNetwork = CreateObject("WScript.NetWork")
 
+        ' The local machine is connected to as itself (".") and without credentials: a local
+        ' connection runs as the current user, and WMI refuses a user name and password for it.
         If UCase(objNetwork.ComputerName) = UCase(server) Then
 
-            argproperty = "smsdomain\administrator"
+            argproperty = ""
             userName = argproperty
-            argproperty = "password"
+            argproperty = ""
             userPassword = argproperty
-            argproperty = "\\smsserver"
+            argproperty = "."
             server = argproperty
 
         End If
@@ -216,9 +218,9 @@ Partial Module SetupModule
         Dim oClass
 
         WMIClassExists = False
-        ' The class list comes from the local machine under gsSiteCode, so the site code must
-        ' already be set. InStr also matches any class whose path merely contains sName.
-        AllClasses = GetObject("winmgmts:\\" & My.Computer.Name & "\root\sms\site_" & gsSiteCode).subclassesof()
+        ' The class list comes from the site namespace that goWQLConnection holds, on the site's
+        ' provider machine. InStr also matches any class whose path merely contains sName.
+        AllClasses = goWQLConnection.subclassesof()
         For Each oClass In AllClasses
             If InStr(oClass.path_.Path, sName) <> 0 Then
                 WMIClassExists = True
