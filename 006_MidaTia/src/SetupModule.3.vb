@@ -35,9 +35,9 @@ Partial Module SetupModule
 
             AddLine("Completed Packaging", 1)
 
-            ' The timestamp string is reused so the description matched here is the same text
-            ' stored on the package.
-            Dim Query As String = "Select * from sms_package where Name = '" + newPackageName + "' and Description = 'MidaTia - Created: " + strDateTest + "'"
+            ' The description and timestamp string are reused so the description matched here is the
+            ' same text stored on the package. Backslashes and quotes are escaped for the WQL literals.
+            Dim Query As String = "Select * from sms_package where Name = '" + Replace(Replace(newPackageName, "\", "\\"), "'", "\'") + "' and Description = '" + Replace(Replace(newPackageDescription + " - Created: " + strDateTest, "\", "\\"), "'", "\'") + "'"
             Dim queryResults = goWQLConnection.ExecQuery(Query, , 16)
 
             Dim queryObj As Object = Nothing
@@ -47,7 +47,7 @@ Partial Module SetupModule
                 CreatePackage = queryObj.PackageID
             Next
 
-            AddLine("Package ID " + queryObj.PackageID, 1)
+            AddLine("Package ID " & CreatePackage, 1)
 
         Catch Exception As System.Exception
 

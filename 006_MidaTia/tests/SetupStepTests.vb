@@ -8,9 +8,9 @@ Imports Xunit
 <Collection("MidaTia")>
 Public Class SetupStepTests
 
-    Private Shared Sub RunStep(sName As String, ParamArray args() As Object)
-        GetType(SetupModule).GetMethod(sName, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Nothing, args)
-    End Sub
+    Private Shared Function RunStep(sName As String, ParamArray args() As Object) As Object
+        Return GetType(SetupModule).GetMethod(sName, BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(Nothing, args)
+    End Function
 
     Private Const DataSourceGuid As String = "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
 
@@ -186,6 +186,20 @@ Public Class SetupStepTests
         Assert.NotEqual("ABC00007", oMir("QueryID"))
         Assert.StartsWith("select * from SMS_R_System left join SMS_G_System_Ralrato_MIR_v5_1_0", CStr(oMir("Expression")))
         Assert.Equal("SMS_R_System", oMir("TargetClassName"))
+    End Sub
+
+    <Fact>
+    Public Sub PackageIdOfThePackageJustSavedIsReturned()
+        NewSite()
+        SeedSiteWmi(1433, "http://127.0.0.1/ReportServer")
+        SeedWmi("root/sms/site_ABC", "SMS_Package", String.Join(vbLf, {"PackageID : string key", "Name : string", "Description : string", "PkgSourceFlag : uint32", "PkgSourcePath : string",
+                "Version : string", "Language : string", "ForcedDisconnectDelay : uint32", "ForcedDisconnectEnabled : boolean", "ForcedDisconnectNumRetries : uint32",
+                "Manufacturer : string", "Priority : uint32", "ShareType : uint32"}) & vbLf)
+        goWQLConnection = ConnectToWMI("", "", "")
+
+        Dim sID = RunStep("CreatePackage", "Acme -ER", "Acme", 4, "C:\Acme\bin\ER\")
+
+        Assert.Equal(Instances("root\sms\site_ABC", "SMS_Package").Single()("PackageID"), sID)
     End Sub
 
 End Class
