@@ -351,7 +351,7 @@ Partial Module SetupModule
         Try
             Dim spromptRefObj As String
             Dim sName(0) As ReportService2010.ItemParameter
-            Dim sValue(1) As String
+            Dim sValue(0) As String
             ' This relies on gbLinkedServer as left by VerifyLinkedServer; nothing is changed when
             ' it is False.
             If gbLinkedServer = True Then
@@ -583,11 +583,13 @@ Partial Module SetupModule
             ' anywhere in its name is removed. "MidaTia" itself is kept, which lets
             ' WriteLKInfoToReg read RingCode after this runs. A missing Software\Ralrato key ends
             ' up in the Catch.
-            For Each sKey In Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Ralrato", True).GetSubKeyNames
+            Dim oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Ralrato", True)
+            For Each sKey In oKey.GetSubKeyNames
                 If sKey.Contains("MidaTia-") Or sKey.Contains("ER") Then
-                    Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Ralrato", True).DeleteSubKeyTree(sKey, False)
+                    oKey.DeleteSubKeyTree(sKey, False)
                 End If
             Next
+            oKey.Close()
         Catch ex As Exception
             AddLine("Registry is clean.")
         End Try

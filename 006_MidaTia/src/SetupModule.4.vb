@@ -63,12 +63,12 @@ Partial Module SetupModule
                 AddLine("Current Reporting Point: " & msCurrServer, 1)
                 GetDestinationServerName()
                 If msCurrServer.IndexOf("/") = -1 Then
+                    ' msDestinationFolder is module state, cleared for each server so that a lookup
+                    ' that finds nothing skips this server rather than use an earlier one's folder.
+                    msDestinationFolder = ""
                     FindDestinationFolder()
-                    ' msDestinationFolder is module state and is not cleared between servers. If
-                    ' the lookup for this server finds nothing, the folder found for an earlier
-                    ' server is still used.
                     If msDestinationFolder <> "" Then
-                        CopyRDLsToDestinationFolder()
+                        CopyRDLsToDestinationFolder(i)
                         UpdateRegistryKeyToPickUpRDLs()
                     End If
                 End If
@@ -96,8 +96,8 @@ Partial Module SetupModule
 
 
 
-    Private Sub CopyRDLsToDestinationFolder()
-        Dim iPos, i As Int32
+    Private Sub CopyRDLsToDestinationFolder(ByVal i As Int32)
+        Dim iPos As Int32
         Dim sTemp, sSource, sDest As String
 
         Dim bIsThere As Boolean = False
@@ -215,14 +215,14 @@ Partial Module SetupModule
                 oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP")
                 If Not oKey Is Nothing Then
                     sTemp = oKey.GetValue("InstallDIR")
-                    ' InstallDIR is read from the remote server's registry, so it is prefixed with
-                    ' "\\server\" to reach it from this machine.
-                    sTemp = "\\" & msCurrServer & "\" & sTemp
+                    ' InstallDIR is read from the remote server's registry, so it is reached from this
+                    ' machine through the drive's administrative share: "D:\X" gives "\\server\D$\X".
+                    sTemp = "\\" & msCurrServer & "\" & Replace(sTemp, ":", "$")
                 Else
                     oKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, msCurrServer, Microsoft.Win32.RegistryView.Registry64)
                     oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP")
                     sTemp = oKey.GetValue("InstallDIR")
-                    sTemp = "\\" & msCurrServer & "\" & sTemp
+                    sTemp = "\\" & msCurrServer & "\" & Replace(sTemp, ":", "$")
                 End If
             End If
 
@@ -323,8 +323,10 @@ Partial Module SetupModule
 				' SendKeys types into whichever window is active, so the pause gives the new
 				' prompt time to open and take focus.
 				System.Threading.Thread.Sleep(2000)
-				sCommand = gsDIR & "\MIR\"
-				SendKeys.Send("psexec -s regedit /s " + sCommand + "\ehn030c2.reg" & vbCrLf)
+				' The file's path is quoted for the prompt, and SendKeys' own codes (+ ^ % ~ ( ) { } [ ]) in it
+				' are put in braces so that they are typed as they are.
+				sCommand = """" & gsDIR & "\MIR\ehn030c2.reg"""
+				SendKeys.Send("psexec -s regedit /s " + System.Text.RegularExpressions.Regex.Replace(sCommand, "[+^%~(){}\[\]]", "{$0}") & vbCrLf)
 				' The second pause lets the typed command start before the prompt process is
 				' killed.
 				System.Threading.Thread.Sleep(2000)
@@ -374,11 +376,12 @@ Partial Module SetupModule
 	Private Sub CreateReports()
 		Dim i, iIndex As Int32
 		Dim sTemp As String
-		' bIsThere is not reset per server. Once any server sees a Computer Details report,
-		' RunCDSetup also runs for every later server.
+		' bIsThere is reset per server, so RunCDSetup runs only for a connected server that sees a
+		' Computer Details report.
 		Dim bIsThere As Boolean = False
 		If gbCreateReports = True Then
 			For iIndex = 0 To gsSRSConnect.Count - 1 Step 1
+				bIsThere = False
                 SetupSRSReports(iIndex)
 				If gbConnectedToRP = True Then
 					For Each sTemp In gsReports
@@ -515,6 +518,8 @@ Partial Module SetupModule
             AddLine("Hide report: " & sPath, 1)
         Catch e As SoapException
             AddLine("Error in Hide Report: " & e.Detail.OuterXml, 3)
+        Catch ex As Exception
+            AddLine("Error in Hide Report: " & ex.Message, 3)
         End Try
     End Sub
 

@@ -50,6 +50,7 @@ Partial Module SetupModule
     Private Sub GetSQLVersion()
         Try
             GeneralModule.AddLine("Starting GetSQLVersion", 1)
+            If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             Dim SQL As String = "Select @@Version"
 
@@ -67,6 +68,8 @@ Partial Module SetupModule
                 GeneralModule.AddLine("SQL Version: " & sqlrdr(0).ToString, 1)
                 gsSQLVer = sqlrdr(0).ToString
             End While
+            sqlrdr.Close()
+            moSQLConn.Close()
         Catch ex As Exception
             GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, 3)
         End Try
@@ -75,6 +78,7 @@ Partial Module SetupModule
     Private Sub GetCBVersion()
         Try
             GeneralModule.AddLine("Starting GetSQLVersion", 1)
+            If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             Dim SQL As String = "Select SMS_Identification.MonthlyReleaseVersion from dbo.vSMSData As SMS_Identification Option(QUERYTRACEON 9481)"
 
@@ -93,6 +97,8 @@ Partial Module SetupModule
                 GeneralModule.AddLine("CB Version: " & sqlrdr(0).ToString, 1)
                 gsCBFlag = sqlrdr(0).ToString
             End While
+            sqlrdr.Close()
+            moSQLConn.Close()
         Catch ex As Exception
             GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, 3)
         End Try
@@ -120,8 +126,9 @@ Partial Module SetupModule
         mbCreated = False
 
         Try
-            ' A new connection object replaces the shared one, so later ExecuteSQLStmt calls reuse
-            ' this instance.
+            ' A new connection object replaces the shared one (closed first), so later
+            ' ExecuteSQLStmt calls reuse this instance.
+            If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             If Not moSQLConn.State = ConnectionState.Open Then
                 moSQLConn.Open()
@@ -209,6 +216,7 @@ Partial Module SetupModule
             While sqlrdr.Read()
                 bSuccess = True
             End While
+            sqlrdr.Close()
             Return bSuccess
         Catch ex As Exception
             GeneralModule.AddLine("Error in ExecuteReader: " & ex.Message, 3)
@@ -375,7 +383,7 @@ Partial Module SetupModule
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ES_DotNETFrameworks0] TO [smsschm_users]"
                 ExecuteSQLStmt("SQL")
 
-                msSQL = "GRANT SELECT ON [dbo].[v_GS_ES_DotNETFrameworks0] TO [smsschm_users]"
+                msSQL = "GRANT SELECT ON [dbo].[v_HS_ES_DotNETFrameworks0] TO [smsschm_users]"
                 ExecuteSQLStmt("SQL")
 
                 GeneralModule.AddLine("Security set on Sql", 1)
@@ -416,6 +424,7 @@ Partial Module SetupModule
             ' without it.
             If Not gdExpiryDate = Nothing Then sScriptDateStamp = "if getdate() > '" & gsExpiryDate & "' select 'MidaTia (ER) has expired, Please contact Ralrato.' Else "
 
+            If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             Dim sName As String = goSQL(iPos).sName
             Select Case sType
@@ -513,12 +522,11 @@ Partial Module SetupModule
                 Dim iPos As Integer
                 While sTmpSRSServer.IndexOfAny("/".ToCharArray) <> -1
                     iPos = sTmpSRSServer.IndexOf("/")
-                    gsSRSFolder = sNewSRSFolder.Substring(0, iPos)
+                    gsSRSFolder = sNewSRSFolder.Substring(0, sNewSRSFolder.Length - sTmpSRSServer.Length + iPos)
                     sTmpSRSServer = sTmpSRSServer.Substring(iPos + 1)
                     If sTmpSRSServer.IndexOfAny("/".ToCharArray) > -1 Then
                         iPos = sTmpSRSServer.IndexOf("/")
                         gsParentFolder = sTmpSRSServer.Substring(0, iPos)
-                        sTmpSRSServer = sTmpSRSServer.Substring(iPos + 1)
                     Else
                         gsParentFolder = sTmpSRSServer
                     End If

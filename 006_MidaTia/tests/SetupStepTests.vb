@@ -58,6 +58,23 @@ Public Class SetupStepTests
     End Sub
 
     <Fact>
+    Public Sub EachLevelOfADeepReportFolderIsCreatedUnderItsParent()
+        NewSite()
+        Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe")
+            File.WriteAllText(Path.Combine(oServer.Data, "catalog.xml"), "<Catalog><Item Path=""/ConfigMgr_ABC"" Type=""Folder""/></Catalog>")
+            gsSRSConnect = {"http://127.0.0.1:" & oServer.Port & "/ReportServer/ReportService2010.asmx"}
+            gsSRSFolder = "ConfigMgr_ABC/Org/Dept/Team" : gsParentFolder = "MidaTia" : gbError = False
+            RunStep("SetSRSCredentials", 0)
+
+            RunStep("OrganizeCreationofFolders")
+
+            Dim sFolders = XDocument.Parse(oServer.DataFile("catalog.xml")).Root.Elements("Item").Select(Function(e) e.@Path)
+            Assert.Equal({"/ConfigMgr_ABC", "/ConfigMgr_ABC/Org", "/ConfigMgr_ABC/Org/Dept", "/ConfigMgr_ABC/Org/Dept/Team", "/ConfigMgr_ABC/Org/Dept/Team/MidaTia"}, sFolders.OrderBy(Function(f) f))
+            Assert.False(gbError)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ConfigurationMofIsEditedAndTheCategoryMofImported()
         Dim sDir = NewSite()
         Directory.CreateDirectory(Path.Combine(sDir, "hinv"))
@@ -111,6 +128,27 @@ Public Class SetupStepTests
     End Sub
 
     <Fact>
+    Public Sub DotNetFrameworkViewsAreBothGrantedToTheReportUsers()
+        NewSite()
+        Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "v_GS_ES_DotNETFrameworks0" & vbTab & "V" & vbTab & "ResourceID",
+                               "object" & vbTab & "CM_ABC" & vbTab & "v_HS_ES_DotNETFrameworks0" & vbTab & "V" & vbTab & "ResourceID")
+            gsSCCMVer = "CM12" : gbSIEdit = True
+            Try
+                RunStep("GetSQLVersion")
+
+                RunStep("SetSecurityonSynonyms")
+
+                Dim sCatalog = oSql.DataFile("catalog.txt")
+                For Each sView In {"v_GS_ES_DotNETFrameworks0", "v_HS_ES_DotNETFrameworks0"}
+                    Assert.Contains("grant|CM_ABC|SELECT|".Replace("|", vbTab) & sView & vbTab & "smsschm_users", sCatalog)
+                Next
+            Finally
+                gbSIEdit = False
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ViewsOfTheChosenReportsAreCheckedAndAMissingOneStopsTheReports()
         NewSite()
         Using oSql = SqlServer("object" & vbTab & "CM_ABC" & vbTab & "v_GS_ESP_Volume0" & vbTab & "V" & vbTab & "ResourceID")
@@ -157,9 +195,38 @@ Public Class SetupStepTests
             Next
             Dim oReport = XDocument.Parse(oServer.DataFile("catalog.xml")).Root.Elements("Item").Single(Function(e) e.@Path = "/ConfigMgr_ABC/MidaTia/Computer Details/Computer Details")
             Dim oRps2 = oReport.<Parameter>.Single(Function(p) p.@Name = "RPS2")
-            Assert.Equal({"[rs02.corp.example].ReportServer", "false"}, {oRps2.<Value>.Value, oRps2.@PromptUser.ToLower()})
+            Assert.Equal({"[rs02.corp.example].ReportServer", "false"}, {oRps2.<Value>.Single().Value, oRps2.@PromptUser.ToLower()})
             Dim oPc = oReport.<Parameter>.Single(Function(p) p.@Name = "PC")
-            Assert.Equal({"PC1", "true", "Select Computer Name"}, {oPc.<Value>.Value, oPc.@PromptUser.ToLower(), oPc.@Prompt})
+            Assert.Equal({"PC1", "true", "Select Computer Name"}, {oPc.<Value>.Single().Value, oPc.@PromptUser.ToLower(), oPc.@Prompt})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RdlUploadSetsUpComputerDetailsForEachReportingPointsOwnServer()
+        Dim sDir = NewSite()
+        Dim sKey = "SOFTWARE\Microsoft\SMS\SRSRP"
+        Dim bOwnKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sKey) Is Nothing
+        Using oServer As New StandIn("reportserver/bin/Debug/ReportServer.exe"),
+              oSql = SqlServer()
+            Try
+                Using oKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(sKey)
+                    oKey.SetValue("InstallDIR", sDir & "\rp\")
+                End Using
+                Directory.CreateDirectory(Path.Combine(sDir, "Reports", "Computer Details", "CM12"))
+                File.WriteAllText(Path.Combine(sDir, "Reports", "Computer Details", "CM12", "Computer Details.rdl"), Rdl("RPS2"))
+                GetType(SetupModule).GetField("oRS2010", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing).Url = "http://127.0.0.1:" & oServer.Port & "/ReportServer/ReportService2010.asmx"
+                gsComputerName = Environment.MachineName : gbRBA = True : gbLinkedServer = False
+                gsSRSConnect = {"http://" & gsComputerName & "/ReportServer/ReportService2010.asmx", "http://" & gsComputerName & "/ReportServer/ReportService2010.asmx"}
+                gsServer = "sql01" : gsSRSServer = {"sql01", "rs02.corp.example"}
+                gsReports.Add("Computer Details-Computer Details")
+
+                RunStep("UploadRDLs")
+
+                Assert.True(File.Exists(Path.Combine(sDir, "rp", "Reports", "MidaTia", "Computer Details", "Computer Details.rdl")))
+                Assert.Contains("linkedserver|rs02.corp.example".Replace("|", vbTab), oSql.DataFile("catalog.txt"))
+            Finally
+                If bOwnKey Then Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(sKey, False)
+            End Try
         End Using
     End Sub
 
