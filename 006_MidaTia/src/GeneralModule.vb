@@ -11,7 +11,8 @@ Module GeneralModule
 
     ''' <summary>
     ''' The 32-bit registry view is tried first and the 64-bit view only when the key is missing
-    ''' there. If neither has the key, the log goes to the temp folder.
+    ''' there. If neither has the key, or its log folder cannot be written, the log goes to the
+    ''' temp folder.
     ''' </summary>
     Public Sub GetLogFilePath()
 
@@ -20,13 +21,14 @@ Module GeneralModule
         oBaseKey = oBaseKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties")
         If oBaseKey IsNot Nothing Then
             gsLogFileName = oBaseKey.GetValue("Local SMS Path") & "logs\MidaTia.log"
+            CheckForDirectoryAccess()
+            oBaseKey.Close()
         Else
             oBaseKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
             oBaseKey = oBaseKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties")
             If oBaseKey IsNot Nothing Then
                 gsLogFileName = oBaseKey.GetValue("Local SMS Path", "") & "logs\MidaTia.log"
-                ' Only this branch probes for write access. On failure the probe moves
-                ' gsLogFileName to the temp folder.
+                ' On failure the probe moves gsLogFileName to the temp folder.
                 CheckForDirectoryAccess()
                 oBaseKey.Close()
             Else
@@ -81,9 +83,9 @@ Module GeneralModule
         sDir = My.Computer.FileSystem.GetTempFileName()
 
         nCount = sDir.Length
-        ' This walks back from the end to the last backslash. nConta counts the characters from
-        ' there to the end. For example, "C:\Temp\tmp1A.tmp" becomes "C:\Temp\MidaTia.log".
-        While Not (sCheck = "\" Or nCount = 1)
+        ' This walks back from the end to the last backslash or slash. nConta counts the characters
+        ' from there to the end. For example, "C:\Temp\tmp1A.tmp" becomes "C:\Temp\MidaTia.log".
+        While Not (sCheck = "\" Or sCheck = "/" Or nCount = 1)
             nCount -= 1
             sCheck = sDir.Substring(nCount, 1)
             nConta += 1
@@ -186,7 +188,7 @@ Module GeneralModule
             Catch ex As Exception
                 AddLine("Verbose logging is not enabled", 1)
             End Try
-
+            oBaseKey.Close()
         End If
     End Sub
 
@@ -300,7 +302,7 @@ Module GeneralModule
 
         While intLoc > 0
             ' Find location of next null character (if any)
-            intLoc = InStr(intLoc, vstrstringWithNulls, Chr(0))
+            intLoc = InStr(intLoc, strWorking, Chr(0))
             If intLoc > 0 Then
                 ' InStr is 1-based, so intLoc - 1 is the 0-based index of the null.
                 strWorking = strWorking.Substring(0, intLoc - 1) + strWorking.Substring(intLoc)

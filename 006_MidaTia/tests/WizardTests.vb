@@ -6,6 +6,22 @@ Imports Xunit
 Public Class WizardTests
 
     <Fact>
+    Public Sub LogFolderOfTheClientThatCannotBeWrittenGivesWayToTheTempFolder()
+        Dim sDir = NewSite()
+        Const sKey = "SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties"
+        Dim oOld = Registry.LocalMachine.OpenSubKey(sKey)?.GetValue("Local SMS Path")
+        Registry.LocalMachine.CreateSubKey(sKey).SetValue("Local SMS Path", sDir & "\ccm\")
+        Try
+            GetLogFilePath()
+            AddLine("Logged")
+
+            Assert.Equal(Path.Combine(Path.GetTempPath(), "MidaTia.log"), gsLogFileName.Replace("\", "/"))
+        Finally
+            If oOld Is Nothing Then Registry.LocalMachine.DeleteSubKeyTree(sKey, False) Else Registry.LocalMachine.CreateSubKey(sKey).SetValue("Local SMS Path", oOld)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LicenceFileWithInvalidKeyIsRefusedAndNothingPastItRuns()
         Dim sDir = NewSite()
         gsSiteCode = Nothing
