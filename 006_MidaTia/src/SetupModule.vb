@@ -146,10 +146,11 @@ Partial Module SetupModule
                 End If
 
                 ' These calls must run in this order: BackupMOF makes the working copy, the writer
-                ' fills it, and RenameMOF swaps it in.
-                BackupMOF("ConfigurationBackup")
-                WriteConfigMOFs()
-                RenameMOF("Configuration")
+                ' fills it, and RenameMOF swaps it in. Without the copy nothing is written or swapped.
+                If BackupMOF("ConfigurationBackup") Then
+                    WriteConfigMOFs()
+                    RenameMOF("Configuration")
+                End If
             Else
                 AddLine("Configuration MOF does Not exist. Therefore the config mof edits are Not being created.", BASIC)
             End If
@@ -169,9 +170,10 @@ Partial Module SetupModule
                         AddLine("msPathEdited: " & msPathEdited, BASIC)
                         AddLine("msPathToEdit: " & msPathToEdit, BASIC)
                     End If
-                    BackupMOF("sms_defBackup")
-                    EditSMSMOF()
-                    RenameMOF("sms_def")
+                    If BackupMOF("sms_defBackup") Then
+                        EditSMSMOF()
+                        RenameMOF("sms_def")
+                    End If
                 End If
             Else
                 WriteMOFToFiles()
@@ -299,8 +301,9 @@ Partial Module SetupModule
     ''' Copies the live MOF (msPath) to msPathToEdit, which then serves as the working copy that the
     ''' edit routines append to. CopyFile does not overwrite, so when that name is taken a numbered
     ''' name is chosen first and msPathToEdit is changed to it. Later steps use the changed path.
+    ''' Returns False when the copy was not made.
     ''' </summary>
-    Private Sub BackupMOF(sType As String)
+    Private Function BackupMOF(sType As String) As Boolean
         Try
 
             If gbVerbose = True Then AddLine("Start of Backup MOF", BASIC)
@@ -344,10 +347,12 @@ Partial Module SetupModule
             My.Computer.FileSystem.CopyFile(msPath, msPathToEdit)
 
             AddLine("Backup Complete: " & sType, BASIC)
+            Return True
         Catch ex As Exception
             AddLine("Error handler triggered in BackupMOF.", CRITICAL)
+            Return False
         End Try
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Swaps the edited working copy in for the live file using three renames. First, the working
@@ -362,12 +367,13 @@ Partial Module SetupModule
         Try
 
             ' RenameFile takes only a new name, so the file stays in its folder and ends up at the
-            ' path held in msPathEdited. A failure here is shown in a message box, and the
-            ' remaining renames still run.
+            ' path held in msPathEdited. A failure here is shown in a message box, and the live
+            ' file stays in place.
             My.Computer.FileSystem.RenameFile(msPathToEdit, sType & "Edited.mof")
 
         Catch ex As Exception
             MsgBox(ex.Message)
+            Exit Sub
         End Try
         Dim bCreated As Boolean = False
         Dim n As Integer = 0

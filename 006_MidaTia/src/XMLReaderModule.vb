@@ -23,7 +23,7 @@ Module XMLReaderModule
                 ' The extension comparison is case-sensitive, so a file ending in ".XML" is not
                 ' read.
                 If IO.Path.GetExtension(sFile) = ".xml" Then
-                    ' A failure in one file is swallowed and the loop moves to the next file.
+                    ' A failure in one file is logged and the loop moves to the next file.
                     ' Steps already done for that file stay done.
                     Try
                         m_xmld.Load(sFile)
@@ -32,7 +32,7 @@ Module XMLReaderModule
                         ReadReports()
                         ReadMOFEdits()
                     Catch ex As Exception
-
+                        AddLine("Error reading " & sFile & ": " & ex.Message, 3)
                     End Try
                 End If
             Next
@@ -75,6 +75,7 @@ Module XMLReaderModule
     ''' </summary>
     Private Sub ReadVersion()
         Dim sTemp As String
+        Dim objSubKey As Microsoft.Win32.RegistryKey = Nothing
         Try
             m_nodelist = m_xmld.SelectNodes("/EWR/Info/Version")
             For Each m_node In m_nodelist
@@ -84,7 +85,6 @@ Module XMLReaderModule
                 sTemp = sTemp & "." & m_node.Item("Minor").InnerText
                 AddLine("XML File Version: " & sTemp, 1)
                 'WRITE THE REGISTRY FOR THIS CATEGORY
-                Dim objSubKey As Microsoft.Win32.RegistryKey
                 objSubKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software", True)
                 ' CreateSubKey makes the category key if needed, so the writable open below finds
                 ' it. Several Version nodes write the same key, so the last one's values stay.
@@ -104,6 +104,7 @@ Module XMLReaderModule
             Next
         Catch ex As Exception
             AddLine("Error in Read Version (XML): " & ex.Message, 2)
+            If objSubKey IsNot Nothing Then objSubKey.Close()
         End Try
     End Sub
     ''' <summary>
@@ -454,11 +455,12 @@ Module XMLReaderModule
                         ' The For Each above already holds the earlier list, so reassigning
                         ' m_nodelist does not change its iteration.
                         m_nodelist = m_xmld.SelectNodes("/EWR/smsdefMof/Mof" & iCtr.ToString & "/MOF_Edit")
+                        ' The file is begun afresh for this item and each MOF_Edit is appended to
+                        ' it, so every edit's text remains, in document order.
+                        IO.File.Delete(sPath)
                         For Each oEdit As Object In m_nodelist
                             sTemp = oEdit.InnerText
-                            ' Each MOF_Edit reopens the same file and replaces it, so only the
-                            ' last edit's text remains.
-                            Dim oWriter As New System.IO.StreamWriter(sPath)
+                            Dim oWriter As New System.IO.StreamWriter(sPath, True)
                             oWriter.WriteLine(sTemp)
                             oWriter.Close()
                         Next

@@ -51,7 +51,7 @@ Public Class WizardTests
             "<SQLVersion2>Both</SQLVersion2><SQLName2>sp_Summary</SQLName2><SQLDeclare2>@PC varchar(50)</SQLDeclare2><SQL2>" & sSql & "</SQL2><SQLType2>P</SQLType2>" &
             "</Report></Reports>" &
             "<ConfigurationMof><NumEdits>1</NumEdits><Mof1>class ESP_Test_Config {};</Mof1></ConfigurationMof>" &
-            "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Test0</ViewName><MOF_Edit>class ESP_Test {};</MOF_Edit></Mof1></smsdefMof></EWR>"
+            "<smsdefMof><NumEdits>1</NumEdits><Mof1><ViewName>v_GS_ESP_Test0</ViewName><MOF_Edit>class ESP_Test {};</MOF_Edit><MOF_Edit>class ESP_Test2 {};</MOF_Edit></Mof1></smsdefMof></EWR>"
         MakePackage(sDir, "Reports/XML/" & sCat & ".xml", sXml)
         gsSCCMVer = "CM12"
 
@@ -69,7 +69,7 @@ Public Class WizardTests
         Assert.Equal(sCat, gdViewNames("1").sCategory)
         Assert.Equal("v_GS_ESP_Test0", gdViewNames("1").sViewName)
         Assert.Equal("class ESP_Test_Config {};", File.ReadAllText(Path.Combine(sDir, "MOF", sCat & "Config1.mof")).Trim())
-        Assert.Equal("class ESP_Test {};", File.ReadAllText(Path.Combine(sDir, "MOF", sCat & "1.mof")).Trim())
+        Assert.Equal("class ESP_Test {};" & vbLf & "class ESP_Test2 {};", File.ReadAllText(Path.Combine(sDir, "MOF", sCat & "1.mof")).Replace(vbCr, "").Trim())
         Assert.Equal("4.2", Registry.LocalMachine.OpenSubKey("Software\Ralrato\MidaTia\" & sCat).GetValue("XML_Version"))
     End Sub
 
