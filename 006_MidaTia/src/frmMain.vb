@@ -42,7 +42,7 @@ Public Class frmMain
                 gsLicenseFile = txtKey.Text
                 Me.Cursor = Cursors.WaitCursor
 
-                ' The wait cursor is set back to default inside LoadTracking, and only after the
+                ' The wait cursor is set back to default inside LoadTracking, whether or not the
                 ' disclosure file has loaded.
                 If ReadLicenseFile() Then
                     LoadTracking()
@@ -97,14 +97,15 @@ Public Class frmMain
     End Sub
     Private Sub LoadTracking()
         Try
-            ' The disclosure file must be in gsDIR. If loading fails, the exception is swallowed:
-            ' the box stays empty, no log line is written and the cursor is not reset.
+            ' The disclosure file must be in gsDIR. If loading fails, the box stays empty and the
+            ' error is logged.
             rtbText.LoadFile(gsDIR & "\TelemetryDisclosure.rtf")
             Me.Cursor = Cursors.Default
 
             AddLine("Loaded Telemetry", 1)
         Catch ex As Exception
-
+            Me.Cursor = Cursors.Default
+            AddLine("Error in LoadTracking: " & ex.Message, 3)
         End Try
     End Sub
     Private Sub cmdBack1_Click(sender As Object, e As EventArgs) Handles cmdBack1.Click
@@ -250,6 +251,7 @@ Public Class frmMain
                 rkRegKey = rkRegKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Setup")
                 sTempString = rkRegKey.GetValue("Installation Directory")
             End If
+            rkRegKey.Close()
 
             Select Case gsSCCMVer
                 Case "CM07"
@@ -369,7 +371,9 @@ Public Class frmMain
                     AddLine("SMS_Def.mof file to be edited is: " & sSMSDef, 1)
                     AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, 1)
                 ElseIf mbMOFExists Then
+                    ' The wizard stays on this page so that another file can be chosen.
                     MsgBox("The file chosen as the sms_def.mof is not a sms_def.mof. Please choose another file.", MsgBoxStyle.OkOnly, "MidaTia")
+                    Exit Sub
                 End If
             End If
             AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, 1)
@@ -378,10 +382,9 @@ Public Class frmMain
             gbCreatePkg = chkCreatePkg.Checked
             AddLine("Package chosen to be edited: " & chkCreatePkg.Checked.ToString, 1)
 
-            ' Checked is read even while the box is disabled, and the box starts checked. For CM07
-            ' and CM12 it cannot be cleared, so gsSCCMVer always becomes "CM12" there. For CM12R2
-            ' and CM16 the same happens unless the user clears the box.
-            If chkNoRBAC.Checked Then
+            ' The box starts checked but is enabled only for CM12R2 and CM16, so only there does
+            ' gsSCCMVer become "CM12", unless the user clears the box.
+            If chkNoRBAC.Checked And chkNoRBAC.Enabled Then
                 gsSCCMVer = "CM12"
                 gbRBA = False
                 AddLine("Non-RBAC reports have been chosen to be installed.", 1)
@@ -599,21 +602,22 @@ Public Class frmMain
 
     ''' <summary>
     ''' Splits gsSRSFolder at its last "/". For example, "Reports/MidaTia" gives gsParentFolder
-    ''' "MidaTia" and gsSRSFolder "Reports", while "/MidaTia" gives "MidaTia" and an empty
-    ''' folder. With no "/" at all, Substring is called with a length of -1 and throws.
+    ''' "MidaTia" and gsSRSFolder "Reports", while "/MidaTia" and "MidaTia" both give "MidaTia" and
+    ''' an empty folder.
     ''' </summary>
     Private Sub RemoveFolder()
         Dim iPos As Integer
 
         iPos = gsSRSFolder.LastIndexOf("/")
         gsParentFolder = gsSRSFolder.Substring(iPos + 1)
-        gsSRSFolder = gsSRSFolder.Substring(0, iPos)
+        gsSRSFolder = gsSRSFolder.Substring(0, Math.Max(iPos, 0))
     End Sub
 
     Private Sub LoadReports()
         WriteCategories()
-        ' CheckedChanged fires only when the value changes. If the box is already ticked on a
-        ' later visit, the rebuilt tree is left unchecked.
+        ' CheckedChanged fires only when the value changes, so the box is cleared first and the
+        ' rebuilt tree is checked on a later visit too.
+        chkSelectAll.Checked = False
         chkSelectAll.Checked = True
     End Sub
 

@@ -1,9 +1,15 @@
 Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Xunit
 
 <Collection("MidaTia")>
 Public Class WizardTests
+
+    Private Shared Sub Click(oForm As Form, sHandler As String)
+        oForm.GetType().GetMethod(sHandler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oForm, {oForm, EventArgs.Empty})
+    End Sub
 
     <Fact>
     Public Sub LogFolderOfTheClientThatCannotBeWrittenGivesWayToTheTempFolder()
@@ -80,6 +86,47 @@ Public Class WizardTests
             Assert.Equal(Windows.Forms.DialogResult.Abort, oForm.ShowDialog())
         End Using
         Assert.Equal({"Error Encountered During Domain Tree Load"}, DisplayFixture.Boxes)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsPageOnCM07StaysWhileTheMofIsNoSmsDefAndKeepsTheVersion()
+        Dim sDir = NewSite()
+        Directory.CreateDirectory(Path.Combine(sDir, "Reports", "XML"))
+        gsSCCMVer = "CM07"
+        Using oForm As New frmMain
+            oForm.Show()
+            oForm.txtSrsReader.Text = "SITE\Report Readers"
+            oForm.chkCreateReports.Checked = True
+            oForm.txtMOF.Text = Path.Combine(sDir, "configuration.mof")
+
+            Click(oForm, "cmdNext2_Click")
+            Assert.Equal({"MidaTia"}, DisplayFixture.Boxes)
+            Assert.False(oForm.pnl3.Visible)
+
+            oForm.chkEditMof.Checked = False
+            Click(oForm, "cmdNext2_Click")
+            Assert.True(oForm.pnl3.Visible)
+            Assert.Equal("CM07", gsSCCMVer)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReportServerPageTakesAFolderWithoutSlashAndTheTreeComesBackChecked()
+        NewSite()
+        gsListofReports = {Nothing, New Reports With {.sName = "Summary", .sCategory = "Volumes"}}
+        giReportCount = 1
+        Using oForm As New frmMain
+            oForm.lstSrsConnect.Items.Add("http://127.0.0.1/ReportServer", True)
+            oForm.txtSrsFolder.Text = "Reports"
+
+            Click(oForm, "cmdNext3_Click")
+            Assert.Equal({"", "Reports"}, {gsSRSFolder, gsParentFolder})
+
+            Click(oForm, "cmdBack4_Click")
+            Click(oForm, "cmdNext3_Click")
+            Dim oNode = oForm.tvReports.Nodes.Cast(Of TreeNode).Single()
+            Assert.Equal({True, True}, {oNode.Checked, oNode.Nodes(0).Checked})
+        End Using
     End Sub
 
 End Class
