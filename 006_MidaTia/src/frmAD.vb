@@ -16,9 +16,11 @@ Public Class frmAD
     End Sub
 
     ''' <summary>
-    ''' OKBtn_Click also handles btnOK.Click, so both handlers run on the same click.
+    ''' OKBtn_Click also handles btnOK.Click, so both handlers run on the same click. Without a
+    ''' selected container and group this one leaves the account as it was.
     ''' </summary>
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+        If tvAD.SelectedNode Is Nothing OrElse lstAD.SelectedItem Is Nothing Then Exit Sub
         GetNetBiosDomainName()
         ' The account is built as NetBIOS name, backslash, group name, e.g. "CORP\Report Readers";
         ' GetNetBiosDomainName must run first because it overwrites msDomainName.
@@ -37,6 +39,7 @@ Public Class frmAD
 
         Dim itemEntry As New DirectoryEntry("LDAP://RootDSE")
         sRootDomainDn = itemEntry.Properties("configurationNamingContext")(0).ToString()
+        itemEntry.Dispose()
 
         Dim itemEntryConfig As New DirectoryEntry(Convert.ToString("LDAP://cn=Partitions,") & sRootDomainDn)
 
@@ -56,6 +59,8 @@ Public Class frmAD
         If NetbiosSearchResult IsNot Nothing Then
             msDomainName = NetbiosSearchResult.Properties("netbiosname")(0).ToString()
         End If
+        itemSearcher.Dispose()
+        itemEntryConfig.Dispose()
     End Sub
 
     Private Sub frmAD_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -98,7 +103,11 @@ Public Class frmAD
             If p.DistinguishedName.ToUpper.Contains(ouString) Then
                 lstAD.Items.Add(p.Name)
             End If
+            p.Dispose()
         Next
+        search.Dispose()
+        group.Dispose()
+        context.Dispose()
     End Sub
 
 

@@ -89,6 +89,16 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub DomainBrowseOkWithNothingSelectedLeavesTheReaderAccount()
+        NewSite()
+        gsSRSReaderAccount = "SITE\Report Readers"
+        Using oForm As New frmAD
+            Click(oForm, "btnOK_Click")
+        End Using
+        Assert.Equal("SITE\Report Readers", gsSRSReaderAccount)
+    End Sub
+
+    <Fact>
     Public Sub OptionsPageOnCM07StaysWhileTheMofIsNoSmsDefAndKeepsTheVersion()
         Dim sDir = NewSite()
         Directory.CreateDirectory(Path.Combine(sDir, "Reports", "XML"))
