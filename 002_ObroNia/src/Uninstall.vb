@@ -675,10 +675,12 @@ Module Uninstall
         objLocator.Security_.AuthenticationLevel = 6
         objNetwork = CreateObject("WScript.NetWork")
         Dim objServices, colProviders, objProvider As Object
+        ' The local machine is connected to as itself (".") and without credentials: a local
+        ' connection runs as the current user, and WMI refuses a user name and password for it.
         If UCase(objNetwork.ComputerName) = UCase(server) Then
-            userName = "smsdomain\administrator"
-            userPassword = "password"
-            server = "\\sgsServer"
+            userName = ""
+            userPassword = ""
+            server = "."
         End If
         objServices = objLocator.ConnectServer(server, "root\sms", userName, userPassword)
         ' On Error Resume Next is in effect, so failures are detected through Err.Number. On
