@@ -79,8 +79,9 @@ Module GeneralModule
         Dim nCount As Integer, nConta As Integer
 
         ' GetTempFileName creates an empty file and returns its full path. Only the folder part is
-        ' kept.
+        ' kept, and the file is deleted.
         sDir = My.Computer.FileSystem.GetTempFileName()
+        IO.File.Delete(sDir)
 
         nCount = sDir.Length
         ' This walks back from the end to the last backslash or slash. nConta counts the characters
