@@ -236,7 +236,8 @@ namespace ES_MIR_v5_Res
             }
             catch (Exception oEx)
             {
-                // If this fails before msLogFileName is set, AddLine itself throws here.
+                // The log moves to the temp folder first, as msLogFileName may not be set yet.
+                FindTempDirectory();
                 AddLine("Error in GetLogFilePath: " + oEx.Message, 3);                
             }
         }
