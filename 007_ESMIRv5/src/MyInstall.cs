@@ -1,6 +1,5 @@
 using System.ComponentModel;
 using System.Management.Instrumentation;
-using System.Runtime.InteropServices;
 
 [assembly: WmiConfiguration(@"root\cimv2", HostingModel = ManagementHostingModel.LocalSystem)]
 
@@ -15,7 +14,6 @@ namespace ES_MIR_v5
 		public override void Install(System.Collections.IDictionary stateSaver)
 		{
 			base.Install(stateSaver);
-			RegistrationServices reg = new RegistrationServices();
 		}
 		public override void Uninstall(System.Collections.IDictionary savedState)
 		{
