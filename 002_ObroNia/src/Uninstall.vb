@@ -364,12 +364,12 @@ Module Uninstall
 
     End Sub
     Private Sub GetDestinationServerName()
-        Dim iServerNameQty As Integer
+        Dim iPos As Integer
         Try
-            iServerNameQty = msCurrServer.IndexOf("//")
-            msCurrServer = msCurrServer.Substring(iServerNameQty + 2)
-            iServerNameQty = msCurrServer.IndexOf("/")
-            msCurrServer = msCurrServer.Substring(0, iServerNameQty)
+            iPos = msCurrServer.IndexOf("//")
+            msCurrServer = msCurrServer.Substring(iPos + 2)
+            iPos = msCurrServer.IndexOf("/")
+            msCurrServer = msCurrServer.Substring(0, iPos)
             AddLine("Destination Server: " & msCurrServer, L_INFO)
         Catch ex As Exception
             AddLine("Error in GetDestinationServerName:  " & ex.Message, L_ERR)
