@@ -1766,7 +1766,7 @@ namespace ES_MIR_v5_Res
             string sGUID = null;
             string sDriverKey = null;
             int iPos = 0;
-            string sError = null;
+            string sMaxResolution = null;
             string sPNPID = null;
 
             AddLine("Reading Resolution2 information for VM.", 1);
@@ -1816,11 +1816,11 @@ namespace ES_MIR_v5_Res
 
                         try
                         {
-                            sError = (String)Registry.LocalMachine.OpenSubKey(sTempKey).GetValue("MaxResolution");
+                            sMaxResolution = (String)Registry.LocalMachine.OpenSubKey(sTempKey).GetValue("MaxResolution");
 
                             // "MaxResolution" is read as "width,height". For example, "1024,768"
                             // gives 1024 and 768.
-                            iPos = sError.IndexOf(",");
+                            iPos = sMaxResolution.IndexOf(",");
 
                             Array.Resize<Res_data>(ref goMon, 1);
 
@@ -1832,8 +1832,8 @@ namespace ES_MIR_v5_Res
                             SetDefaults(0);
                             Mon_count = 1;
 
-                            goMon[0].sCurrentRes_Horiz = sError.Substring(0, iPos);
-                            goMon[0].sCurrentRes_Vert = sError.Substring(iPos + 1);
+                            goMon[0].sCurrentRes_Horiz = sMaxResolution.Substring(0, iPos);
+                            goMon[0].sCurrentRes_Vert = sMaxResolution.Substring(iPos + 1);
 
                             AddLine("Resolution is: " + goMon[0].sCurrentRes_Horiz + "," + goMon[0].sCurrentRes_Vert, 1);
                          }
@@ -1874,7 +1874,7 @@ namespace ES_MIR_v5_Res
             string sGUID = null;
             string sDriverKey = null;
             int iPos = 0;
-            string sError = null;
+            string sMaxResolution = null;
             int iTemp = 0;
 
             AddLine("Reading Resolution information for VM.", 1);
@@ -1911,12 +1911,12 @@ namespace ES_MIR_v5_Res
 
                                 try
                                 {
-                                    sError = (String)Registry.LocalMachine.OpenSubKey(sTempKey).GetValue("MaxResolution");
+                                    sMaxResolution = (String)Registry.LocalMachine.OpenSubKey(sTempKey).GetValue("MaxResolution");
 
-                                    iPos = sError.IndexOf(",");
+                                    iPos = sMaxResolution.IndexOf(",");
 
-                                    goMon[iTemp].sCurrentRes_Horiz = sError.Substring(0, iPos);
-                                    goMon[iTemp].sCurrentRes_Vert = sError.Substring(iPos + 1);
+                                    goMon[iTemp].sCurrentRes_Horiz = sMaxResolution.Substring(0, iPos);
+                                    goMon[iTemp].sCurrentRes_Vert = sMaxResolution.Substring(iPos + 1);
 
                                     AddLine("Resolution is: " + goMon[iTemp].sCurrentRes_Horiz + "," + goMon[iTemp].sCurrentRes_Vert, 1);
                                 }
