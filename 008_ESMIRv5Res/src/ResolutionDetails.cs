@@ -1944,19 +1944,19 @@ namespace ES_MIR_v5_Res
             try
             {
                 TimeZone zone = TimeZone.CurrentTimeZone;
-                DateTime month = Convert.ToDateTime(DateTime.Now.ToString());
+                DateTime dNow = Convert.ToDateTime(DateTime.Now.ToString());
 
-                TimeSpan difference = zone.GetUtcOffset(month);
-                Double p = (double)difference.TotalMinutes;
+                TimeSpan difference = zone.GetUtcOffset(dNow);
+                Double dOffsetMinutes = difference.TotalMinutes;
 
-                string TimeZoneDifference = p.ToString();
+                string TimeZoneDifference = dOffsetMinutes.ToString();
                 if (mbVerbose)
                 {
                     AddLine("WMI date offset" + TimeZoneDifference, 1);
                 }
                 // The offset in minutes is written as a sign and three digits, for example "-240"
                 // or "+060".
-                TimeZoneDifference = (p < 0 ? "-" : "+") + Math.Abs(p).ToString("000");
+                TimeZoneDifference = (dOffsetMinutes < 0 ? "-" : "+") + Math.Abs(dOffsetMinutes).ToString("000");
 
                 int iyear = System.DateTime.Today.Year;
                 string sMonth = System.DateTime.Today.Month.ToString();
@@ -1975,19 +1975,19 @@ namespace ES_MIR_v5_Res
                     sDay = "0" + sDay;
                 }
 
-                string sHour = month.Hour.ToString();
+                string sHour = dNow.Hour.ToString();
                 if (sHour.Length == 1)
                 {
                     sHour = "0" + sHour;
                 }
 
-                string sMin = month.Minute.ToString();
+                string sMin = dNow.Minute.ToString();
                 if (sMin.Length == 1)
                 {
                     sMin = "0" + sMin;
                 }
 
-                string sSec = month.Second.ToString();
+                string sSec = dNow.Second.ToString();
                 if (sSec.Length == 1)
                 {
                     sSec = "0" + sSec;
