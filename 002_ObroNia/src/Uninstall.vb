@@ -533,7 +533,7 @@ Module Uninstall
         Dim sQuery
         Dim oColl
         Dim oObj
-        Dim sInst As String
+        Dim sChar As String
         Dim i As Integer
         Dim sSiteObject As String
         Dim sSQLInstance As String = Nothing
@@ -555,25 +555,25 @@ Module Uninstall
                 ' For example, a SiteObject ending in ["SMS_SITE=ABC"]\\SQL01\CM_ABC gives gsDB
                 ' "CM_ABC" and, once the leading backslashes are cut off, gsServer "SQL01".
                 For j = i - 1 To 0 Step -1
-                    sInst = sSiteObject.Substring(j, 1)
-                    If sInst <> "\" Or sState = ("Bracket") Then
+                    sChar = sSiteObject.Substring(j, 1)
+                    If sChar <> "\" Or sState = ("Bracket") Then
                         Select Case sState
                             Case ("End")
                                 sState = ("DB")
-                                sSQLInstance = sInst
+                                sSQLInstance = sChar
                             Case ("DB")
-                                sSQLInstance = sInst & sSQLInstance
+                                sSQLInstance = sChar & sSQLInstance
                             Case ("Middle")
                                 sState = ("Bracket")
-                                sSQLInstance = sInst
+                                sSQLInstance = sChar
                             Case ("Bracket")
-                                If sInst = "]" Then
+                                If sChar = "]" Then
                                     i = 0
                                     ' Counts the leading backslashes so they can be stripped from
                                     ' the server name.
                                     For k = 0 To sSQLInstance.Length - 1
-                                        sInst = sSQLInstance.Substring(k, 1)
-                                        If sInst <> "\" Then
+                                        sChar = sSQLInstance.Substring(k, 1)
+                                        If sChar <> "\" Then
                                             Exit For
                                         Else
                                             i = i + 1
@@ -585,7 +585,7 @@ Module Uninstall
                                     ' backward character loop for this SiteObject.
                                     Exit For
                                 Else
-                                    sSQLInstance = sInst & sSQLInstance
+                                    sSQLInstance = sChar & sSQLInstance
                                 End If
                         End Select
                     Else
