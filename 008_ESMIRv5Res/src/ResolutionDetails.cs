@@ -248,8 +248,8 @@ namespace ES_MIR_v5_Res
             {
                 // This only tests whether the log path can be opened for writing. On failure the
                 // log moves to the temp directory before anything is written.
-                FileStream foo = new FileStream(msLogFileName, FileMode.OpenOrCreate, FileAccess.Write);
-                foo.Close();
+                FileStream oTestStream = new FileStream(msLogFileName, FileMode.OpenOrCreate, FileAccess.Write);
+                oTestStream.Close();
             }
             catch
             {
@@ -335,8 +335,8 @@ namespace ES_MIR_v5_Res
             {
                 sFileName = sFileName.Remove(sFileName.Length - 1) + "_";
 
-                FileInfo orimLogFile = new FileInfo(sFileName);
-                orimLogFile.Delete();
+                FileInfo oldLogFile = new FileInfo(sFileName);
+                oldLogFile.Delete();
 
                 FileInfo curLogFile = new FileInfo(msLogFileName);
                 curLogFile.MoveTo(sFileName);
@@ -363,7 +363,7 @@ namespace ES_MIR_v5_Res
         }
         private static void AddLogIntro()
         {
-            string sUser = null; ;
+            string sUser = null;
 
             AddLine("::::::::::::::::::::::::::::::::::", 1);
             sUser = msCurrentUser;
