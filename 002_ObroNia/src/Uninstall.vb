@@ -221,24 +221,24 @@ Module Uninstall
     End Sub
     Sub VerifySiteServer()
         Dim hklm As Microsoft.Win32.RegistryKey
-        Dim SL As Integer
+        Dim iType As Integer
         Try
             ' The 32-bit registry view is read first. The 64-bit view is used only when the key is
             ' absent from the 32-bit one.
             hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
             hklm = hklm.OpenSubKey("SOFTWARE\Microsoft\SMS\Setup")
             If Not hklm Is Nothing Then
-                SL = hklm.GetValue("Type")
+                iType = hklm.GetValue("Type")
             Else
                 hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
                 hklm = hklm.OpenSubKey("SOFTWARE\Microsoft\SMS\Setup")
-                SL = hklm.GetValue("Type")
+                iType = hklm.GetValue("Type")
             End If
             ' Only Type 1 (logged as an SMS server) and Type 8 (logged as a CAS) count as site
             ' servers; anything else ends the program. If the key is missing in both registry
             ' views, GetValue fails on Nothing, and the catch also marks the machine as not a site
             ' server.
-            Select Case SL
+            Select Case iType
                 Case "1"
                     AddLine("This is a SMS Server", L_INFO)
                     gbSiteServer = True
