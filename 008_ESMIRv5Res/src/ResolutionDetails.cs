@@ -1594,7 +1594,7 @@ namespace ES_MIR_v5_Res
 
         private static string GetVideoType(ref string sType)
         {
-            switch ((sType))
+            switch (sType)
             {
                 case "-2":
                     {
