@@ -797,8 +797,7 @@ Module ProcessingCode
 
     End Sub
     Private Sub FindTempDirectory()
-        Dim sShortDir As String
-        Dim sString As String
+        Dim sTempFile As String
         Dim iLengthString As Integer
         Dim sSearch As String
         Dim iCtr As Integer
@@ -809,18 +808,17 @@ Module ProcessingCode
             ' GetTempFileName creates an empty file, deleted below, and returns its path. The loop walks back
             ' to the last backslash or slash, and iCtr counts the characters to cut off. For example,
             ' "C:\T\tmp1.tmp" becomes "C:\T\MIRClientInstall.log".
-            sShortDir = My.Computer.FileSystem.GetTempFileName
-            sString = sShortDir
-            iLengthString = sString.Length
+            sTempFile = My.Computer.FileSystem.GetTempFileName
+            iLengthString = sTempFile.Length
             While sSearch <> "\" And sSearch <> "/" And iLengthString <> 1
                 'Loop while not found last \ or / or end of the string name (in error)
                 iLengthString = iLengthString - 1
-                sSearch = sString.Substring(iLengthString, 1)
+                sSearch = sTempFile.Substring(iLengthString, 1)
                 iCtr += 1
             End While
-            gsLogFileName = sShortDir.Remove(iLengthString, iCtr) & "\MIRClientInstall.log"
+            gsLogFileName = sTempFile.Remove(iLengthString, iCtr) & "\MIRClientInstall.log"
             gsLogPath = ""
-            File.Delete(sShortDir)
+            File.Delete(sTempFile)
 
         Catch ex As Exception
             gsLogFileName = "C:\MIRClientInstall.log"
