@@ -120,7 +120,6 @@ Module Uninstall
                 Case "CM07"
                     'does not work for ConfigMgr 2007
                 Case "CM12", "CM12R2"
-                    Dim objSWbemObjectEx_Latest As New System.Management.ManagementObject()
                     ' Each of the 20 inventory classes is deleted on its own, so a class that is
                     ' missing or fails is logged and the rest are still tried.
                     For i = 1 To 20
