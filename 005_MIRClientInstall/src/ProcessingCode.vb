@@ -81,7 +81,6 @@ Module ProcessingCode
     Private Sub CheckForMIRInstalls()
         Dim Key As RegistryKey
         Dim sValue As String
-        Dim sMIRGUID As String
 
         Try
             AddLine("Searching 32 bit Registry Entries for HKLM\Software\Microsoft\Windows\CurrentVersion\Uninstall", 1)
@@ -95,8 +94,7 @@ Module ProcessingCode
                 If sValue <> Nothing Then
                     If sValue.IndexOf("Monitor_Information_Reporting") > -1 Then
                         'Value exist for the Key name
-                        sMIRGUID = sEntry.ToString
-                        gsMIRGUID.Add(sMIRGUID)
+                        gsMIRGUID.Add(sEntry)
                         AddLine("Found MIR installs: " & sEntry.ToString, 1)
                         gbFoundMIR = True
                     End If
@@ -323,7 +321,7 @@ Module ProcessingCode
         Try
 
 
-            If CStr(gsCommandLine.ToUpper).Contains(sStringToBeSearched) Then
+            If gsCommandLine.ToUpper.Contains(sStringToBeSearched) Then
                 ReadCommandLine = True
             Else
                 ReadCommandLine = False
