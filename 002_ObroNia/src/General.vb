@@ -8,16 +8,16 @@ Module General
     ' Adds the Date/User/Computer/OS to the logfile. This should only need to be called once at the top of the logfile.
     Public Sub AddIntroToLogFile()
         Dim sUserName As String = GetCurrentUser()
-        AddLine("::::::::::::::::::::::::::::::::::", 1)
-        AddLine("Uninstall Program", 1)
-        AddLine("Writen by Ralrato Inc.", 1)
-        AddLine("Version: " & My.Application.Info.Version.ToString, 1)
-        AddLine(" ", 1)
-        AddLine("Date: " & Now, 1)
-        AddLine("Current User: " & sUserName, 1)
+        AddLine("::::::::::::::::::::::::::::::::::", L_INFO)
+        AddLine("Uninstall Program", L_INFO)
+        AddLine("Writen by Ralrato Inc.", L_INFO)
+        AddLine("Version: " & My.Application.Info.Version.ToString, L_INFO)
+        AddLine(" ", L_INFO)
+        AddLine("Date: " & Now, L_INFO)
+        AddLine("Current User: " & sUserName, L_INFO)
         gsComputerName = My.Computer.Name
-        AddLine("Computer Name: " & gsComputerName, 1)
-        AddLine("OS (Enviroment): " & Environment.Version.ToString, 1)
+        AddLine("Computer Name: " & gsComputerName, L_INFO)
+        AddLine("OS (Enviroment): " & Environment.Version.ToString, L_INFO)
     End Sub
 
     'Gets the current user
@@ -39,8 +39,8 @@ Module General
             ' The path must switch to the temp folder before AddLine, which would otherwise throw
             ' on the same unwritable file.
             FindTempDirectory()
-            AddLine(" ", 1)
-            AddLine("Current User does not have permissions to Local SMS Path.", 1)
+            AddLine(" ", L_INFO)
+            AddLine("Current User does not have permissions to Local SMS Path.", L_INFO)
         End Try
 
     End Sub
