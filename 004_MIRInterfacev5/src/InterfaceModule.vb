@@ -367,21 +367,21 @@ Module InterfaceModule
     ''' </summary>
     Public Sub CheckLogfile(ByVal logsize As Long)
         Try
-            Dim astring As String = gsLogFileName
+            Dim sRotatedName As String = gsLogFileName
             Dim filesize As Long
             'Checks if the file is bigger than the given size
             Dim fidetails As New FileInfo(gsLogFileName)
             filesize = fidetails.Length
             If filesize > logsize Then
-                astring = astring.Remove(astring.Length - 1)
-                astring = astring & "_"
+                sRotatedName = sRotatedName.Remove(sRotatedName.Length - 1)
+                sRotatedName = sRotatedName & "_"
 
                 'Now we need to delete the _ one as there is already the preceeding one
-                Dim SyncFile As New FileInfo(astring)
-                SyncFile.Delete()
+                Dim rotatedFile As New FileInfo(sRotatedName)
+                rotatedFile.Delete()
                 'Lets make the change now
                 Dim thisFile As New FileInfo(gsLogFileName)
-                thisFile.MoveTo(astring)
+                thisFile.MoveTo(sRotatedName)
 
             End If
         Catch ex As Exception
