@@ -246,7 +246,7 @@ Partial Module SetupModule
         Try
             AddLine("....Granting Execution Access")
             sSQL = "Select Props from SMS_SCI_SysResUse where sitecode='" & gsSiteCode & "' and rolename='SMS SRS Reporting Point'"
-            oResult = goWQLConnection.ExecQuery(sSQL, , 16)
+            oResult = goWQLConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
             'Process each record
             For Each oResult1 In oResult
                 ' Process each element in the array 'props'

@@ -38,7 +38,7 @@ Partial Module SetupModule
             ' The description and timestamp string are reused so the description matched here is the
             ' same text stored on the package. Backslashes and quotes are escaped for the WQL literals.
             Dim Query As String = "Select * from sms_package where Name = '" + Replace(Replace(newPackageName, "\", "\\"), "'", "\'") + "' and Description = '" + Replace(Replace(newPackageDescription + " - Created: " + strDateTest, "\", "\\"), "'", "\'") + "'"
-            Dim queryResults = goWQLConnection.ExecQuery(Query, , 16)
+            Dim queryResults = goWQLConnection.ExecQuery(Query, , wbemFlagReturnImmediately)
 
             Dim queryObj As Object = Nothing
             ' If several packages match, the last one's ID is returned; with no match the function

@@ -27,7 +27,7 @@ Partial Module SetupModule
 
             ' 16 is the WMI return-immediately flag, so rows are fetched while the loop enumerates
             ' them.
-            WMI_PROP = goWQLConnection.ExecQuery(WQLSourceProperty, , 16)
+            WMI_PROP = goWQLConnection.ExecQuery(WQLSourceProperty, , wbemFlagReturnImmediately)
 
             For Each o As Object In WMI_PROP
                 For Each sVal As Object In o.props

@@ -19,7 +19,7 @@ Partial Module SetupModule
             AddLine("Creating CM Query", 1)
 
             sQuery = "Select * from sms_query where Name = 'MIR_Query'"
-            aoQueryResults = goWQLConnection.ExecQuery(sQuery, , 16)
+            aoQueryResults = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
             For Each oQueryResults In aoQueryResults
                 sID = oQueryResults.QueryID
                 AddLine("sID: " & sID, 1)

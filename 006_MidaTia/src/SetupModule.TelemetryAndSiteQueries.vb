@@ -128,7 +128,7 @@ Partial Module SetupModule
 
             ' Flag 16 makes the call return at once, so query errors can surface during
             ' enumeration, inside the Try.
-            oProvider = goWQLConnection.ExecQuery(sQuery, , 16)
+            oProvider = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
             ' When several rows come back, the last one wins.
             For Each instance In oProvider
@@ -137,7 +137,7 @@ Partial Module SetupModule
             If sVersion = "" Then
                 sQuery = "Select version from sms_siteandsubsites"
 
-                oProvider = goWQLConnection.ExecQuery(sQuery, , 16)
+                oProvider = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
                 For Each instance In oProvider
                     sVersion = instance.version
@@ -157,7 +157,7 @@ Partial Module SetupModule
 
                     sQuery = "Select BuildNumber from sms_site"
 
-                    oProvider = goWQLConnection.ExecQuery(sQuery, , 16)
+                    oProvider = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
                     For Each instance In oProvider
                         sVersion = instance.buildnumber
@@ -167,7 +167,7 @@ Partial Module SetupModule
                     If IsNumeric(sVersion) Then iInt = sVersion
                     If WMIClassExists("SMS_FeatureExtension") Then
                         sQuery = "SELECT * FROM SMS_FeatureExtension WHERE FeatureId='1D4E9459-1A0C-4A8F-8F47-4010AAA8F9FC' AND IsExposed='1'"
-                        oProvider = goWQLConnection.ExecQuery(sQuery, , 16)
+                        oProvider = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
                         ' The version changes only if the query returns a row; with none it stays
                         ' CM12 and gbRBA stays False.
@@ -185,7 +185,7 @@ Partial Module SetupModule
                     Else
                         sQuery = "Select BuildNumber from sms_site"
 
-                        oProvider = goWQLConnection.ExecQuery(sQuery, , 16)
+                        oProvider = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
                         For Each instance In oProvider
                             sVersion = instance.buildnumber
@@ -238,7 +238,7 @@ Partial Module SetupModule
 
             sQuery = "Select Props from SMS_SCI_SysResUse where sitecode='" & gsSiteCode & "' and rolename='SMS SRS Reporting Point'"
 
-            oResults = goWQLConnection.ExecQuery(sQuery, , 16)
+            oResults = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
 
             For Each instance In oResults
@@ -270,7 +270,7 @@ Partial Module SetupModule
             sQuery = "Select SiteSystem, SiteObject from SMS_SiteSystemSummarizer where role = 'SMS SQL Server' and objecttype = '1' and sitecode = '" & gsSiteCode & _
                 "'"
 
-            oResults = goWQLConnection.ExecQuery(sQuery, , 16)
+            oResults = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
             Dim sChar As String
             Dim iU As Integer
@@ -343,7 +343,7 @@ Partial Module SetupModule
                 sQuery = "Select * from SMS_CMSiteConfiguration where RoleID = '3'  and sitecode = '" & _
                             gsSiteCode & "'"
 
-                oResults = goWQLConnection.ExecQuery(sQuery, , 16)
+                oResults = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
 
                 For Each oResult In oResults
 
