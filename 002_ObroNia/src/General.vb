@@ -46,7 +46,7 @@ Module General
     End Sub
 
     Private Sub FindTempDirectory()
-        Dim sTempPath As String = ""
+        Dim sCheck As String = ""
         Dim sTempFile As String
         Dim iLen As Integer
         Dim iStartOfFileName As Integer
@@ -55,9 +55,9 @@ Module General
         iStartOfFileName = 0
         ' Scans back to the last backslash; for C:\Temp\tmp1A.tmp it stops at index 7 with a count
         ' of 10, and Remove leaves C:\Temp.
-        While Not (sTempPath = "\" Or iLen = 1)
+        While Not (sCheck = "\" Or iLen = 1)
             iLen = iLen - 1
-            sTempPath = sTempFile.Substring(iLen, 1)
+            sCheck = sTempFile.Substring(iLen, 1)
             iStartOfFileName = iStartOfFileName + 1
         End While
         gsLogFileName = sTempFile.Remove(iLen, iStartOfFileName) & "\ER_Uninstall.log"
