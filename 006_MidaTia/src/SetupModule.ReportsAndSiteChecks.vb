@@ -492,11 +492,11 @@ Partial Module SetupModule
 
     Public Sub AddInFolder(ByVal i As Integer)
         If gbVerbose = True Then AddLine("Starting AddInfolder", 1)
-        msNameHolder = gsSRSFolder
-        msNameHolder1 = gsParentFolder
+        msSavedSRSFolder = gsSRSFolder
+        msSavedParentFolder = gsParentFolder
         ' Nests the category under the current folder. For example, gsSRSFolder "A",
         ' gsParentFolder "B" and category "C" become gsSRSFolder "A/B" and gsParentFolder "C". The
-        ' previous pair is kept in msNameHolder and msNameHolder1.
+        ' previous pair is kept in msSavedSRSFolder and msSavedParentFolder.
         gsSRSFolder = gsSRSFolder & "/" & gsParentFolder
         gsParentFolder = gsListofReports(i).sCategory
         AddLine("Creating Folder: " & gsParentFolder, 1)

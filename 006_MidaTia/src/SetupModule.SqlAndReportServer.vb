@@ -18,9 +18,9 @@ Partial Module SetupModule
         Try
             reportDataSources(0) = New DataSource()
 
-            ' The path is built under the top folder held in msNameHolder, so that folder must
+            ' The path is built under the top folder held in msSavedSRSFolder, so that folder must
             ' already exist on the report server.
-            sDataSourcePath = "/" & msNameHolder & "/" & "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
+            sDataSourcePath = "/" & msSavedSRSFolder & "/" & "{5C6358F2-4BB6-4a1b-A16E-8D96795D8602}"
             dataSourceRef.Reference = sDataSourcePath
             reportDataSources(0).Item = dataSourceRef
 
@@ -41,9 +41,9 @@ Partial Module SetupModule
         If gbVerbose Then GeneralModule.AddLine("Starting RecreateDefaultFolders", 1)
 
         ' OrganizeCreationofFolders rewrites these globals while it walks the path; this puts back
-        ' the values held in msNameHolder and msNameHolder1.
-        gsSRSFolder = msNameHolder
-        gsParentFolder = msNameHolder1
+        ' the values held in msSavedSRSFolder and msSavedParentFolder.
+        gsSRSFolder = msSavedSRSFolder
+        gsParentFolder = msSavedParentFolder
 
     End Sub
 

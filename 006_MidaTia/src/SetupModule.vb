@@ -23,8 +23,8 @@ Partial Module SetupModule
 
     Dim mbCreated As Boolean
 
-    Dim msNameHolder As String
-    Dim msNameHolder1 As String
+    Dim msSavedSRSFolder As String
+    Dim msSavedParentFolder As String
 
     Const BOTHCLASSANDREPORT As Integer = 3
     Const PT_R As Integer = 0
