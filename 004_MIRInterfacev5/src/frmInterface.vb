@@ -162,7 +162,6 @@ Public Class frmInterface
         If SaveFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
             gsExportedFileName = SaveFileDialog1.FileName
-            gsExportedFileName = gsExportedFileName
 
             ExportDisplayKey()
 
