@@ -15,7 +15,7 @@ Module XMLReaderModule
     ''' report and forms the MOF file names used by the later steps.
     ''' </summary>
     Sub ReadNewXMLFileFormat()
-        Unzip2()
+        UnzipReportPackage()
         Dim sFile As String
         Try
 
@@ -318,7 +318,7 @@ Module XMLReaderModule
     ''' Turns the .eis package in Reports into ER.zip and extracts it with the password into gsDIR,
     ''' advancing the progress bar per entry.
     ''' </summary>
-    Public Sub Unzip2()
+    Public Sub UnzipReportPackage()
         Dim di As New IO.DirectoryInfo(gsDIR & "\Reports")
         Dim sTemp As String
         Dim aryFi As IO.FileInfo() = di.GetFiles
