@@ -608,16 +608,16 @@ Partial Module SetupModule
             ' The doubled quotes produce e.g. MIRClientInstall.exe /CO"Name" /LK"Key" /qn. A quote
             ' inside either value would end that argument early.
             sCmdLine = "MIRClientInstall.exe /CO""" & gsCompanyName & """ /LK""" & gsLicenseKey & """ /qn"
-            CreateProgram("MIRv5", "Monitor Information Reporting", sCmdLine, 30, 135300160)
+            CreateProgram("MIRv5", "Monitor Information Reporting", sCmdLine, 30, ADMINRIGHTS Or MOMALERTONFAIL Or USEUNCPATH Or SUPPRESS_NOTIFICATIONS Or ANY_PLATFORM)
 
             ' The /x switch is the uninstall switch.
             sCmdLine = "Msiexec /x  Monitor_Information_Reportingv5.msi /qn "
-            CreateProgram("MIRv5_Uninstall", "Monitor Information Reporting", sCmdLine, 30, 135300160)
+            CreateProgram("MIRv5_Uninstall", "Monitor Information Reporting", sCmdLine, 30, ADMINRIGHTS Or MOMALERTONFAIL Or USEUNCPATH Or SUPPRESS_NOTIFICATIONS Or ANY_PLATFORM)
 
             moPkgID = CreatePackage(sPkgName & " -ER", sPkgDesc, iPkgFlag, gsDIR & "\bin\ER\")
-            CreateProgram("ER-User", "Enhanced Web Reporting User", "ER-User.exe", 30, 152126464)
-            CreateProgram("ER-Computer", "MidaTia Computer", "ER-Computer.exe", 30, 152077376)
-            CreateProgram("ER-Uninstall", "MidaTia Uninstall", "ER-Computer.exe /Uninstall", 30, 152077376)
+            CreateProgram("ER-User", "Enhanced Web Reporting User", "ER-User.exe", 30, USEUNCPATH Or HIDEWINDOW Or SUPPRESS_NOTIFICATIONS Or ANY_PLATFORM Or USERCONTEXT Or EVERYUSER)
+            CreateProgram("ER-Computer", "MidaTia Computer", "ER-Computer.exe", 30, ADMINRIGHTS Or MOMALERTONFAIL Or USEUNCPATH Or HIDEWINDOW Or SUPPRESS_NOTIFICATIONS Or ANY_PLATFORM)
+            CreateProgram("ER-Uninstall", "MidaTia Uninstall", "ER-Computer.exe /Uninstall", 30, ADMINRIGHTS Or MOMALERTONFAIL Or USEUNCPATH Or HIDEWINDOW Or SUPPRESS_NOTIFICATIONS Or ANY_PLATFORM)
         Else
             AddLine("Package and Program not created as per user.")
         End If
