@@ -42,19 +42,19 @@ Module GeneralModule
     ''' path. This also sets gsComputerName as a side effect.
     ''' </summary>
     Public Sub AddIntroToLogFile()
-        AddLine("::::::::::::::::::::::::::::::::::", 1)
-        AddLine("MidaTia", 1)
-        AddLine("Version: " + gsVersion, 1)
-        AddLine("Ralrato Inc.", 1)
-        AddLine(" ", 1)
-        AddLine("Date: " + DateTime.Now, 1)
+        AddLine("::::::::::::::::::::::::::::::::::", BASIC)
+        AddLine("MidaTia", BASIC)
+        AddLine("Version: " + gsVersion, BASIC)
+        AddLine("Ralrato Inc.", BASIC)
+        AddLine(" ", BASIC)
+        AddLine("Date: " + DateTime.Now, BASIC)
         msCurrentUser = SystemInformation.UserName
-        AddLine("Current User: " + msCurrentUser, 1)
-        AddLine(" ", 1)
+        AddLine("Current User: " + msCurrentUser, BASIC)
+        AddLine(" ", BASIC)
         gsComputerName = My.Computer.Name
-        AddLine("Computer Name: " + gsComputerName, 1)
-        AddLine("OS (Enviroment): " + Environment.Version.ToString(), 1)
-        AddLine("::::::::::::::::::::::::::::::::::", 1)
+        AddLine("Computer Name: " + gsComputerName, BASIC)
+        AddLine("OS (Enviroment): " + Environment.Version.ToString(), BASIC)
+        AddLine("::::::::::::::::::::::::::::::::::", BASIC)
 
         GetWMIOS()
     End Sub
@@ -69,8 +69,8 @@ Module GeneralModule
             ' The path is switched before the notice is logged, so the notice lands in the temp
             ' log rather than the unwritable one.
             FindTempDirectory()
-            AddLine(" ", 1)
-            AddLine("Current User does not have permissions to Local SMS Path.", 1)
+            AddLine(" ", BASIC)
+            AddLine("Current User does not have permissions to Local SMS Path.", BASIC)
         End Try
     End Sub
 
@@ -167,8 +167,8 @@ Module GeneralModule
         For Each oMO In oMOCollection
             sName = oMO.Item("name").ToString
             sVersion = oMO.Item("version").ToString
-            AddLine("OS (WMI)): " + sName, 1)
-            AddLine("OS version: " + sVersion, 1)
+            AddLine("OS (WMI)): " + sName, BASIC)
+            AddLine("OS version: " + sVersion, BASIC)
         Next 'Each oMO In oMOCollection
 
     End Sub
@@ -177,17 +177,17 @@ Module GeneralModule
     Public Sub CheckForVerboseLogging()
         Dim oBaseKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Ralrato\EWR", False)
         If oBaseKey Is Nothing Then
-            AddLine("Verbose logging is not enabled", 1)
+            AddLine("Verbose logging is not enabled", BASIC)
         Else
             Try
                 ' Only the exact string "True" turns verbose on. Any other value leaves gbVerbose
                 ' unchanged.
                 If CStr(oBaseKey.GetValue("Verbose")) = "True" Then
                     gbVerbose = True
-                    AddLine("Verbose logging turned on", 1)
+                    AddLine("Verbose logging turned on", BASIC)
                 End If
             Catch ex As Exception
-                AddLine("Verbose logging is not enabled", 1)
+                AddLine("Verbose logging is not enabled", BASIC)
             End Try
             oBaseKey.Close()
         End If
@@ -228,7 +228,7 @@ Module GeneralModule
         Dim iLenDummy As Integer
 
         If gbVerbose Then
-            AddLine("Starting Decrypt", 1)
+            AddLine("Starting Decrypt", BASIC)
         End If
 
         ' Create temp byte array to old the value of the byte array
@@ -294,7 +294,7 @@ Module GeneralModule
         Dim strWorking As String
 
         If gbVerbose Then
-            AddLine("Starting StripNullcharacters", 1)
+            AddLine("Starting StripNullcharacters", BASIC)
         End If
 
         strWorking = vstrstringWithNulls

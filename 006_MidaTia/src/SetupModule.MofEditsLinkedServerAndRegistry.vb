@@ -46,7 +46,7 @@ Partial Module SetupModule
                 oSW.Close()
                 AddLine("Finished SQL Edit")
             Catch ex As Exception
-                AddLine("Error handler triggered in SQL.", 3)
+                AddLine("Error handler triggered in SQL.", CRITICAL)
             End Try
         End If
     End Sub
@@ -84,7 +84,7 @@ Partial Module SetupModule
                 oSW.Flush()
                 oSW.Close()
             Catch ex As Exception
-                AddLine("Error handler triggered in ServMOFEdit.", 3)
+                AddLine("Error handler triggered in ServMOFEdit.", CRITICAL)
             End Try
 
             AddLine("End Serv MOF edit.")
@@ -121,7 +121,7 @@ Partial Module SetupModule
                 End If
             Next
         Catch ex As Exception
-            AddLine("Error In WriteConfigMOFs: " & ex.Message, 3)
+            AddLine("Error In WriteConfigMOFs: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -158,7 +158,7 @@ Partial Module SetupModule
                 IfEditDoesntExist = False
             End If
         Catch ex As Exception
-            AddLine("Error Integer IfEditExist: " & ex.Message, 3)
+            AddLine("Error Integer IfEditExist: " & ex.Message, CRITICAL)
             IfEditDoesntExist = False
         End Try
     End Function
@@ -233,7 +233,7 @@ Partial Module SetupModule
             End If
             ExecuteSQLStmt("Alter Role")
         Catch ex As Exception
-            AddLine("Error in GrantDomainAccess: " & ex.Message, 3)
+            AddLine("Error in GrantDomainAccess: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -291,7 +291,7 @@ Partial Module SetupModule
 
 
         Catch ex As Exception
-            AddLine("Error in GrantExecutionAccess: " & ex.Message, 3)
+            AddLine("Error in GrantExecutionAccess: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -315,7 +315,7 @@ Partial Module SetupModule
                 End If
             End If
         Catch ex As Exception
-            AddLine("Error in VerifyLinkedServer: " & ex.Message, 3)
+            AddLine("Error in VerifyLinkedServer: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -341,7 +341,7 @@ Partial Module SetupModule
                 ' remote calls run under the caller's own Windows credentials.
                 ExecuteSQLStmt("Create Linked Server")
             Catch ex As Exception
-                AddLine("Error in CreateLinkedServer: " & ex.Message, 3)
+                AddLine("Error in CreateLinkedServer: " & ex.Message, CRITICAL)
             End Try
         End If
     End Sub
@@ -389,7 +389,7 @@ Partial Module SetupModule
                 AddLine("....Computer Details Parameters updated.")
             End If
         Catch ex As Exception
-            AddLine("Error in UpdateHiddenPrompt: " & ex.Message, 3)
+            AddLine("Error in UpdateHiddenPrompt: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -471,7 +471,7 @@ Partial Module SetupModule
                     End If
                 Loop
             Catch ex As Exception
-                AddLine("Error handler triggered in RecreateFile", 3)
+                AddLine("Error handler triggered in RecreateFile", CRITICAL)
             End Try
             ' close the stream
             sw.Close()
@@ -483,7 +483,7 @@ Partial Module SetupModule
             My.Computer.FileSystem.CopyFile(sFileTEMP, sFile)
             My.Computer.FileSystem.DeleteFile(sFileTEMP)
         Catch ex As Exception
-            AddLine("Error occurred in EditConfigFile: " & ex.Message, 3)
+            AddLine("Error occurred in EditConfigFile: " & ex.Message, CRITICAL)
         End Try
     End Sub
 #End Region
@@ -544,7 +544,7 @@ Partial Module SetupModule
             oKey.Close()
             oKey = Nothing
         Catch ex As Exception
-            AddLine("Error in Write LK to the Registry: " & ex.Message, 3)
+            AddLine("Error in Write LK to the Registry: " & ex.Message, CRITICAL)
         End Try
 
     End Sub
@@ -570,7 +570,7 @@ Partial Module SetupModule
             Next
             AddLine("Clean up successful")
         Catch ex As Exception
-            AddLine("Error in DeleteERFiles: " & ex.Message, 3)
+            AddLine("Error in DeleteERFiles: " & ex.Message, CRITICAL)
         End Try
     End Sub
 

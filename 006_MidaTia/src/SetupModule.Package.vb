@@ -33,7 +33,7 @@ Partial Module SetupModule
             ' Nothing is saved until Put_ runs, so every property must be set before this call.
             objPackage.Put_()
 
-            AddLine("Completed Packaging", 1)
+            AddLine("Completed Packaging", BASIC)
 
             ' The description and timestamp string are reused so the description matched here is the
             ' same text stored on the package. Backslashes and quotes are escaped for the WQL literals.
@@ -47,12 +47,12 @@ Partial Module SetupModule
                 CreatePackage = queryObj.PackageID
             Next
 
-            AddLine("Package ID " & CreatePackage, 1)
+            AddLine("Package ID " & CreatePackage, BASIC)
 
         Catch Exception As System.Exception
 
             ' Errors are only logged, so callers get Nothing instead of an exception.
-            AddLine("Error handler triggered in CreatePackage: " & Exception.Message, 3)
+            AddLine("Error handler triggered in CreatePackage: " & Exception.Message, CRITICAL)
 
         End Try
 

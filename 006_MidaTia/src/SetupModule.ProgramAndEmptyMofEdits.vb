@@ -16,9 +16,9 @@ Partial Module SetupModule
             objProgram.ProgramFlags = newProgramFlags
             objProgram.Put_()
 
-            AddLine("Program created: " & newProgramName, 1)
+            AddLine("Program created: " & newProgramName, BASIC)
         Catch Exception As System.Exception
-            AddLine("Error handler triggered in CreateProgram: " & Exception.Message, 3)
+            AddLine("Error handler triggered in CreateProgram: " & Exception.Message, CRITICAL)
         End Try
     End Sub
 #End Region

@@ -40,21 +40,21 @@ Partial Module SetupModule
                         nServer = nServer + 1
                         ReDim Preserve gsSRSServer(nServer)
                         gsSRSServer(nServer - 1) = sVal.value1.ToString
-                        AddLine("SSRS Server: " & gsSRSServer(nServer - 1), 1)
+                        AddLine("SSRS Server: " & gsSRSServer(nServer - 1), BASIC)
                     End If
                     If UCase(sVal.propertyname) = "REPORTSERVERURI" Then
                         nURI = nURI + 1
                         ReDim Preserve gsReportServerURI(nURI)
                         gsReportServerURI(nURI) = sVal.value2.ToString
-                        AddLine("Report Server URI: " & gsReportServerURI(nURI), 1)
+                        AddLine("Report Server URI: " & gsReportServerURI(nURI), BASIC)
                     End If
 
                 Next
             Next
-            AddLine("Base folder: " & gsSRSFolder, 1)
+            AddLine("Base folder: " & gsSRSFolder, BASIC)
 
         Catch ex As Exception
-            AddLine("Error handler triggered in GetBaseFolder: " & ex.Message, 3)
+            AddLine("Error handler triggered in GetBaseFolder: " & ex.Message, CRITICAL)
             gbError = True
             Exit Sub
         End Try
@@ -63,7 +63,7 @@ Partial Module SetupModule
         Dim oSMS_Client As Object
         Dim InParams As Object
         Dim sScheduleID As String = ""
-        AddLine("Starting the process of: " & sAction, 1)
+        AddLine("Starting the process of: " & sAction, BASIC)
         Try
             Select Case sAction
                 Case "Hardware Inventory Collection Cycle"
@@ -80,15 +80,15 @@ Partial Module SetupModule
             InParams = oSMS_Client.Get("SMS_Client").Methods_("TriggerSchedule").InParameters.SpawnInstance_()
             InParams.sScheduleID = sScheduleID
             oSMS_Client.execMethod("SMS_Client", "TriggerSchedule", InParams)
-            AddLine("Completed the process of: " & sAction, 1)
+            AddLine("Completed the process of: " & sAction, BASIC)
             ' Progress only advances when the trigger call returns without throwing.
             frmMain.IncrementProgress()
         Catch e As ManagementException
             ' Caught before the general handler because it is the more specific type and carries
             ' the WMI error code.
-            AddLine(e.Message & " : " & e.ErrorCode & " : " & e.ErrorInformation.ClassPath.NamespacePath.ToString, 3)
+            AddLine(e.Message & " : " & e.ErrorCode & " : " & e.ErrorInformation.ClassPath.NamespacePath.ToString, CRITICAL)
         Catch ex As Exception
-            AddLine("Error occurred in RunSCCMAction: " & ex.Message, 3)
+            AddLine("Error occurred in RunSCCMAction: " & ex.Message, CRITICAL)
         End Try
     End Sub
 End Module

@@ -16,13 +16,13 @@ Partial Module SetupModule
         Dim sID As String = ""
         Dim aoQueryResults As Object
         Try
-            AddLine("Creating CM Query", 1)
+            AddLine("Creating CM Query", BASIC)
 
             sQuery = "Select * from sms_query where Name = 'MIR_Query'"
             aoQueryResults = goWQLConnection.ExecQuery(sQuery, , wbemFlagReturnImmediately)
             For Each oQueryResults In aoQueryResults
                 sID = oQueryResults.QueryID
-                AddLine("sID: " & sID, 1)
+                AddLine("sID: " & sID, BASIC)
                 col = oQueryResults
                 ' Only the first matching query is used.
                 Exit For
@@ -34,7 +34,7 @@ Partial Module SetupModule
                 'copy query is found. Delete it so it can be re-populated
                 oQueryResults = goWQLConnection.Get("SMS_Query.QueryID='" & sID & "'")
                 oQueryResults.Delete_()
-                AddLine("Old query deleted successfully", 1)
+                AddLine("Old query deleted successfully", BASIC)
             End If
             col = goWQLConnection.Get("SMS_Query").SpawnInstance_()
             col.Comments = "A query to see which workstations/servers need to re-run Monitor Information Reporting"
@@ -45,10 +45,10 @@ Partial Module SetupModule
             col.Name = "MIR_Query"
             col.TargetClassName = "SMS_R_System"
             col.Put_()
-            AddLine("MIR_Query created successfully", 1)
+            AddLine("MIR_Query created successfully", BASIC)
 
         Catch ex As Exception
-            AddLine("Error in CreateCMQuery: " & ex.Message, 3)
+            AddLine("Error in CreateCMQuery: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -60,7 +60,7 @@ Partial Module SetupModule
             iCount = gsSRSConnect.Count - 1
             For i = 0 To iCount
                 msCurrServer = gsSRSConnect(i)
-                AddLine("Current Reporting Point: " & msCurrServer, 1)
+                AddLine("Current Reporting Point: " & msCurrServer, BASIC)
                 GetDestinationServerName()
                 If msCurrServer.IndexOf("/") = -1 Then
                     ' msDestinationFolder is module state, cleared for each server so that a lookup
@@ -75,7 +75,7 @@ Partial Module SetupModule
 
             Next
         Catch ex As Exception
-            AddLine("Error in UploadRDLs: " & ex.Message, 3)
+            AddLine("Error in UploadRDLs: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -87,9 +87,9 @@ Partial Module SetupModule
             msCurrServer = msCurrServer.Substring(iPos + 2)
             iPos = msCurrServer.IndexOf("/")
             msCurrServer = msCurrServer.Substring(0, iPos)
-            AddLine("Destination Server: " & msCurrServer, 1)
+            AddLine("Destination Server: " & msCurrServer, BASIC)
         Catch ex As Exception
-            AddLine("Error in GetDestinationServerName:  " + ex.Message, 3)
+            AddLine("Error in GetDestinationServerName:  " + ex.Message, CRITICAL)
             mbErrorInUploadingRDLs = True
         End Try
     End Sub
@@ -109,7 +109,7 @@ Partial Module SetupModule
             If System.IO.Directory.Exists(msDestinationFolder & "Reports\MidaTia") Then
             Else
                 Directory.CreateDirectory(msDestinationFolder & "Reports\MidaTia")
-                AddLine("MidaTia directory successfully created.", 1)
+                AddLine("MidaTia directory successfully created.", BASIC)
             End If
             For Each sTemp In gsReports
                 sTemp = sTemp.ToString
@@ -123,7 +123,7 @@ Partial Module SetupModule
                 If System.IO.Directory.Exists(msDestinationFolder & "Reports\MidaTia\" & gsCategory) Then
                 Else
                     Directory.CreateDirectory(msDestinationFolder & "Reports\MidaTia\" & gsCategory)
-                    AddLine("Category: " & gsCategory & " successfully created", 1)
+                    AddLine("Category: " & gsCategory & " successfully created", BASIC)
                 End If
                 sDest = msDestinationFolder & "Reports\MidaTia\" & gsCategory & "\" & sTemp & ".rdl"
                 If gbRBA = False Then
@@ -135,7 +135,7 @@ Partial Module SetupModule
                 ' file is removed first.
                 If System.IO.File.Exists(sDest) Then File.Delete(sDest)
                 System.IO.File.Copy(sSource, sDest)
-                AddLine("File: " & sTemp & " successfully copied", 1)
+                AddLine("File: " & sTemp & " successfully copied", BASIC)
                 frmMain.IncrementProgress()
             Next
 
@@ -150,7 +150,7 @@ Partial Module SetupModule
 
 
         Catch ex As Exception
-            AddLine("Error in CopyRDLsToDestinationFolder: " + ex.Message, 3)
+            AddLine("Error in CopyRDLsToDestinationFolder: " + ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -168,28 +168,28 @@ Partial Module SetupModule
                 oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                 If Not oKey Is Nothing Then
                     oKey.SetValue("SRSInitializeState", 0, Microsoft.Win32.RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 32 local", 1)
+                    AddLine("Updated registry SRS value 32 local", BASIC)
                 Else
                     oKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
                     oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                     oKey.SetValue("SRSInitializeState", 0, Microsoft.Win32.RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 64 local", 1)
+                    AddLine("Updated registry SRS value 64 local", BASIC)
                 End If
             Else
                 oKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, msCurrServer, Microsoft.Win32.RegistryView.Registry32)
                 oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                 If Not oKey Is Nothing Then
                     oKey.SetValue("SRSInitializeState", 0, Microsoft.Win32.RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 32 remote", 1)
+                    AddLine("Updated registry SRS value 32 remote", BASIC)
                 Else
                     oKey = Microsoft.Win32.RegistryKey.OpenRemoteBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, msCurrServer, Microsoft.Win32.RegistryView.Registry64)
                     oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                     oKey.SetValue("SRSInitializeState", 0, Microsoft.Win32.RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 64 remote", 1)
+                    AddLine("Updated registry SRS value 64 remote", BASIC)
                 End If
             End If
         Catch ex As Exception
-            AddLine("Error in UpdateRegistryKeyToPickupRDLs: " & ex.Message, 3)
+            AddLine("Error in UpdateRegistryKeyToPickupRDLs: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -226,8 +226,8 @@ Partial Module SetupModule
                 End If
             End If
 
-            AddLine("RDL Install DIR: HKLM\SOFTWARE\Microsoft\SMS\SRSRP", 1)
-            AddLine(".....Location: " & sTemp, 1)
+            AddLine("RDL Install DIR: HKLM\SOFTWARE\Microsoft\SMS\SRSRP", BASIC)
+            AddLine(".....Location: " & sTemp, BASIC)
 
             If sTemp <> "" Then
                 msDestinationFolder = sTemp
@@ -235,7 +235,7 @@ Partial Module SetupModule
                 AddLine("RDL Destination folder is not found. Using secondary method to upload rdls", 2)
             End If
         Catch ex As Exception
-            AddLine("Error in FindDestinationFolder: " & ex.Message, 3)
+            AddLine("Error in FindDestinationFolder: " & ex.Message, CRITICAL)
         End Try
     End Sub
     Public Sub VerifySiteServer()
@@ -259,21 +259,21 @@ Partial Module SetupModule
             ' Type 1 marks a site server and 8 a CAS. If the Setup key is absent in both views,
             ' the read throws and the Catch reports it as not a site server.
             If iTemp = "1" Then
-                AddLine("This is a SMS Server", 1)
+                AddLine("This is a SMS Server", BASIC)
                 gbSiteServer = True
             ElseIf iTemp = "8" Then
-                AddLine("This is a CAS", 1)
+                AddLine("This is a CAS", BASIC)
                 gbCAS = True
             Else
                 GetDirectoryPath()
                 MsgBox("This is not a System Management Site Server. You can manually run the Client setup which is located: " & gsDIR, MsgBoxStyle.Exclamation, "MidaTia")
-                AddLine("Not a SMS site Server", 3)
+                AddLine("Not a SMS site Server", CRITICAL)
                 gbSiteServer = False
             End If
 
         Catch ex As Exception
-            AddLine("Error in VerifySiteServer: " & ex.Message, 3)
-            AddLine("Not a SMS site Server", 3)
+            AddLine("Error in VerifySiteServer: " & ex.Message, CRITICAL)
+            AddLine("Not a SMS site Server", CRITICAL)
             gbSiteServer = False
         End Try
     End Sub
@@ -284,15 +284,15 @@ Partial Module SetupModule
         Dim iPos As Int32
         Try
             sTemp = Application.StartupPath
-            AddLine("sTemp: " & sTemp, 1)
+            AddLine("sTemp: " & sTemp, BASIC)
             ' The startup path must contain "\bin\Setup" (with either separator), and gsDIR is what
             ' precedes its last occurrence. For example, "C:\Tool\bin\Setup" gives "C:\Tool". Without it,
             ' Substring throws and gsDIR is left unchanged.
             iPos = sTemp.Replace("/", "\").LastIndexOf("\bin\Setup")
             gsDIR = sTemp.Substring(0, iPos)
-            AddLine("gsdir: " & gsDIR, 1)
+            AddLine("gsdir: " & gsDIR, BASIC)
         Catch ex As Exception
-            AddLine("Error in GetDirectoryPath: " & ex.Message, 3)
+            AddLine("Error in GetDirectoryPath: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -301,7 +301,7 @@ Partial Module SetupModule
         Dim oStart As New ProcessStartInfo
         Dim oCMD As Process
         Dim sCommand As String
-        AddLine("Checking for existing monitors.", 1)
+        AddLine("Checking for existing monitors.", BASIC)
         oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Enum\Display", False)
         ' This replaces the key opened just above. The 32-bit view is checked first, then the
         ' 64-bit view.
@@ -331,14 +331,14 @@ Partial Module SetupModule
 				' killed.
 				System.Threading.Thread.Sleep(2000)
 				oCMD.Kill()
-				AddLine("Sample Data registry key was successfully put in the registry.", 1)
+				AddLine("Sample Data registry key was successfully put in the registry.", BASIC)
 
 			Catch ex As Exception
-				AddLine("Error putting sample data in registry key: " & ex.Message, 3)
+				AddLine("Error putting sample data in registry key: " & ex.Message, CRITICAL)
 			End Try
 
 		Else
-			AddLine("Display Registry Key exists.", 1)
+			AddLine("Display Registry Key exists.", BASIC)
         End If
 	End Sub
 
@@ -356,8 +356,8 @@ Partial Module SetupModule
                 oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Components\SMS_Inventory_Data_Loader")
                 sTemp = oKey.GetValue("Max MIF Size")
             End If
-            AddLine("MIF Size Reg Key: HKLM\SOFTWARE\Microsoft\SMS\Components\SMS_Inventory_Data_Loader", 1)
-            AddLine("Current MIF Size: " & sTemp, 1)
+            AddLine("MIF Size Reg Key: HKLM\SOFTWARE\Microsoft\SMS\Components\SMS_Inventory_Data_Loader", BASIC)
+            AddLine("Current MIF Size: " & sTemp, BASIC)
             ' A missing or non-numeric value leaves iTemp at 0, so the check fails. The threshold
             ' is 50,000,000 bytes, which the log calls 50MB.
             If IsNumeric(sTemp) Then iTemp = sTemp
@@ -369,7 +369,7 @@ Partial Module SetupModule
             End If
 
         Catch ex As Exception
-            AddLine("Error in CheckMIFSize: " & ex.Message, 3)
+            AddLine("Error in CheckMIFSize: " & ex.Message, CRITICAL)
             CheckMIFSize = False
         End Try
 	End Function
@@ -406,7 +406,7 @@ Partial Module SetupModule
 		Dim i, iSQL, j As Integer
 		Dim sType As String
 		Try
-            AddLine("Creating: " & sReport, 1)
+            AddLine("Creating: " & sReport, BASIC)
             For i = 1 To giReportCount
                 If sReport = gsListofReports(i).sName And gsListofReports(i).sCategory = gsCategory Then
                     ' A report's SQL entries form a contiguous block in goSQL. For example, an
@@ -427,8 +427,8 @@ Partial Module SetupModule
                         ' created and hidden.
                         For j = i + 1 To giReportCount
                             If gsListofReports(i).iLink = gsListofReports(j).iLink And gsListofReports(i).sCategory = gsListofReports(j).sCategory Then
-                                AddLine("Creating: " & gsListofReports(j).sName, 1)
-                                AddLine("Link: " & gsListofReports(i).iLink.ToString & " " & gsListofReports(j).iLink.ToString, 1)
+                                AddLine("Creating: " & gsListofReports(j).sName, BASIC)
+                                AddLine("Link: " & gsListofReports(i).iLink.ToString & " " & gsListofReports(j).iLink.ToString, BASIC)
                                 For iSQL = gsListofReports(j).iSQLEntryPoint To gsListofReports(j).iSQLEntryPoint + gsListofReports(j).iNumSQL - 1 Step 1
                                     sType = goSQL(iSQL).sType
                                     CreateSQL(iSQL, sType)
@@ -445,7 +445,7 @@ Partial Module SetupModule
                 End If
             Next
         Catch ex As Exception
-            AddLine("Error handler triggered in CreateIndividualReports: " & ex.Message, 3)
+            AddLine("Error handler triggered in CreateIndividualReports: " & ex.Message, CRITICAL)
             gbError = True
         End Try
 	End Sub
@@ -462,7 +462,7 @@ Partial Module SetupModule
                 sTemp = gsDIR & "\Reports\" & gsCategory & "\CM12\" & sRDLFile & ".rdl"
             End If
 
-            AddLine("Creating Report: " & sTemp, 1)
+            AddLine("Creating Report: " & sTemp, BASIC)
             'Read the RDL File
             FStream = File.OpenRead(sTemp)
             ' A VB array bound is the upper index, so a 1000-byte file gives rdl(0 To 999).
@@ -478,20 +478,20 @@ Partial Module SetupModule
                 For Each warning In warnings
                     sTemp = sTemp & warning.Message & vbCrLf
                 Next
-                AddLine(sTemp, 1)
+                AddLine(sTemp, BASIC)
             Else
-                AddLine(sRDLFile & " SRS Report has been created.", 1)
+                AddLine(sRDLFile & " SRS Report has been created.", BASIC)
             End If
             SetReportDataSources("/" & gsSRSFolder & "/" & gsParentFolder & "/" & sName)
 
         Catch ex As Exception
-            AddLine("Error handle triggered in CreateSRSReport." & ex.Message, 3)
+            AddLine("Error handle triggered in CreateSRSReport." & ex.Message, CRITICAL)
             gbError = True
         End Try
     End Sub
 
     Public Sub AddInFolder(ByVal i As Integer)
-        If gbVerbose = True Then AddLine("Starting AddInfolder", 1)
+        If gbVerbose = True Then AddLine("Starting AddInfolder", BASIC)
         msSavedSRSFolder = gsSRSFolder
         msSavedParentFolder = gsParentFolder
         ' Nests the category under the current folder. For example, gsSRSFolder "A",
@@ -499,7 +499,7 @@ Partial Module SetupModule
         ' previous pair is kept in msSavedSRSFolder and msSavedParentFolder.
         gsSRSFolder = gsSRSFolder & "/" & gsParentFolder
         gsParentFolder = gsListofReports(i).sCategory
-        AddLine("Creating Folder: " & gsParentFolder, 1)
+        AddLine("Creating Folder: " & gsParentFolder, BASIC)
         CreateSRSFolder()
     End Sub
 
@@ -515,11 +515,11 @@ Partial Module SetupModule
         Dim item As String = sPath
         Try
             oRS2010.SetProperties(item, retProperties)
-            AddLine("Hide report: " & sPath, 1)
+            AddLine("Hide report: " & sPath, BASIC)
         Catch e As SoapException
-            AddLine("Error in Hide Report: " & e.Detail.OuterXml, 3)
+            AddLine("Error in Hide Report: " & e.Detail.OuterXml, CRITICAL)
         Catch ex As Exception
-            AddLine("Error in Hide Report: " & ex.Message, 3)
+            AddLine("Error in Hide Report: " & ex.Message, CRITICAL)
         End Try
     End Sub
 

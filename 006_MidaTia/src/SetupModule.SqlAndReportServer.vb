@@ -24,7 +24,7 @@ Partial Module SetupModule
             dataSourceRef.Reference = sDataSourcePath
             reportDataSources(0).Item = dataSourceRef
 
-            If gbVerbose Then GeneralModule.AddLine("Setting Report Data Sources to: " & sDataSourcePath, 1)
+            If gbVerbose Then GeneralModule.AddLine("Setting Report Data Sources to: " & sDataSourcePath, BASIC)
             Dim referenceSRSDS() = oRS2010.GetItemDataSources(sReportName)
             ' The new reference must carry the name of the report's existing first data source to
             ' bind to it. A report with no data sources throws here; the error is logged and
@@ -32,13 +32,13 @@ Partial Module SetupModule
             reportDataSources(0).Name = referenceSRSDS(0).Name
             oRS2010.SetItemDataSources(refReportPath, reportDataSources)
         Catch ex As Exception
-            GeneralModule.AddLine("Error handle triggered in SetReportDataSource." & ex.Message, 3)
+            GeneralModule.AddLine("Error handle triggered in SetReportDataSource." & ex.Message, CRITICAL)
             gbError = True
         End Try
     End Sub
 
     Public Sub RecreateDefaultFolders()
-        If gbVerbose Then GeneralModule.AddLine("Starting RecreateDefaultFolders", 1)
+        If gbVerbose Then GeneralModule.AddLine("Starting RecreateDefaultFolders", BASIC)
 
         ' OrganizeCreationofFolders rewrites these globals while it walks the path; this puts back
         ' the values held in msSavedSRSFolder and msSavedParentFolder.
@@ -49,7 +49,7 @@ Partial Module SetupModule
 
     Private Sub GetSQLVersion()
         Try
-            GeneralModule.AddLine("Starting GetSQLVersion", 1)
+            GeneralModule.AddLine("Starting GetSQLVersion", BASIC)
             If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             Dim SQL As String = "Select @@Version"
@@ -65,19 +65,19 @@ Partial Module SetupModule
 
             ' Only the last row read is kept in gsSQLVer; @@Version returns a single row.
             While sqlrdr.Read()
-                GeneralModule.AddLine("SQL Version: " & sqlrdr(0).ToString, 1)
+                GeneralModule.AddLine("SQL Version: " & sqlrdr(0).ToString, BASIC)
                 gsSQLVer = sqlrdr(0).ToString
             End While
             sqlrdr.Close()
             moSQLConn.Close()
         Catch ex As Exception
-            GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, 3)
+            GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
     Private Sub GetCBVersion()
         Try
-            GeneralModule.AddLine("Starting GetSQLVersion", 1)
+            GeneralModule.AddLine("Starting GetSQLVersion", BASIC)
             If moSQLConn IsNot Nothing Then moSQLConn.Close()
             moSQLConn = New SqlClient.SqlConnection(msSQLConnectionString)
             Dim SQL As String = "Select SMS_Identification.MonthlyReleaseVersion from dbo.vSMSData As SMS_Identification Option(QUERYTRACEON 9481)"
@@ -94,25 +94,25 @@ Partial Module SetupModule
             ' Only the last row read is kept in gsCBFlag. If the query fails, gsCBFlag keeps its
             ' previous value.
             While sqlrdr.Read()
-                GeneralModule.AddLine("CB Version: " & sqlrdr(0).ToString, 1)
+                GeneralModule.AddLine("CB Version: " & sqlrdr(0).ToString, BASIC)
                 gsCBFlag = sqlrdr(0).ToString
             End While
             sqlrdr.Close()
             moSQLConn.Close()
         Catch ex As Exception
-            GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, 3)
+            GeneralModule.AddLine("Error in GetSQLVersion: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
     Private Sub CheckForSQLViews()
 
-        GeneralModule.AddLine("Checking for views", 1)
-        GeneralModule.AddLine("Sql Connection: " & msSQLConnectionString, 1)
+        GeneralModule.AddLine("Checking for views", BASIC)
+        GeneralModule.AddLine("Sql Connection: " & msSQLConnectionString, BASIC)
 
         ' Only views marked bSelected are checked, and each check advances the progress bar once.
         For Each kvp As KeyValuePair(Of String, MOFEdit) In gdViewNames
             If kvp.Value.bSelected Then
-                GeneralModule.AddLine("Checking for " & kvp.Value.sViewName, 1)
+                GeneralModule.AddLine("Checking for " & kvp.Value.sViewName, BASIC)
                 CheckForSQLView(kvp.Value.sViewName)
             End If
         Next
@@ -147,9 +147,9 @@ Partial Module SetupModule
                 iCount = iCount + 1
 
                 If mbCreated Then
-                    GeneralModule.AddLine(sViewName & " View exists.", 1)
+                    GeneralModule.AddLine(sViewName & " View exists.", BASIC)
                 Else
-                    GeneralModule.AddLine(sViewName & " View does not exist.", 1)
+                    GeneralModule.AddLine(sViewName & " View does not exist.", BASIC)
 
                     If gbCreateReports Then
                         msgReturn = MsgBox(sViewName & " view does not exist yet. Would you like to wait for the view to be created?", MsgBoxStyle.YesNo)
@@ -173,7 +173,7 @@ Partial Module SetupModule
             ' Reached once per view whatever the outcome, unless an exception skips it.
             frmMain.IncrementProgress()
         Catch ex As Exception
-            GeneralModule.AddLine("Error occurred in CheckForSQLView: " & ex.Message, 3)
+            GeneralModule.AddLine("Error occurred in CheckForSQLView: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -195,8 +195,8 @@ Partial Module SetupModule
         Try
             moSQLcmd.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
-            GeneralModule.AddLine("Error handler triggered in ExecuteSQLStmt: " & ex.Message.ToString & sName, 3)
-            GeneralModule.AddLine("Sql query: " & msSQL, 1)
+            GeneralModule.AddLine("Error handler triggered in ExecuteSQLStmt: " & ex.Message.ToString & sName, CRITICAL)
+            GeneralModule.AddLine("Sql query: " & msSQL, BASIC)
             mbCreated = False
         End Try
         moSQLcmd.Dispose()
@@ -219,19 +219,19 @@ Partial Module SetupModule
             sqlrdr.Close()
             Return bSuccess
         Catch ex As Exception
-            GeneralModule.AddLine("Error in ExecuteReader: " & ex.Message, 3)
+            GeneralModule.AddLine("Error in ExecuteReader: " & ex.Message, CRITICAL)
             Return bSuccess
         End Try
     End Function
 
     Private Sub SetSecurityonSynonyms()
-        GeneralModule.AddLine("Setting Security on synonyms", 1)
+        GeneralModule.AddLine("Setting Security on synonyms", BASIC)
 
         ' Nothing here runs on CM07. Each GRANT failure is only logged and the next GRANT still
         ' runs, so one missing view does not stop the rest.
         If Not gsSCCMVer = "CM07" Then
             If gbAppMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting App_Pkg", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting App_Pkg", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_CM12Package0] TO [smsschm_users]"
                 ExecuteSQLStmt("App")
 
@@ -246,7 +246,7 @@ Partial Module SetupModule
             End If
 
             If gbSQLMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting DB", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting DB", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_Database0] TO [smsschm_users]"
                 ExecuteSQLStmt("DB")
 
@@ -259,7 +259,7 @@ Partial Module SetupModule
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_SQL0] TO [smsschm_users]"
                 ExecuteSQLStmt("DB")
 
-                GeneralModule.AddLine("Security set on DB", 1)
+                GeneralModule.AddLine("Security set on DB", BASIC)
             End If
 
             ' These two grants are made on every non-CM07 run, regardless of which edit flags are
@@ -270,10 +270,10 @@ Partial Module SetupModule
             msSQL = "GRANT SELECT ON [dbo].[v_HS_RALSAZO_Modules0] TO [smsschm_users]"
             ExecuteSQLStmt("ER")
 
-            GeneralModule.AddLine("Security set on EWR Synonym", 1)
+            GeneralModule.AddLine("Security set on EWR Synonym", BASIC)
 
             If gbLUGMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting LocalUser-Group", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting LocalUser-Group", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_LocalGroup0] TO [smsschm_users]"
                 ExecuteSQLStmt("LUG")
 
@@ -285,27 +285,27 @@ Partial Module SetupModule
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_LocalUser0] TO [smsschm_users]"
                 ExecuteSQLStmt("LUG")
-                GeneralModule.AddLine("Security set on LocalUser-Group", 1)
+                GeneralModule.AddLine("Security set on LocalUser-Group", BASIC)
             End If
 
             If gbMappedDriveEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting MappedDrive", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting MappedDrive", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_Ralrato_ESP_UserDrive0] TO [smsschm_users]"
                 ExecuteSQLStmt("Drive")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_Ralrato_ESP_UserDrive0] TO [smsschm_users]"
                 ExecuteSQLStmt("Drive")
-                GeneralModule.AddLine("Security set on Mapped Drive", 1)
+                GeneralModule.AddLine("Security set on Mapped Drive", BASIC)
             End If
 
             If gbMappedPrinterEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting MappedPrinter", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting MappedPrinter", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_Ralrato_ESP_UserPrinter0] TO [smsschm_users]"
                 ExecuteSQLStmt("Printer")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_Ralrato_ESP_UserPrinter0] TO [smsschm_users]"
                 ExecuteSQLStmt("Printer")
-                GeneralModule.AddLine("Security set on Mapped Printer", 1)
+                GeneralModule.AddLine("Security set on Mapped Printer", BASIC)
             End If
 
             If gbMIRMOFEdit Then
@@ -322,52 +322,52 @@ Partial Module SetupModule
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_MIR_Res_v50] TO [smsschm_users]"
                 ExecuteSQLStmt("MIR")
 
-                GeneralModule.AddLine("Security set on MIR", 1)
+                GeneralModule.AddLine("Security set on MIR", BASIC)
 
             End If
 
             If gbNICMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting NIC", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting NIC", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_NIC0] TO [smsschm_users]"
                 ExecuteSQLStmt("NIC")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_NIC0] TO [smsschm_users]"
                 ExecuteSQLStmt("NIC")
 
-                GeneralModule.AddLine("Security set on NIC", 1)
+                GeneralModule.AddLine("Security set on NIC", BASIC)
             End If
 
             If gbProxyMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting Proxy", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting Proxy", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_Proxy0] TO [smsschm_users]"
                 ExecuteSQLStmt("Proxy")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_Proxy0] TO [smsschm_users]"
                 ExecuteSQLStmt("Proxy")
 
-                GeneralModule.AddLine("Security set on Proxy", 1)
+                GeneralModule.AddLine("Security set on Proxy", BASIC)
             End If
 
             If gbServicesEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting Services", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting Services", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ES_Services0] TO [smsschm_users]"
                 ExecuteSQLStmt("Service")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ES_Services0] TO [smsschm_users]"
                 ExecuteSQLStmt("Service")
 
-                GeneralModule.AddLine("Security set on Services", 1)
+                GeneralModule.AddLine("Security set on Services", BASIC)
             End If
 
             If gbShareEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting Share Plus", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting Share Plus", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_Share0] TO [smsschm_users]"
                 ExecuteSQLStmt("Share")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_Share0] TO [smsschm_users]"
                 ExecuteSQLStmt("Share")
 
-                GeneralModule.AddLine("Security set on Share Plus", 1)
+                GeneralModule.AddLine("Security set on Share Plus", BASIC)
 
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_Ralrato_ESP_SharePerm0] TO [smsschm_users]"
                 ExecuteSQLStmt("Share")
@@ -375,40 +375,40 @@ Partial Module SetupModule
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_Ralrato_ESP_SharePerm0] TO [smsschm_users]"
                 ExecuteSQLStmt("Share")
 
-                GeneralModule.AddLine("Security set on Share Perm", 1)
+                GeneralModule.AddLine("Security set on Share Perm", BASIC)
             End If
 
             If gbSIEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting msSql Plus", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting msSql Plus", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ES_DotNETFrameworks0] TO [smsschm_users]"
                 ExecuteSQLStmt("SQL")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ES_DotNETFrameworks0] TO [smsschm_users]"
                 ExecuteSQLStmt("SQL")
 
-                GeneralModule.AddLine("Security set on Sql", 1)
+                GeneralModule.AddLine("Security set on Sql", BASIC)
             End If
 
             If gbUserProgramEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting UserProgram", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting UserProgram", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_Ralrato_ESP_UserARP0] TO [smsschm_users]"
                 ExecuteSQLStmt("ARP")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_Ralrato_ESP_UserARP0] TO [smsschm_users]"
                 ExecuteSQLStmt("ARP")
 
-                GeneralModule.AddLine("Security set on UserProgram", 1)
+                GeneralModule.AddLine("Security set on UserProgram", BASIC)
 
             End If
 
             If gbVolumesMOFEdit Then
-                If gbVerbose Then GeneralModule.AddLine("Starting Volumes", 1)
+                If gbVerbose Then GeneralModule.AddLine("Starting Volumes", BASIC)
                 msSQL = "GRANT SELECT ON [dbo].[v_GS_ESP_Volume0] TO [smsschm_users]"
                 ExecuteSQLStmt("Volumes")
 
                 msSQL = "GRANT SELECT ON [dbo].[v_HS_ESP_Volume0] TO [smsschm_users]"
                 ExecuteSQLStmt("Volumes")
-                GeneralModule.AddLine("Security set on Volumes", 1)
+                GeneralModule.AddLine("Security set on Volumes", BASIC)
 
             End If
         End If
@@ -452,14 +452,14 @@ Partial Module SetupModule
             mbCreated = False
             ExecuteSQLStmt("SP")
             If mbCreated Then
-                GeneralModule.AddLine("SQL for: " & sName & " Created.", 1)
+                GeneralModule.AddLine("SQL for: " & sName & " Created.", BASIC)
             Else
-                GeneralModule.AddLine("SQL For: " & sName & " needs to have data captured BEFORE this report can be created.", 1)
+                GeneralModule.AddLine("SQL For: " & sName & " needs to have data captured BEFORE this report can be created.", BASIC)
             End If
 
             GrantExecute(sName, sType)
         Catch ex As Exception
-            GeneralModule.AddLine("Error in CreateSQL: " & ex.Message, 3)
+            GeneralModule.AddLine("Error in CreateSQL: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -484,17 +484,17 @@ Partial Module SetupModule
 
             ExecuteSQLStmt("Grant Execute")
             If mbCreated Then
-                GeneralModule.AddLine("SQL for: " & sName & " granted permission.", 1)
+                GeneralModule.AddLine("SQL for: " & sName & " granted permission.", BASIC)
             Else
-                GeneralModule.AddLine("SQL for: " & sName & " NOT granted permission.", 1)
+                GeneralModule.AddLine("SQL for: " & sName & " NOT granted permission.", BASIC)
             End If
         Catch ex As Exception
-            GeneralModule.AddLine("Error in GrantExecute: " & ex.Message, 3)
+            GeneralModule.AddLine("Error in GrantExecute: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
     Private Sub SetupSRSReports(ByVal j As Integer)
-        GeneralModule.AddLine("Start Setting up for SRS Reports.", 1)
+        GeneralModule.AddLine("Start Setting up for SRS Reports.", BASIC)
 
         SetSRSCredentials(j)
 
@@ -503,12 +503,12 @@ Partial Module SetupModule
             GetSQLVersion()
 
             OrganizeCreationofFolders()
-            GeneralModule.AddLine("Finish Setting up SRS Reports.", 1)
+            GeneralModule.AddLine("Finish Setting up SRS Reports.", BASIC)
         End If
     End Sub
 
     Private Sub OrganizeCreationofFolders()
-        GeneralModule.AddLine("Starting addition of SRS Folder for ER", 1)
+        GeneralModule.AddLine("Starting addition of SRS Folder for ER", BASIC)
         Try
 
             'Get substrings
@@ -545,11 +545,11 @@ Partial Module SetupModule
             End If
             CreateSRSFolder()
 
-            GeneralModule.AddLine("gsParentFolder: " & gsParentFolder, 1)
-            GeneralModule.AddLine("gsSRSFolder: " & gsSRSFolder, 1)
+            GeneralModule.AddLine("gsParentFolder: " & gsParentFolder, BASIC)
+            GeneralModule.AddLine("gsSRSFolder: " & gsSRSFolder, BASIC)
 
         Catch ex As Exception
-            GeneralModule.AddLine("Error handler triggered in OrganizeCreationofFolders", 3)
+            GeneralModule.AddLine("Error handler triggered in OrganizeCreationofFolders", CRITICAL)
             gbError = True
         End Try
 
@@ -558,7 +558,7 @@ Partial Module SetupModule
     Private Sub CreateSRSFolder()
         Dim bFolderExists As Boolean = False
         Try
-            If gbVerbose Then GeneralModule.AddLine("Start Creating SRS Folder", 1)
+            If gbVerbose Then GeneralModule.AddLine("Start Creating SRS Folder", BASIC)
             Try
                 ' ListChildren throws for a path that does not exist, so any exception here is
                 ' taken to mean the folder is missing.
@@ -572,21 +572,21 @@ Partial Module SetupModule
                 ' Creates gsParentFolder inside /gsSRSFolder; a failure here sets gbError through
                 ' the outer handler.
                 oRS2010.CreateFolder(gsParentFolder, "/" & gsSRSFolder, Nothing)
-                GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & "  created successfully.", 1)
+                GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & "  created successfully.", BASIC)
             Else
-                GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & " already exists.", 1)
+                GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & " already exists.", BASIC)
             End If
 
-            If gbVerbose Then GeneralModule.AddLine("Finished Creating SRS Folder", 1)
+            If gbVerbose Then GeneralModule.AddLine("Finished Creating SRS Folder", BASIC)
         Catch ex As Exception
-            GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & " already exists.", 1)
+            GeneralModule.AddLine(gsSRSFolder & "/" & gsParentFolder & " already exists.", BASIC)
             gbError = True
         End Try
     End Sub
 
     Private Sub SetSRSCredentials(ByVal j As Integer)
         Dim bConnected As Boolean = False
-        GeneralModule.AddLine("Setting up SRS Credentials for: " & gsSRSConnect(j), 1)
+        GeneralModule.AddLine("Setting up SRS Credentials for: " & gsSRSConnect(j), BASIC)
 
         bConnected = True
         Dim sSSRS As String
@@ -598,7 +598,7 @@ Partial Module SetupModule
             ' credentials work before any folder or report calls.
             oRS2010.GetSystemPermissions()
         Catch ex As Exception
-            GeneralModule.AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, 3)
+            GeneralModule.AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, CRITICAL)
             bConnected = False
         End Try
 
@@ -611,14 +611,14 @@ Partial Module SetupModule
                 ' Fallback only changes the scheme. A URL that is already http is simply retried
                 ' unchanged.
                 sSSRS = sSSRS.Replace("https:", "http:")
-                GeneralModule.AddLine("Trying http: " & sSSRS, 1)
+                GeneralModule.AddLine("Trying http: " & sSSRS, BASIC)
                 oRS2010.Url = sSSRS
                 oRS2010.Credentials = CredentialCache.DefaultCredentials
                 oRS2010.GetSystemPermissions()
                 bConnected = True
                 gbConnectedToRP = True
             Catch ex As Exception
-                GeneralModule.AddLine("Error when connecting to SRS URL: " & sSSRS & " " & ex.Message, 3)
+                GeneralModule.AddLine("Error when connecting to SRS URL: " & sSSRS & " " & ex.Message, CRITICAL)
             End Try
         End If
 

@@ -14,7 +14,7 @@ Partial Module SetupModule
 
         Dim sRetVal As String
 
-        AddLine("Sending telemetry", 1)
+        AddLine("Sending telemetry", BASIC)
 
         msTracking = New TrackerData
         Try
@@ -52,9 +52,9 @@ Partial Module SetupModule
 
             sRetVal = msTrackerWeb.AddSetupData(msTracking)
 
-            AddLine("Telemetry: " & sRetVal, 1)
+            AddLine("Telemetry: " & sRetVal, BASIC)
         Catch ex As Exception
-            AddLine("Telemetry_Data not collected: " & ex.Message, 3)
+            AddLine("Telemetry_Data not collected: " & ex.Message, CRITICAL)
 
         End Try
 
@@ -89,7 +89,7 @@ Partial Module SetupModule
         End If
         Dim oService = objLocator.ConnectServer(server, "root\sms", userName, userPassword)
         If Err.Number <> 0 Then
-            AddLine("Couldn't connect: " & Err.Description, 1)
+            AddLine("Couldn't connect: " & Err.Description, BASIC)
 
             ConnectToWMI = ""
             Exit Function
@@ -104,9 +104,9 @@ Partial Module SetupModule
                 ' gsSiteCode is set before the error check, so it keeps the value even when this
                 ' connection fails.
                 gsSiteCode = oSite.sitecode
-                AddLine("Site Code: " & gsSiteCode, 1)
+                AddLine("Site Code: " & gsSiteCode, BASIC)
                 If Err.Number <> 0 Then
-                    AddLine("Couldn't connect:" & Err.Description, 1)
+                    AddLine("Couldn't connect:" & Err.Description, BASIC)
                     ConnectToWMI = ""
                     Exit Function
                 End If
@@ -144,7 +144,7 @@ Partial Module SetupModule
                 Next
             End If
 
-            AddLine("Version of CM: " & sVersion, 1)
+            AddLine("Version of CM: " & sVersion, BASIC)
             ' An empty version makes Substring throw; the Catch logs it and gsSCCMVer keeps its
             ' earlier value.
             Select Case sVersion.Substring(0, 1)
@@ -202,13 +202,13 @@ Partial Module SetupModule
                         End If
                     End If
             End Select
-            AddLine("This is:" & gsSCCMVer, 1)
+            AddLine("This is:" & gsSCCMVer, BASIC)
 
             If gsSCCMVer = "CM16" Then
                 GetCBVersion()
             End If
         Catch ex As Exception
-            AddLine("Error in DetermineSCCMVersion: " & ex.Message, 3)
+            AddLine("Error in DetermineSCCMVersion: " & ex.Message, CRITICAL)
         End Try
 
     End Sub
@@ -242,7 +242,7 @@ Partial Module SetupModule
 
 
             For Each instance In oResults
-                AddLine("SRS exists.", 1)
+                AddLine("SRS exists.", BASIC)
 
                 ' The first row is enough to report the role as present.
                 Return True
@@ -252,7 +252,7 @@ Partial Module SetupModule
 
 
         Catch ex As Exception
-            AddLine("SRS does not exist on this system.", 3)
+            AddLine("SRS does not exist on this system.", CRITICAL)
 
             Return False
         End Try
@@ -308,7 +308,7 @@ Partial Module SetupModule
                                     iLen = iLen + 1
                                 Next
                                 gsServer = sServer.Substring(iLen)
-                                AddLine("Report Server: " & gsServer, 1)
+                                AddLine("Report Server: " & gsServer, BASIC)
 
                                 ' This leaves only the character loop. A row with no "]" leaves
                                 ' gsServer unset.
@@ -323,7 +323,7 @@ Partial Module SetupModule
                     ElseIf scase = "DB" Then
                         gsDB = sServer
 
-                        AddLine("Report DB: " & gsDB, 1)
+                        AddLine("Report DB: " & gsDB, BASIC)
 
                         sServer = ""
                         scase = "Middle"
@@ -348,7 +348,7 @@ Partial Module SetupModule
                 For Each oResult In oResults
 
                     gsPort = oResult.configuration
-                    AddLine("SQL Port: " & gsPort, 1)
+                    AddLine("SQL Port: " & gsPort, BASIC)
 
                 Next
 
@@ -364,13 +364,13 @@ Partial Module SetupModule
                 msSQLConnectionString = "Server=" & gsServer & ";Database=" & gsDB & "; Trusted_Connection=True;"
 
             End If
-            AddLine("Connection string: " & msSQLConnectionString, 1)
+            AddLine("Connection string: " & msSQLConnectionString, BASIC)
             ' The connection is only created here. It is not opened.
             moSQLConn = New SqlConnection(msSQLConnectionString)
 
         Catch ex As Exception
 
-            AddLine("Error in GetDatabaseName: " & ex.Message, 3)
+            AddLine("Error in GetDatabaseName: " & ex.Message, CRITICAL)
         End Try
 
     End Sub

@@ -32,7 +32,7 @@ Module XMLReaderModule
                         ReadReports()
                         ReadMOFEdits()
                     Catch ex As Exception
-                        AddLine("Error reading " & sFile & ": " & ex.Message, 3)
+                        AddLine("Error reading " & sFile & ": " & ex.Message, CRITICAL)
                     End Try
                 End If
             Next
@@ -56,7 +56,7 @@ Module XMLReaderModule
             ' throws and gsCategory keeps the value from the previous file.
             m_node = m_xmld.GetElementsByTagName("Category")(0)
             gsCategory = m_node.InnerText
-            AddLine("XML Category: " & gsCategory, 1)
+            AddLine("XML Category: " & gsCategory, BASIC)
         Catch
         End Try
 
@@ -83,7 +83,7 @@ Module XMLReaderModule
                 ' The version text is Major.Minor, so Major 4 and Minor 2 give "4.2". A missing
                 ' child element throws and stops the remaining Version nodes.
                 sTemp = sTemp & "." & m_node.Item("Minor").InnerText
-                AddLine("XML File Version: " & sTemp, 1)
+                AddLine("XML File Version: " & sTemp, BASIC)
                 'WRITE THE REGISTRY FOR THIS CATEGORY
                 objSubKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software", True)
                 ' CreateSubKey makes the category key if needed, so the writable open below finds
@@ -93,10 +93,10 @@ Module XMLReaderModule
                 objSubKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Ralrato\MidaTia\" & gsCategory, True)
                 objSubKey.SetValue("XML_Version", sTemp)
                 sTemp = m_node.Item("Date").InnerText
-                AddLine("XML File Last Date Edited: " & sTemp, 1)
+                AddLine("XML File Last Date Edited: " & sTemp, BASIC)
                 objSubKey.SetValue("XML_DateEdited", sTemp)
                 sTemp = m_node.Item("Editor").InnerText
-                AddLine("XML File Last Editor: " & sTemp, 1)
+                AddLine("XML File Last Editor: " & sTemp, BASIC)
                 objSubKey.SetValue("XML_Editor", sTemp)
                 ' Stored in the current culture's date format.
                 objSubKey.SetValue("Install Date", Now.ToString)
@@ -195,7 +195,7 @@ Module XMLReaderModule
                             ' goSQL slots this report actually took.
                             gsListofReports(giReportCount).iNumSQL = gsListofReports(giReportCount).iNumSQL - 1
                             If gbVerbose Then
-                                AddLine("Removed icount: " & gsListofReports(giReportCount).sName, 1)
+                                AddLine("Removed icount: " & gsListofReports(giReportCount).sName, BASIC)
                             End If
 
                         End If
@@ -206,7 +206,7 @@ Module XMLReaderModule
         Catch ex As Exception
             ' Any error stops the remaining reports in this file. Entries already appended,
             ' including a partly filled current one, stay in the arrays.
-            AddLine("Error in ReadReports: " & ex.Message, 3)
+            AddLine("Error in ReadReports: " & ex.Message, CRITICAL)
         End Try
 
     End Sub
@@ -247,14 +247,14 @@ Module XMLReaderModule
         Dim sDirectory As String = gsDIR & "\Reports\XML"
         Try
             For Each fi In aryFi
-                AddLine("File: " & fi.FullName, 1)
+                AddLine("File: " & fi.FullName, BASIC)
                 If fi.FullName.IndexOf("ER.zip") > 0 Then
                     My.Computer.FileSystem.DeleteFile(fi.FullName)
-                    AddLine("Deleted (zip): " & fi.FullName, 1)
+                    AddLine("Deleted (zip): " & fi.FullName, BASIC)
                 End If
                 If fi.FullName.ToUpper.IndexOf(".XML") > 0 Then
                     My.Computer.FileSystem.DeleteFile(fi.FullName)
-                    AddLine("Deleted (xml): " & fi.FullName, 1)
+                    AddLine("Deleted (xml): " & fi.FullName, BASIC)
                 End If
             Next
             ' aryFi is the listing taken before the deletions, so deleted files still appear here;
@@ -265,10 +265,10 @@ Module XMLReaderModule
                 End If
             Next
             System.IO.Compression.ZipFile.ExtractToDirectory(sFileName, sDirectory)
-            AddLine("Direct: " & gsDIR & "\Reports\XML", 1)
-            AddLine("Unzipped correctly", 1)
+            AddLine("Direct: " & gsDIR & "\Reports\XML", BASIC)
+            AddLine("Unzipped correctly", BASIC)
         Catch ex As Exception
-            AddLine("Error in Unzip; " & ex.Message, 3)
+            AddLine("Error in Unzip; " & ex.Message, CRITICAL)
         End Try
         fi = Nothing
 
@@ -323,14 +323,14 @@ Module XMLReaderModule
         Dim sTemp As String
         Dim aryFi As IO.FileInfo() = di.GetFiles
         Dim fi As IO.FileInfo
-        AddLine("Unzipping", 1)
+        AddLine("Unzipping", BASIC)
         Try
             ' An old ER.zip must be deleted first, or RenameFile below throws because the target
             ' name exists. The name test is case-sensitive.
             For Each fi In aryFi
                 If fi.Name = "ER.zip" Then
                     My.Computer.FileSystem.DeleteFile(fi.FullName)
-                    AddLine("ER.zip file already existed and has been deleted", 1)
+                    AddLine("ER.zip file already existed and has been deleted", BASIC)
                 End If
             Next
             ' With more than one .eis file the second rename throws, and the extraction is
@@ -341,7 +341,7 @@ Module XMLReaderModule
                 End If
             Next
             ' Logged even when no .eis file was found.
-            AddLine("File renamed successfully", 1)
+            AddLine("File renamed successfully", BASIC)
             sTemp = gsDIR
             ' The extraction root is gsDIR itself, not the Reports folder, so entry paths inside
             ' the archive decide where files land.
@@ -355,11 +355,11 @@ Module XMLReaderModule
                 ' files in place.
                 zip.ExtractAll(sTemp, Ionic.Zip.ExtractExistingFileAction.DoNotOverwrite)
             End Using
-            AddLine("File: " & gsDIR & "\ER.zip", 1)
-            AddLine("Unzipping successful", 1)
+            AddLine("File: " & gsDIR & "\ER.zip", BASIC)
+            AddLine("Unzipping successful", BASIC)
 
         Catch ex As Exception
-            AddLine("Error in Unzip: " & ex.Message, 3)
+            AddLine("Error in Unzip: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -392,12 +392,12 @@ Module XMLReaderModule
             m_nodelist = m_xmld.SelectNodes("/EWR/ConfigurationMof")
             For Each m_node In m_nodelist
                 sTemp = m_node.Item("NumEdits").InnerText
-                AddLine("Number of Config Mof edits: " & sTemp, 1)
+                AddLine("Number of Config Mof edits: " & sTemp, BASIC)
                 ' Only the first section's NumEdits is used.
                 Exit For
             Next
             If sTemp <> "" Then
-                AddLine("Writing Config Mof", 1)
+                AddLine("Writing Config Mof", BASIC)
                 ' Implicit conversion. Non-numeric text throws and is logged as no configuration
                 ' edit.
                 nNumMOF = sTemp
@@ -406,7 +406,7 @@ Module XMLReaderModule
                     ' gsCategory comes from the XML file, so the resulting path is checked against
                     ' the MOF folder before anything is written.
                     If Not IsInsideFolder(sPath, gsDIR & "\MOF") Then
-                        AddLine("Skipped MOF path outside the MOF folder: " & sPath, 3)
+                        AddLine("Skipped MOF path outside the MOF folder: " & sPath, CRITICAL)
                         Continue For
                     End If
                     m_nodelist = m_xmld.SelectNodes("/EWR/ConfigurationMof/Mof" & iCtr.ToString)
@@ -420,7 +420,7 @@ Module XMLReaderModule
                 Next
             End If
         Catch ex As Exception
-            AddLine("There was no Configuration MOF edit", 1)
+            AddLine("There was no Configuration MOF edit", BASIC)
         End Try
 
         ' Cleared so the configuration count does not carry into the smsdef section when that
@@ -432,16 +432,16 @@ Module XMLReaderModule
             m_nodelist = m_xmld.SelectNodes("/EWR/smsdefMof")
             For Each m_node In m_nodelist
                 sTemp = m_node.Item("NumEdits").InnerText
-                AddLine("Number of SMSDef edits: " & sTemp, 1)
+                AddLine("Number of SMSDef edits: " & sTemp, BASIC)
                 Exit For
             Next
             If sTemp <> "" Then
-                AddLine("Writing SMSDef Mof", 1)
+                AddLine("Writing SMSDef Mof", BASIC)
                 nNumMOF = sTemp
                 For iCtr = 1 To nNumMOF
                     sPath = gsDIR & "\MOF\" & gsCategory & iCtr.ToString & ".mof"
                     If Not IsInsideFolder(sPath, gsDIR & "\MOF") Then
-                        AddLine("Skipped MOF path outside the MOF folder: " & sPath, 3)
+                        AddLine("Skipped MOF path outside the MOF folder: " & sPath, CRITICAL)
                         Continue For
                     End If
                     m_nodelist = m_xmld.SelectNodes("/EWR/smsdefMof/Mof" & iCtr.ToString)
@@ -469,7 +469,7 @@ Module XMLReaderModule
             End If
         Catch ex As Exception
             ' Reached on any error in this section, not only when the section is missing.
-            AddLine("There was no smsdef MOF edit: " & ex.Message, 1)
+            AddLine("There was no smsdef MOF edit: " & ex.Message, BASIC)
         End Try
 
     End Sub

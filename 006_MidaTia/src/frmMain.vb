@@ -102,10 +102,10 @@ Public Class frmMain
             rtbText.LoadFile(gsDIR & "\TelemetryDisclosure.rtf")
             Me.Cursor = Cursors.Default
 
-            AddLine("Loaded Telemetry", 1)
+            AddLine("Loaded Telemetry", BASIC)
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            AddLine("Error in LoadTracking: " & ex.Message, 3)
+            AddLine("Error in LoadTracking: " & ex.Message, CRITICAL)
         End Try
     End Sub
     Private Sub cmdBack1_Click(sender As Object, e As EventArgs) Handles cmdBack1.Click
@@ -174,7 +174,7 @@ Public Class frmMain
         End If
         If gsSCCMVer = "CM07" Then
             pnlCM.BackColor = Color.Yellow
-            AddLine("CM07 is not longer supported by Microsoft and Ralrato", 1)
+            AddLine("CM07 is not longer supported by Microsoft and Ralrato", BASIC)
         Else
             pnlCM.BackColor = Color.Green
         End If
@@ -231,7 +231,7 @@ Public Class frmMain
     End Sub
 
     Private Sub LoadOptions()
-        AddLine("Loading Options", 1)
+        AddLine("Loading Options", BASIC)
 
 
         Try
@@ -315,12 +315,12 @@ Public Class frmMain
             End If
 
         Catch ex As Exception
-            AddLine("Error triggered in frmOptions_Load: " & ex.Message, 3)
+            AddLine("Error triggered in frmOptions_Load: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
     Private Sub CheckForsrsReader()
-        AddLine("Checking for SrsReader", 1)
+        AddLine("Checking for SrsReader", BASIC)
 
         Try
             Dim rkMainKey As Microsoft.Win32.RegistryKey
@@ -329,9 +329,9 @@ Public Class frmMain
             rkMainKey = My.Computer.Registry.LocalMachine.OpenSubKey("Software\Ralrato\MidaTia", True)
 
             txtSrsReader.Text = rkMainKey.GetValue("SrsReader")
-            AddLine("SRS Reader: " & txtSrsReader.Text, 1)
+            AddLine("SRS Reader: " & txtSrsReader.Text, BASIC)
         Catch ex As Exception
-            AddLine("Error in CheckForsrsReader: " & ex.Message, 3)
+            AddLine("Error in CheckForsrsReader: " & ex.Message, CRITICAL)
         End Try
     End Sub
     Private Sub cmdBack2_Click(sender As Object, e As EventArgs) Handles cmdBack2.Click
@@ -368,33 +368,33 @@ Public Class frmMain
 
                 If InStr(sSMSDef.ToLower, "sms_def.mof") Then
                     gsSMSDefMof = sSMSDef
-                    AddLine("SMS_Def.mof file to be edited is: " & sSMSDef, 1)
-                    AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, 1)
+                    AddLine("SMS_Def.mof file to be edited is: " & sSMSDef, BASIC)
+                    AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, BASIC)
                 ElseIf mbMOFExists Then
                     ' The wizard stays on this page so that another file can be chosen.
                     MsgBox("The file chosen as the sms_def.mof is not a sms_def.mof. Please choose another file.", MsgBoxStyle.OkOnly, "MidaTia")
                     Exit Sub
                 End If
             End If
-            AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, 1)
+            AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, BASIC)
             gbCreateReports = chkCreateReports.Checked
-            AddLine("Reports chosen to be created: " & chkCreateReports.Checked.ToString, 1)
+            AddLine("Reports chosen to be created: " & chkCreateReports.Checked.ToString, BASIC)
             gbCreatePkg = chkCreatePkg.Checked
-            AddLine("Package chosen to be edited: " & chkCreatePkg.Checked.ToString, 1)
+            AddLine("Package chosen to be edited: " & chkCreatePkg.Checked.ToString, BASIC)
 
             ' The box starts checked but is enabled only for CM12R2 and CM16, so only there does
             ' gsSCCMVer become "CM12", unless the user clears the box.
             If chkNoRBAC.Checked And chkNoRBAC.Enabled Then
                 gsSCCMVer = "CM12"
                 gbRBA = False
-                AddLine("Non-RBAC reports have been chosen to be installed.", 1)
+                AddLine("Non-RBAC reports have been chosen to be installed.", BASIC)
             End If
 
             If txtSrsReader.Text = "" Then
                 If MsgBox("The SSRS Reader Account is blank. This account must be inputted for the Computer Details Report to function correctly. Would you like to enter the SSRS Reader Account?", MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                     Exit Sub
                 Else
-                    AddLine("Computer Details reports will not work due to SSrs Reader Account information not being provided.", 1)
+                    AddLine("Computer Details reports will not work due to SSrs Reader Account information not being provided.", BASIC)
                 End If
             Else
                 gsSRSReaderAccount = txtSrsReader.Text
@@ -426,13 +426,13 @@ Public Class frmMain
                 RunSetup()
             End If
         Catch ex As Exception
-            AddLine("Error in Options form: " + ex.Message, 3)
+            AddLine("Error in Options form: " + ex.Message, CRITICAL)
         End Try
     End Sub
 
     Private Sub SaveSrsReaderToReg()
 
-        AddLine("Writing Srs Reader to the Reg Key", 1)
+        AddLine("Writing Srs Reader to the Reg Key", BASIC)
         Try
             Dim rkMainKey As Microsoft.Win32.RegistryKey
 
@@ -448,7 +448,7 @@ Public Class frmMain
             rkMainKey.Close()
 
         Catch ex As Exception
-            AddLine("Error in SaveSrsReaderToReg: " & ex.Message, 3)
+            AddLine("Error in SaveSrsReaderToReg: " & ex.Message, CRITICAL)
         End Try
     End Sub
     Private Sub cmdCancel2_Click(sender As Object, e As EventArgs) Handles cmdCancel2.Click
@@ -530,7 +530,7 @@ Public Class frmMain
             txtSrsFolder.Text = gsSRSFolder & "/" & "MidaTia"
             txtPort.Text = gsPort
         Catch ex As Exception
-            AddLine("Error in LoadSRS: " & ex.Message, 3)
+            AddLine("Error in LoadSRS: " & ex.Message, CRITICAL)
         End Try
     End Sub
 
@@ -566,7 +566,7 @@ Public Class frmMain
             ReDim Preserve gsSRSConnect(iCntr)
             ' Each checked server gets "/ReportService2010.asmx" appended.
             gsSRSConnect(iCntr) = lstSrsConnect.CheckedItems(iCntr) + "/ReportService2010.asmx"
-            AddLine("Srs Connect: " & gsSRSConnect(iCntr), 1)
+            AddLine("Srs Connect: " & gsSRSConnect(iCntr), BASIC)
             bSelected = True
         Next
 
@@ -678,7 +678,7 @@ Public Class frmMain
                 Next
             Next
         Catch ex As Exception
-            AddLine("Error triggered in frmReports.WriteCategories: " & ex.Message, 3)
+            AddLine("Error triggered in frmReports.WriteCategories: " & ex.Message, CRITICAL)
         End Try
     End Sub
     Private Sub chkSelectAll_CheckedChanged(sender As Object, e As EventArgs) Handles chkSelectAll.CheckedChanged
@@ -702,7 +702,7 @@ Public Class frmMain
                 oNode2 = Nothing
             Next
 
-            AddLine("All reports have been selected to be installed.", 1)
+            AddLine("All reports have been selected to be installed.", BASIC)
         Else
             For Each oNode In tvReports.Nodes
                 oNode.Checked = False
