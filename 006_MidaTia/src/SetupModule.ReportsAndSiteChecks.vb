@@ -239,18 +239,18 @@ Partial Module SetupModule
         End Try
     End Sub
     Public Sub VerifySiteServer()
-        Dim iTemp As Integer
+        Dim iType As Integer
         Dim oKey As Microsoft.Win32.RegistryKey
 
         Try
             oKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry32)
             oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Setup")
             If Not oKey Is Nothing Then
-                iTemp = oKey.GetValue("Type")
+                iType = oKey.GetValue("Type")
             Else
                 oKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
                 oKey = oKey.OpenSubKey("SOFTWARE\Microsoft\SMS\Setup")
-                iTemp = oKey.GetValue("Type")
+                iType = oKey.GetValue("Type")
             End If
 
             ' Both flags are cleared first so that an unrecognised Type leaves neither set.
@@ -258,10 +258,10 @@ Partial Module SetupModule
             gbCAS = False
             ' Type 1 marks a site server and 8 a CAS. If the Setup key is absent in both views,
             ' the read throws and the Catch reports it as not a site server.
-            If iTemp = "1" Then
+            If iType = "1" Then
                 AddLine("This is a SMS Server", BASIC)
                 gbSiteServer = True
-            ElseIf iTemp = "8" Then
+            ElseIf iType = "8" Then
                 AddLine("This is a CAS", BASIC)
                 gbCAS = True
             Else
