@@ -76,7 +76,7 @@ Module GeneralModule
 
     Private Sub FindTempDirectory()
         Dim sDir As String, sCheck As String = ""
-        Dim nCount As Integer, nConta As Integer
+        Dim nCount As Integer, nTailLength As Integer
 
         ' GetTempFileName creates an empty file and returns its full path. Only the folder part is
         ' kept, and the file is deleted.
@@ -84,14 +84,14 @@ Module GeneralModule
         IO.File.Delete(sDir)
 
         nCount = sDir.Length
-        ' This walks back from the end to the last backslash or slash. nConta counts the characters
+        ' This walks back from the end to the last backslash or slash. nTailLength counts the characters
         ' from there to the end. For example, "C:\Temp\tmp1A.tmp" becomes "C:\Temp\MidaTia.log".
         While Not (sCheck = "\" Or sCheck = "/" Or nCount = 1)
             nCount -= 1
             sCheck = sDir.Substring(nCount, 1)
-            nConta += 1
+            nTailLength += 1
         End While
-        gsLogFileName = sDir.Remove(nCount, nConta) & "\MidaTia.log"
+        gsLogFileName = sDir.Remove(nCount, nTailLength) & "\MidaTia.log"
     End Sub
 
     ''' <summary>
