@@ -303,9 +303,9 @@ namespace QuaviVel
             ManagementPath mPath = new ManagementPath("__namespace");
             ManagementScope mScope = new ManagementScope("root");
             ObjectGetOptions ogo = new ObjectGetOptions();
-            ManagementClass SysSec = new ManagementClass(mScope, mPath, ogo);
+            ManagementClass nsClass = new ManagementClass(mScope, mPath, ogo);
 
-            foreach (ManagementObject mo in SysSec.GetInstances())
+            foreach (ManagementObject mo in nsClass.GetInstances())
                 if (mo["Name"].ToString() == "Ralrato")
                 {
                     mo.Delete();
@@ -404,16 +404,16 @@ namespace QuaviVel
         /// </summary>
         public static ManagementClass GetWmiClass(string scope, string path)
         {
-            ManagementClass nsClass = null;
+            ManagementClass mc = null;
             try
             {
                 ManagementScope mScope = new ManagementScope(scope);
                 ManagementPath mPath = new ManagementPath(path);
                 ObjectGetOptions ogo = new ObjectGetOptions();
-                nsClass = new ManagementClass(mScope, mPath, ogo);
+                mc = new ManagementClass(mScope, mPath, ogo);
                 // Get binds to the repository now, so a missing class or namespace fails here
                 // instead of at first use.
-                nsClass.Get();
+                mc.Get();
 
             }
             catch (Exception ex)
@@ -421,7 +421,7 @@ namespace QuaviVel
                 Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": " + ex.Message, 3);
                 return null;
             }
-            return nsClass;
+            return mc;
         }
 
 
@@ -589,7 +589,7 @@ namespace QuaviVel
                 TimeSpan offset = curTimeZone.GetUtcOffset(dateTime);
 
 
-                double min = (double)offset.TotalMinutes;
+                double min = offset.TotalMinutes;
                 string offsetMin = min.ToString();
                 Logger.AddVLine("WMI date offset" + offsetMin);
                 // For example, -300 minutes gives "-300" and 60 gives "+060". Real offsets stay
@@ -697,7 +697,7 @@ namespace QuaviVel
             try
             {
                 NTAccount nt = new NTAccount(userName);
-                SecurityIdentifier securityIdentifier = (SecurityIdentifier)nt.Translate(typeof(SecurityIdentifier));
+                nt.Translate(typeof(SecurityIdentifier));
             }
             catch (System.Exception)
             {
