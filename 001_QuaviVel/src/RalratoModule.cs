@@ -560,7 +560,7 @@ namespace QuaviVel {
                                     registry.InvokeMethod ("GetDWORDValue", param);
                                     // Only a DWORD of exactly 1 becomes "True". 0, 2 and any other
                                     // value become "False".
-                                    proxyInfo.ProxyEnable = (((uint)param[3] == 1 ? 1 : 0) != 0).ToString ();
+                                    proxyInfo.ProxyEnable = ((uint)param[3] == 1).ToString ();
                                 } catch (NullReferenceException e) {
                                     Logger.AddLine (MethodBase.GetCurrentMethod ().Name + ": " + e.Message, 2);
                                     err.Add (MethodBase.GetCurrentMethod ().Name + ": " + e.Message);
@@ -610,7 +610,7 @@ namespace QuaviVel {
                                     registry.InvokeMethod ("GetDWORDValue", param);
                                     // Uses the same rule as ProxyEnable: 1 gives "True", anything
                                     // else "False".
-                                    proxyInfo.MigrateProxy = (((uint)param[3] == 1 ? 1 : 0) != 0).ToString ();
+                                    proxyInfo.MigrateProxy = ((uint)param[3] == 1).ToString ();
                                 } catch (NullReferenceException e) {
                                     Logger.AddLine (MethodBase.GetCurrentMethod ().Name + ": " + e.Message, 2);
                                     err.Add (MethodBase.GetCurrentMethod ().Name + ": " + e.Message);
@@ -2136,11 +2136,11 @@ namespace QuaviVel {
         /// level, and adds one Database_T per row under the server name sqlServer.
         /// </summary>
         private static void GatherSQLInformation(ref List<string> err, ref List<Database_T> dbList, String databaseConnection, string sqlServer) {
-            string sqlCommand = "master";
+            string databaseName = "master";
             try {
                 // databaseConnection ends in "DATABASE=". For example, "...;DATA
                 // SOURCE=.\SQLEXPRESS;DATABASE=" becomes "...;DATABASE=master".
-                using (SqlConnection conn = new SqlConnection(databaseConnection + sqlCommand)) {
+                using (SqlConnection conn = new SqlConnection(databaseConnection + databaseName)) {
                     conn.Open();
                     // sysdatabases is read because it exists on old and new server versions alike,
                     // and it has the CmptLevel column.
@@ -2398,9 +2398,8 @@ namespace QuaviVel {
 
                                 // databaseConnection is saved and put back after each connection,
                                 // so the base string for later loops does not change.
-                                string dbase1 = databaseConnection;
-                                string dbase2 = conn_1 + tempInst + conn_2;
-                                databaseConnection = dbase2;
+                                string savedConnection = databaseConnection;
+                                databaseConnection = conn_1 + tempInst + conn_2;
                                 // dupCheck holds full connection strings. The same instance found
                                 // by two providers, or again through the registry, is queried only
                                 // once.
@@ -2410,7 +2409,7 @@ namespace QuaviVel {
                                 } else {
                                     Logger.AddVLine("....Skipping duplicate: " + tempInst, 1);
                                 }
-                                databaseConnection = dbase1;
+                                databaseConnection = savedConnection;
                             }
                         } catch (NullReferenceException e) {
                             Logger.AddLine(MethodBase.GetCurrentMethod().Name + ": " + e.Message, 2);
@@ -2442,40 +2441,38 @@ namespace QuaviVel {
             List<string> registryList32 = GetRegDatabases(ref err, ArchType.x86);
             Logger.AddLine("....Getting database information from additional databases", 1);
             foreach (string service in registryList64) {
-                string ing = tempInstance + "\\" + service;
+                string sqlServer = tempInstance + "\\" + service;
                 // MSSQLSERVER is the default instance, so it is reached as "." rather than
                 // ".\MSSQLSERVER".
                 if (service == "MSSQLSERVER") {
-                    ing = tempInstance;
+                    sqlServer = tempInstance;
                 }
 
-                string dbase1 = databaseConnection;
-                string dbase2 = conn_1 + ing + conn_2;
-                databaseConnection = dbase2;
+                string savedConnection = databaseConnection;
+                databaseConnection = conn_1 + sqlServer + conn_2;
                 if (!dupCheck.Contains(databaseConnection)) {
-                    GatherSQLInformation(ref err, ref DatabaseList, databaseConnection, ing);
+                    GatherSQLInformation(ref err, ref DatabaseList, databaseConnection, sqlServer);
                     dupCheck.Add(databaseConnection);
                 } else {
-                    Logger.AddVLine("....Skipping duplicate: " + ing , 1);
+                    Logger.AddVLine("....Skipping duplicate: " + sqlServer , 1);
                 }
-                databaseConnection = dbase1;
+                databaseConnection = savedConnection;
             }
             foreach (string service in registryList32) {
-                string ing = tempInstance + "\\" + service;
+                string sqlServer = tempInstance + "\\" + service;
                 if (service == "MSSQLSERVER") {
-                    ing = tempInstance;
+                    sqlServer = tempInstance;
                 }
 
-                string dbase1 = databaseConnection;
-                string dbase2 = conn_1 + ing + conn_2;
-                databaseConnection = dbase2;
+                string savedConnection = databaseConnection;
+                databaseConnection = conn_1 + sqlServer + conn_2;
                 if (!dupCheck.Contains(databaseConnection)) {
-                    GatherSQLInformation(ref err, ref DatabaseList, databaseConnection, ing);
+                    GatherSQLInformation(ref err, ref DatabaseList, databaseConnection, sqlServer);
                     dupCheck.Add(databaseConnection);
                 } else {
-                    Logger.AddVLine("....Skipping duplicate: " + ing, 1);
+                    Logger.AddVLine("....Skipping duplicate: " + sqlServer, 1);
                 }
-                databaseConnection = dbase1;
+                databaseConnection = savedConnection;
             }
 
             return err;
@@ -2583,7 +2580,7 @@ namespace QuaviVel {
             // their NullReferenceException messages below.
             bool displayErrs = true;
             Logger.AddLine("....Retrieving share list", 1);
-            ManagementClass shares = new ManagementClass(new ManagementScope(RalratoUtils.rootScope + "\\cimv2"), new ManagementPath("Win32_Share"), null);
+            ManagementClass shares = new ManagementClass(new ManagementScope(RalratoUtils.cimv2Scope), new ManagementPath("Win32_Share"), null);
             try {
                 foreach (ManagementObject instance in shares.GetInstances()) {
                     string shareName = null; 
