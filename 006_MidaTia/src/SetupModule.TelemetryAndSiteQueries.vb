@@ -66,7 +66,6 @@ Partial Module SetupModule
         On Error Resume Next
         Dim objLocator
         Dim objNetwork
-        Dim argproperty = ""
 
         objLocator = CreateObject("WbemScripting.SWbemLocator")
 
@@ -79,12 +78,9 @@ Partial Module SetupModule
         ' connection runs as the current user, and WMI refuses a user name and password for it.
         If UCase(objNetwork.ComputerName) = UCase(server) Then
 
-            argproperty = ""
-            userName = argproperty
-            argproperty = ""
-            userPassword = argproperty
-            argproperty = "."
-            server = argproperty
+            userName = ""
+            userPassword = ""
+            server = "."
 
         End If
         Dim oService = objLocator.ConnectServer(server, "root\sms", userName, userPassword)
