@@ -195,7 +195,7 @@ Partial Module SetupModule
         Try
             moSQLcmd.ExecuteNonQuery()
         Catch ex As SqlClient.SqlException
-            GeneralModule.AddLine("Error handler triggered in ExecuteSQLStmt: " & ex.Message.ToString & sName, CRITICAL)
+            GeneralModule.AddLine("Error handler triggered in ExecuteSQLStmt: " & ex.Message & sName, CRITICAL)
             GeneralModule.AddLine("Sql query: " & msSQL, BASIC)
             mbCreated = False
         End Try

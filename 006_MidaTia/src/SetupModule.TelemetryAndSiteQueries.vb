@@ -95,7 +95,7 @@ Partial Module SetupModule
         ' Only the first provider marked for the local site is used; with none, the function
         ' returns "".
         For Each oSite In oInst
-            If oSite.ProviderForLocalSite = CBool(True) Then
+            If oSite.ProviderForLocalSite = True Then
                 oService = objLocator.ConnectServer(oSite.Machine, "root\sms\site_" + oSite.SiteCode, userName, userPassword)
                 ' gsSiteCode is set before the error check, so it keeps the value even when this
                 ' connection fails.

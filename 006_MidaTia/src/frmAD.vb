@@ -223,7 +223,7 @@ Public Class frmAD
 
             listNewChildren.Sort()
             ' Processing is finished on another thread, so use the form thread invocation method to update relevant properties
-            LoadFinished(True, Nothing, DirectCast(RootNodeObject, AdTreeNode), listNewChildren)
+            LoadFinished(True, Nothing, oCurrentNode, listNewChildren)
         Catch ex1 As Exception
             ' On failure no node or list is passed; LoadFinished only touches them when Success is
             ' true.
@@ -299,7 +299,7 @@ Public Class frmAD
                 Me.DisableForm()
                 ' Start the asynchronous method on a different thread
                 Dim loadThread As New Thread(New ParameterizedThreadStart(AddressOf LoadAdNodes))
-                loadThread.Start(DirectCast(e.Node, AdTreeNode))
+                loadThread.Start(tStartNode)
             End If
         Catch ex1 As Exception
             MessageBox.Show("Internal Error - Failed to get required information from expanded container node: " & ex1.Message, "Container Expand Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
