@@ -512,9 +512,8 @@ Partial Module SetupModule
         myProperty.Name = "Hidden"
         myProperty.Value = "True"
         retProperties(0) = myProperty
-        Dim item As String = sPath
         Try
-            oRS2010.SetProperties(item, retProperties)
+            oRS2010.SetProperties(sPath, retProperties)
             AddLine("Hide report: " & sPath, BASIC)
         Catch e As SoapException
             AddLine("Error in Hide Report: " & e.Detail.OuterXml, CRITICAL)

@@ -10,7 +10,6 @@ Partial Module SetupModule
 
     Private Sub SetReportDataSources(ByVal sReportName As String)
         Dim sDataSourcePath As String
-        Dim refReportPath As String = sReportName
 
         Dim reportDataSources(0) As DataSource
         Dim dataSourceRef As New DataSourceReference
@@ -30,7 +29,7 @@ Partial Module SetupModule
             ' bind to it. A report with no data sources throws here; the error is logged and
             ' gbError is set.
             reportDataSources(0).Name = referenceSRSDS(0).Name
-            oRS2010.SetItemDataSources(refReportPath, reportDataSources)
+            oRS2010.SetItemDataSources(sReportName, reportDataSources)
         Catch ex As Exception
             GeneralModule.AddLine("Error handle triggered in SetReportDataSource." & ex.Message, CRITICAL)
             gbError = True

@@ -320,7 +320,6 @@ Module XMLReaderModule
     ''' </summary>
     Public Sub UnzipReportPackage()
         Dim di As New IO.DirectoryInfo(gsDIR & "\Reports")
-        Dim sTemp As String
         Dim aryFi As IO.FileInfo() = di.GetFiles
         Dim fi As IO.FileInfo
         AddLine("Unzipping", BASIC)
@@ -342,7 +341,6 @@ Module XMLReaderModule
             Next
             ' Logged even when no .eis file was found.
             AddLine("File renamed successfully", BASIC)
-            sTemp = gsDIR
             ' The extraction root is gsDIR itself, not the Reports folder, so entry paths inside
             ' the archive decide where files land.
             Using zip As New Ionic.Zip.ZipFile(gsDIR & "\Reports\ER.zip")
@@ -353,7 +351,7 @@ Module XMLReaderModule
                 zip.Password = "ZIP_PASSWORD_PLACEHOLDER"
                 ' DoNotOverwrite keeps files already on disk, so a rerun leaves earlier extracted
                 ' files in place.
-                zip.ExtractAll(sTemp, Ionic.Zip.ExtractExistingFileAction.DoNotOverwrite)
+                zip.ExtractAll(gsDIR, Ionic.Zip.ExtractExistingFileAction.DoNotOverwrite)
             End Using
             AddLine("File: " & gsDIR & "\ER.zip", BASIC)
             AddLine("Unzipping successful", BASIC)
