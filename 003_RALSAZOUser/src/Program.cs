@@ -74,23 +74,23 @@ namespace RALSAZO_User
             string companyNameValue = string.Empty;
             configIO.ReadStringFromConfig("CompanyName", ref companyNameValue);
 
-            Dictionary<RalratoModuleType, bool> isModuleLicensedDict = new Dictionary<RalratoModuleType, bool>();
+            Dictionary<RalratoModuleType, bool> modulesConfigCheck = new Dictionary<RalratoModuleType, bool>();
 
             // Every module starts unlicensed so that each has an entry. The config keys are the
             // enum member names.
             foreach (RalratoModuleType moduleType in Enum.GetValues(typeof(RalratoModuleType)))
             {
-                isModuleLicensedDict[moduleType] = false;
+                modulesConfigCheck[moduleType] = false;
             }
 
             foreach (RalratoModuleType moduleType in Enum.GetValues(typeof(RalratoModuleType)))
             {
-                var temp = isModuleLicensedDict[moduleType];
-                configIO.ReadBoolFromConfig(moduleType.ToString(), ref temp);
-                isModuleLicensedDict[moduleType] = temp;
+                var enabled = modulesConfigCheck[moduleType];
+                configIO.ReadBoolFromConfig(moduleType.ToString(), ref enabled);
+                modulesConfigCheck[moduleType] = enabled;
             }
 
-            EWR_Plus.Run(ref licenseKeyValue, ref companyNameValue, ref isModuleLicensedDict);
+            EWR_Plus.Run(ref licenseKeyValue, ref companyNameValue, ref modulesConfigCheck);
 
             // Close the loading window on its own thread and wait for that loop to end before this
             // thread starts the main form's loop.
