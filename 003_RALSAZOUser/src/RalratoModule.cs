@@ -97,7 +97,7 @@ namespace RALSAZO_User
                 WmiOps.RemoveWmiProperties(mc);
             }
 
-            Dictionary<string, CimType> MethodDict = new Dictionary<string, CimType>();
+            Dictionary<string, CimType> currentProperties = new Dictionary<string, CimType>();
             try
             {
                 foreach (PropertyData pd in mc.Properties)
@@ -105,7 +105,7 @@ namespace RALSAZO_User
                     
                     if (!overwrite)
                     {
-                        MethodDict[pd.Name] = pd.Type;
+                        currentProperties[pd.Name] = pd.Type;
                     }
                 }
             }
@@ -119,7 +119,7 @@ namespace RALSAZO_User
                 {
                     try
                     {
-                        if (MethodDict.ContainsKey(f.Name) && MethodDict[f.Name] == GetCimType(f.FieldType))
+                        if (currentProperties.ContainsKey(f.Name) && currentProperties[f.Name] == GetCimType(f.FieldType))
                         {
                             continue;
                         }
@@ -309,7 +309,7 @@ namespace RALSAZO_User
                                 try
                                 {
                                     oReg.InvokeMethod("GetDWORDValue", oInArgs);
-                                    pt.ProxyEnable = (Convert.ToBoolean((uint)oInArgs[3] == 1)).ToString();
+                                    pt.ProxyEnable = ((uint)oInArgs[3] == 1).ToString();
                                 }
                                 catch (NullReferenceException e)
                                 {
@@ -366,7 +366,7 @@ namespace RALSAZO_User
                                 try
                                 {
                                     oReg.InvokeMethod("GetDWORDValue", oInArgs);
-                                    pt.MigrateProxy = (Convert.ToBoolean((uint)oInArgs[3] == 1)).ToString();
+                                    pt.MigrateProxy = ((uint)oInArgs[3] == 1).ToString();
                                 }
                                 catch (NullReferenceException e)
                                 {
@@ -1154,7 +1154,7 @@ namespace RALSAZO_User
                         {
                             if (DeviceID == UserDriveList[i].DeviceID)
                             {
-                                UserDriveList[i].DetectionMethod = (byte)(UserDriveList[i].DetectionMethod | 2);
+                                UserDriveList[i].DetectionMethod |= 2;
                                 replace = true;
                                 Logger.AddLine(".........LocalName: " + DeviceID, 1);
                                 break;
@@ -1253,7 +1253,7 @@ namespace RALSAZO_User
 
                             Logger.AddLine("................Value: " + ud.VolumeName, 1);
 
-                            ud.DetectionMethod = (byte)(ud.DetectionMethod | 2);
+                            ud.DetectionMethod |= 2;
 
                             ud.EWRLastRunDate = DateTime.Now;
                             ud.__exists = true;
@@ -1299,7 +1299,7 @@ namespace RALSAZO_User
                         {
                             if (DeviceID == UserDriveList[i].DeviceID)
                             {
-                                UserDriveList[i].DetectionMethod = (byte)(UserDriveList[i].DetectionMethod | 4);
+                                UserDriveList[i].DetectionMethod |= 4;
                                 replace = true;
                                 Logger.AddLine("..........Device ID: " + DeviceID, 1);
                                 break;
@@ -1435,7 +1435,7 @@ namespace RALSAZO_User
 
                             Logger.AddLine("................Value: " + ud.Size, 1);
 
-                            ud.DetectionMethod = (byte)(ud.DetectionMethod | 4);
+                            ud.DetectionMethod |= 4;
 
                             ud.EWRLastRunDate = DateTime.Now;
                             ud.__exists = true;
@@ -1475,7 +1475,7 @@ namespace RALSAZO_User
                     {
                         if (DeviceID == UserDriveList[i].DeviceID)
                         {
-                            UserDriveList[i].DetectionMethod = (byte)(UserDriveList[i].DetectionMethod | 8);
+                            UserDriveList[i].DetectionMethod |= 8;
                             replace = true;
                             Logger.AddLine(".........NetworkName: " + DeviceID, 1);
                             break;

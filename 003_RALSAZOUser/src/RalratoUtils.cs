@@ -29,11 +29,11 @@ namespace RALSAZO_User
 
         public static readonly SecurityIdentifier LocalSystemSID    = new SecurityIdentifier(WellKnownSidType.LocalSystemSid, null);
 
-        public static readonly UInt32 HKEY_CLASSES_ROOT             = (UInt32)(0x80000000);
-        public static readonly UInt32 HKEY_CURRENT_USER             = (UInt32)(0x80000001);
-        public static readonly UInt32 HKEY_LOCAL_MACHINE            = (UInt32)(0x80000002);
-        public static readonly UInt32 HKEY_USERS                    = (UInt32)(0x80000003);
-        public static readonly UInt32 HKEY_CURRENT_CONFIG           = (UInt32)(0x80000004);
+        public static readonly UInt32 HKEY_CLASSES_ROOT             = 0x80000000;
+        public static readonly UInt32 HKEY_CURRENT_USER             = 0x80000001;
+        public static readonly UInt32 HKEY_LOCAL_MACHINE            = 0x80000002;
+        public static readonly UInt32 HKEY_USERS                    = 0x80000003;
+        public static readonly UInt32 HKEY_CURRENT_CONFIG           = 0x80000004;
 
         public static readonly bool IIS7AndUp                       = Environment.OSVersion.Version.Major >= 6;
 
