@@ -188,8 +188,8 @@ namespace RALSAZO_User
 
             try
             {
-                ManagementClass objPath = new ManagementClass(scope + ":__SystemSecurity");
-                ManagementBaseObject objOutParams = objPath.InvokeMethod("GetSD", null, null);
+                ManagementClass sysSec = new ManagementClass(scope + ":__SystemSecurity");
+                ManagementBaseObject objOutParams = sysSec.InvokeMethod("GetSD", null, null);
 
                 if ((uint)objOutParams["ReturnValue"] != 0)
                 {
@@ -222,10 +222,10 @@ namespace RALSAZO_User
                         Marshal.FreeHGlobal(pSecurity);
                         pSecurity = IntPtr.Zero;
 
-                        ManagementBaseObject objInParam = objPath.GetMethodParameters("SetSD");
+                        ManagementBaseObject objInParam = sysSec.GetMethodParameters("SetSD");
 
                         objInParam["SD"] = SecurityDescriptor;
-                        objOutParams = objPath.InvokeMethod("SetSD", objInParam, null);
+                        objOutParams = sysSec.InvokeMethod("SetSD", objInParam, null);
 
                         if ((uint)objOutParams["ReturnValue"] != 0)
                         {
@@ -530,8 +530,8 @@ namespace RALSAZO_User
                 TimeZone curTimeZone = TimeZone.CurrentTimeZone;
                 // The string round-trip drops fractions of a second, so the microsecond field is
                 // always zero.
-                DateTime today = System.Convert.ToDateTime(date.ToString());
-                TimeSpan CurOffset = curTimeZone.GetUtcOffset(today);
+                DateTime dateTime = System.Convert.ToDateTime(date.ToString());
+                TimeSpan CurOffset = curTimeZone.GetUtcOffset(dateTime);
 
 
                 double offset = CurOffset.TotalMinutes;
@@ -543,25 +543,25 @@ namespace RALSAZO_User
 
 
 
-                int yearInt = today.Year;
-                string month = today.Month.ToString();
+                int yearInt = dateTime.Year;
+                string month = dateTime.Month.ToString();
                 Logger.AddVLine("WMI Month" + month, 1);
 
                 if (month.Length == 1)
                     month = "0" + month;
-                string day = today.Day.ToString();
+                string day = dateTime.Day.ToString();
                 if (day.Length == 1)
                     day = "0" + day;
 
-                string hour = today.Hour.ToString();
+                string hour = dateTime.Hour.ToString();
                 if (hour.Length == 1)
                     hour = "0" + hour;
 
-                string minute = today.Minute.ToString();
+                string minute = dateTime.Minute.ToString();
                 if (minute.Length == 1)
                     minute = "0" + minute;
 
-                string second = today.Second.ToString();
+                string second = dateTime.Second.ToString();
                 if (second.Length == 1)
                     second = "0" + second;
 
@@ -643,7 +643,7 @@ namespace RALSAZO_User
             {
                 // True only if the name translates to a SID.
                 NTAccount nta = new NTAccount(userName);
-                SecurityIdentifier sid = (SecurityIdentifier)nta.Translate(typeof(SecurityIdentifier));
+                nta.Translate(typeof(SecurityIdentifier));
             }
             catch (Exception)
             {
